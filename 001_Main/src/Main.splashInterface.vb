@@ -1,0 +1,6 @@
+''' <summary>
+''' Lets startup code report progress text on the splash screen.
+''' </summary>
+Public Interface splashInterface
+    Sub ChangeStatus(ByVal NewStatus As String)
+End Interface

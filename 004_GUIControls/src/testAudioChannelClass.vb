@@ -1,0 +1,482 @@
+Imports GUIControls.iAudioChannelDefinitions
+Imports System.Drawing
+
+''' <summary>
+''' Test implementation of iAudioChannel that keeps every setting in private fields. It starts with
+''' six insert entries and two aux sends, so TotalInserts is 6 and TotalAux is 2.
+''' </summary>
+Class testAudioChannelClass
+    Implements iAudioChannel
+
+    Public Property AutomationMode As AutomationMode_Enum Implements iAudioChannel.AutomationMode
+        Get
+            Return wAutomationMode
+        End Get
+        Set(value As AutomationMode_Enum)
+            wAutomationMode = value
+            RaiseEvent UpdateProperties(Nothing)
+        End Set
+    End Property
+    Private wAutomationMode As AutomationMode_Enum
+
+    ''' <summary>
+    ''' Looks up by list position. An Index outside 0 to TotalAux - 1 throws
+    ''' ArgumentOutOfRangeException. The overload taking ID As Object looks up by ID instead.
+    ''' </summary>
+    Public ReadOnly Property AuxData(Index As Integer) As iAudioChannelDefinitions.AuxDataClass
+        Get
+            Return AuxList(Index)
+        End Get
+    End Property
+    Public Property ChannelName As String Implements iAudioChannel.ChannelName
+        Get
+            Return wChannelName
+        End Get
+        Set(value As String)
+            wChannelName = value
+        End Set
+    End Property
+    Public Property ChannelNumber As Integer Implements iAudioChannel.ChannelNumber
+        Get
+            Return wChannelNumber
+        End Get
+        Set(value As Integer)
+            wChannelNumber = value
+        End Set
+    End Property
+    Public Property Enabled As Boolean Implements iAudioChannel.Enabled
+        Get
+            Return wEnabled
+        End Get
+        Set(value As Boolean)
+            wEnabled = value
+        End Set
+    End Property
+    Public Property EventsColorRGB As Integer Implements iAudioChannel.EventsColorRGB
+        Get
+            Return wEventsColorIndex
+        End Get
+        Set(value As Integer)
+            wEventsColorIndex = value
+        End Set
+    End Property
+    Public ReadOnly Property HeightPixels As Integer Implements iAudioChannel.HeightPixels
+        Get
+            Return wHeightPixels
+        End Get
+    End Property
+    Public ReadOnly Property InputName As String Implements iAudioChannel.InputName
+        Get
+            Return wInput
+        End Get
+    End Property
+    ''' <summary>
+    ''' Index must be 0 to TotalInserts - 1, otherwise the list throws ArgumentOutOfRangeException.
+    ''' </summary>
+    Public ReadOnly Property InsertData(Index As Integer) As iAudioChannelDefinitions.InsertDataClass Implements iAudioChannel.InsertData
+        Get
+            Return InsertList.Item(Index)
+        End Get
+    End Property
+    Public Property MonitorInput As Boolean Implements iAudioChannel.MonitorInput
+        Get
+            Return wMonitorInput
+        End Get
+        Set(value As Boolean)
+            wMonitorInput = value
+            ' Mute, Solo, Record, PhaseInvert and MonitorInput raise UpdateProperties after
+            ' storing the value. Pan, Trim, Volume and the names raise nothing.
+            RaiseEvent UpdateProperties(Me)
+        End Set
+    End Property
+    Public Property Mute As Boolean Implements iAudioChannel.Mute
+        Get
+            Return wMute
+        End Get
+        Set(value As Boolean)
+            wMute = value
+            RaiseEvent UpdateProperties(Me)
+        End Set
+    End Property
+    Public ReadOnly Property OutputName As String Implements iAudioChannel.OutputName
+        Get
+            Return wOutput
+        End Get
+    End Property
+    Public Property Pan As Double Implements iAudioChannel.Pan
+        Get
+            Return wPan
+        End Get
+        Set(value As Double)
+            wPan = value
+        End Set
+    End Property
+    Public Property PhaseInvert As Boolean Implements iAudioChannel.PhaseInvert
+        Get
+            Return wPhaseInvert
+        End Get
+        Set(value As Boolean)
+            wPhaseInvert = value
+            RaiseEvent UpdateProperties(Me)
+        End Set
+    End Property
+    Public Property Record As Boolean Implements iAudioChannel.Record
+        Get
+            Return wRecord
+        End Get
+        Set(value As Boolean)
+            wRecord = value
+            RaiseEvent UpdateProperties(Me)
+        End Set
+    End Property
+    Public Event Resize() Implements iAudioChannel.Resize
+    ''' <summary>
+    ''' Returns True only when the picked text differs from the input held before the menu opened.
+    ''' From the start value "FT 1 in", picking either item returns True. Picking "Input 1" again
+    ''' afterwards returns False, as does closing the menu.
+    ''' </summary>
+    Public Function ShowInputDeviceMenu(Owner As Control, X As Integer, Y As Integer) As Boolean Implements iAudioChannel.ShowInputDeviceMenu
+        'Documentation: Event generated by the control. Shows the Input menu. Return values: True=input menu item was selected; False=menu was canceled.
+        Dim oldInput As String
+        ' Both items share one click handler, which stores the clicked item's Text as the new
+        ' input name.
+        Dim Menu As New ContextMenu
+
+        'create menu
+        Menu.MenuItems.Add("Input 1", AddressOf InputMenu_Click)
+        Menu.MenuItems.Add("Input 2", AddressOf InputMenu_Click)
+
+
+        'Save old settings
+        oldInput = wInput
+
+
+        'show menu
+        Menu.Show(Owner, New Point(X, Y))
+
+        'note: after the menu was closed: Input statements in the click procedures already executed
+
+        'process events
+        Application.DoEvents()
+
+        'return value
+        If wInput <> oldInput Then Return True
+        Return False
+    End Function
+
+    Private Sub InputMenu_Click(sender As Object, e As System.EventArgs)
+        ' DirectCast throws InvalidCastException if this handler is wired to anything but a
+        ' MenuItem.
+        wInput = DirectCast(sender, MenuItem).Text
+    End Sub
+
+
+    Public Sub ShowInsertGUI(ID As Object) Implements iAudioChannel.ShowInsertGUI
+        MsgBox("ShowInsertGui: " & ID.ToString)
+    End Sub
+
+
+    ''' <summary>
+    ''' Same rule as the input menu: True only when the chosen output text differs from the previous
+    ''' one. Reselecting the current output or closing the menu gives False.
+    ''' </summary>
+    Public Function ShowOutputDeviceMenu(Owner As Control, X As Integer, Y As Integer) As Boolean Implements iAudioChannel.ShowOutputDeviceMenu
+        'Documentation: Event generated by the control. Shows the output menu. Return values: True=output menu item was selected; False=menu was canceled.
+        Dim oldOutput As String
+        Dim Menu As New ContextMenu
+
+        'create menu
+        Menu.MenuItems.Add("Output 1", AddressOf OutputMenu_Click)
+        Menu.MenuItems.Add("Output 2", AddressOf OutputMenu_Click)
+
+
+        'Save old settings
+        oldOutput = wOutput
+
+        'show menu
+        Menu.Show(Owner, New Point(X, Y))
+
+        'note: after the menu was closed: Output statements in the click procedures already executed
+
+        'process events
+        Application.DoEvents()
+
+        'return value
+        If wOutput <> oldOutput Then Return True
+        Return False
+    End Function
+
+    Private Sub OutputMenu_Click(sender As Object, e As System.EventArgs)
+        wOutput = DirectCast(sender, MenuItem).Text
+    End Sub
+
+    Public Property Solo As Boolean Implements iAudioChannel.Solo
+        Get
+            Return wSolo
+        End Get
+        Set(value As Boolean)
+            wSolo = value
+            RaiseEvent UpdateProperties(Me)
+        End Set
+    End Property
+    Public Property TitleColorIndex As Integer Implements iAudioChannel.TitleColorIndex
+        Get
+            Return wTitleColorIndex
+        End Get
+        Set(value As Integer)
+            wTitleColorIndex = value
+        End Set
+    End Property
+    Public ReadOnly Property TotalAux As Integer Implements iAudioChannel.TotalAux
+        Get
+            Return AuxList.Count
+        End Get
+    End Property
+    Public ReadOnly Property TotalInserts As Integer Implements iAudioChannel.TotalInserts
+        Get
+            Return InsertList.Count
+        End Get
+    End Property
+    Public Property Trim As Double Implements iAudioChannel.Trim
+        Get
+            Return wTrim
+        End Get
+        Set(value As Double)
+            wTrim = value
+        End Set
+    End Property
+    Public Event UpdateAllAux(Sender As Object) Implements iAudioChannel.UpdateAllAux
+    Public Event UpdateAllInserts(Sender As Object) Implements iAudioChannel.UpdateAllInserts
+    Public Event UpdateAux(Sender As Object, ID As Object) Implements iAudioChannel.UpdateAux
+    Public Event UpdateInsert(Sender As Object, ID As Object) Implements iAudioChannel.UpdateInsert
+    Public Event UpdateProperties(Sender As Object) Implements iAudioChannel.UpdateProperties
+    Public Property Volume As Double Implements iAudioChannel.Volume
+        Get
+            Return wVolume
+        End Get
+        Set(value As Double)
+            wVolume = value
+        End Set
+    End Property
+    Public Event UpdateALL(Sender As Object) Implements iAudioChannel.UpdateALL
+
+    ''' <summary>
+    ''' Visual Basic lets only the declaring class raise its events, so this gives outside code a
+    ''' way to fire UpdateProperties with this channel as sender.
+    ''' </summary>
+    Public Sub RaiseEvent_UpdateProperties()
+        RaiseEvent UpdateProperties(Me)
+    End Sub
+    '---------------------------------------------
+    Public Function ChangeAuxSettings(AuxID As Object, NewData As AuxDataClass) As Boolean Implements iAudioChannel.ChangeAuxSettings
+        ' Only the first aux whose ID matches is replaced. When no ID matches, nothing changes and
+        ' False is returned.
+        For i = 0 To AuxList.Count - 1
+            If AuxList.Item(i).ID = AuxID Then 'aux is found
+                ' The list keeps what NewData.Clone() returns, not the caller's object. A Nothing
+                ' NewData throws NullReferenceException.
+                AuxList.Item(i) = DirectCast(NewData.Clone(), AuxDataClass) 'change new properties
+                Return True
+
+            End If
+        Next
+        Return False
+    End Function
+    ''' <summary>
+    ''' Returns the stored object itself, so changes to it alter the list entry. Returns Nothing
+    ''' when no ID matches.
+    ''' </summary>
+    Public ReadOnly Property AuxData(ID As Object) As AuxDataClass
+        Get
+            For Each AuxItem As AuxDataClass In AuxList
+                If AuxItem.ID = ID Then
+                    Return AuxItem
+                End If
+            Next
+            Return Nothing
+        End Get
+    End Property
+    ''' <summary>
+    ''' Keeps the caller's list reference, so later changes the caller makes to that list show up
+    ''' here. Me. is needed because the parameter hides the field of the same name.
+    ''' </summary>
+    Public Function ChangeInsertSettings(InsertList As List(Of InsertDataClass)) As Boolean Implements iAudioChannel.ChangeInsertSettings
+        Me.InsertList = InsertList
+        Return True
+    End Function
+    '------------------------------------------------
+    Public Sub ShowInsertContextMenu(ID As Object, OwnerCtrl As Control, X As Integer, Y As Integer) Implements iAudioChannel.ShowInsertContextMenu
+
+    End Sub
+    Public Sub ShowInsertWorkAreaContextMenu(OwnerCtrl As Control, X As Integer, Y As Integer) Implements iAudioChannel.ShowInsertWorkAreaContextMenu
+
+    End Sub
+
+    Public Sub ShowAuxWorkAreaContextMenu(OwnerCtrl As Control, X As Integer, Y As Integer) Implements iAudioChannel.ShowAuxWorkAreaContextMenu
+
+    End Sub
+
+    Public Property Selected As Boolean Implements iAudioChannel.Selected
+        Get
+            Return wSelected
+        End Get
+        Set(value As Boolean)
+            wSelected = value
+        End Set
+    End Property
+
+    Public Sub SaveUndoState(Title As String, UndoType As UndoStateTypeENUM, TypeID As Integer, DataStoreMode As Integer, ForceUndo As Boolean) Implements iAudioChannel.SaveUndoState
+
+    End Sub
+
+    Public ReadOnly Property ShowAutomationButton As Boolean Implements iAudioChannel.ShowAutomationButton
+        Get
+            Return True
+        End Get
+    End Property
+
+    Public ReadOnly Property ShowPhaseButton As Boolean Implements iAudioChannel.ShowPhaseButton
+        Get
+            Return True
+        End Get
+    End Property
+    ''' <summary>
+    ''' Always True. The setter discards the value, and ShowRecordButton behaves the same way.
+    ''' </summary>
+    Public Property ShowInput As Boolean Implements iAudioChannel.ShowInput
+        Get
+            Return True
+        End Get
+        Set(value As Boolean)
+
+        End Set
+    End Property
+    Public Property ShowRecordButton As Boolean Implements iAudioChannel.ShowRecordButton
+        Get
+            Return True
+        End Get
+        Set(value As Boolean)
+
+        End Set
+    End Property
+    Public Event StartPlayback() Implements iAudioChannel.StartPlayback
+    Public Event StopPlayback() Implements iAudioChannel.StopPlayback
+    ''' <summary>
+    ''' Always Nothing.
+    ''' </summary>
+    Public ReadOnly Property AutomationInfo As iAutomation Implements iAudioChannel.AutomationInfo
+        Get
+            Return Nothing
+        End Get
+    End Property
+    Public Event UpdateAutomatedProperties(Sender As Object) Implements iAudioChannel.UpdateAutomatedProperties
+
+    Public Sub ClearChannelSelection() Implements iAudioChannel.ClearChannelSelection
+
+    End Sub
+
+    Public Sub TitleBarDoubleClick() Implements iAudioChannel.TitleBarDoubleClick
+
+    End Sub
+
+    Public Sub TitleBarRightClick() Implements iAudioChannel.TitleBarRightClick
+
+    End Sub
+
+    Public Event UpdateTitleBar(Sender As Object) Implements iAudioChannel.UpdateTitleBar
+
+    Public Event Update() Implements iAudioChannel.Update
+
+    Public Event UpdateVUMeterMode(Sender As Object) Implements iAudioChannel.UpdateVUMeterMode
+
+    Public Property VU_Meter_AlwaysOutputMode As Boolean Implements iAudioChannel.VU_Meter_AlwaysOutputMode
+        Get
+
+        End Get
+        Set(value As Boolean)
+
+        End Set
+    End Property
+
+    '-------------
+    Private wPan As Double
+    Private wTrim As Double
+    Private wVolume As Double
+    Private wPhaseInvert As Boolean
+    Private wMonitorInput As Boolean
+    Private wMute As Boolean
+    Private wSolo As Boolean
+    Private wRecord As Boolean
+    ''' <summary>
+    ''' Channels start enabled. Every other Boolean field starts False.
+    ''' </summary>
+    Private wEnabled As Boolean = True
+    Private wSelected As Boolean
+    Private wChannelNumber As Integer
+    Private wChannelName As String = "Audio channel"
+    Private wInput As String = "FT 1 in"
+    Private wOutput As String = "FT 1 out"
+    Private wEventsColorIndex As Integer = 1
+    Private wTitleColorIndex As Integer = 1
+    ''' <summary>
+    ''' HeightPixels has no setter, so it stays 100.
+    ''' </summary>
+    Private wHeightPixels As Integer = 100
+
+    '---------------------------------
+    Private InsertList As New List(Of InsertDataClass)
+    Private AuxList As New List(Of AuxDataClass)
+
+    ''' <summary>
+    ''' Builds the starting data: inserts numbered 0 to 2 and aux sends numbered 0 and 1. The second
+    ''' send starts muted, pre-fader, at level 4.
+    ''' </summary>
+    Sub New()
+        'add some fake inserts
+        Dim Insert1, Insert2, Insert3 As InsertDataClass
+        Insert1 = New InsertDataClass
+        Insert1.ID = "ins1"
+        Insert1.InsertNumber = 0
+        Insert1.Name = "Eq"
+        InsertList.Add(Insert1)
+
+        Insert2 = New InsertDataClass
+        Insert2.ID = "ins2"
+        Insert2.InsertNumber = 1
+        Insert2.Name = "Compressor"
+
+        Insert3 = New InsertDataClass
+        Insert3.ID = "ins3"
+        Insert3.InsertNumber = 2
+        Insert3.Name = "Reverb"
+
+        InsertList.Add(Insert2)
+        InsertList.Add(Insert3)
+        InsertList.Add(Insert3)
+        InsertList.Add(Insert3)
+        InsertList.Add(Insert3)
+
+        'add some fake aux outputs
+        Dim Aux1, Aux2 As AuxDataClass
+
+        Aux1 = New AuxDataClass
+        Aux1.AuxNumber = 0
+        Aux1.ID = "Aux1"
+        Aux1.Name = "Reverb"
+
+        AuxList.Add(Aux1)
+
+        Aux2 = New AuxDataClass
+        Aux2.AuxNumber = 1
+        Aux2.Muted = True
+        Aux2.Level = 4
+        Aux2.ID = "Aux2"
+        Aux2.Name = "Stereo delay"
+        Aux2.isPreFader = True
+        AuxList.Add(Aux2)
+
+
+    End Sub
+
+
+End Class
