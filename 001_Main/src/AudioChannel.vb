@@ -1,7 +1,7 @@
 Option Explicit On
 Imports AudioEngine
 Imports System.Drawing
-Imports VstInstruments
+Imports Main.VstInstruments
 Imports GUIControls
 Imports Main.GlobalModule
 
@@ -22,9 +22,34 @@ Public Class AudioChannel
         Input
         Output
         AuxiliarBus
+        Aux = AuxiliarBus
         SubGroup
         Main
     End Enum
+
+    Private wType As AudioChannelType
+    Private wVolume As Double
+    Private wTrim As Double
+    Private wPan As Double
+    Private wMute As Boolean
+    Private wSolo As Boolean
+    Private wRecord As Boolean
+    Private wPhaseInvert As Boolean
+    Private wMonitorInput As Boolean
+    Private wChannelNumber As Integer
+
+    ''' <summary>
+    ''' The channel's mixer node in the engine, made by Project_Audio.Create_AE_AudioChannel when
+    ''' the track is added.
+    ''' </summary>
+    Public AudioEngineChannel As AudioEngine.AudioChannel
+    Public AudioEngineEvents As AudioEngine.AudioEventsData
+    Public IsMusicChannel As Boolean
+    Public IsVideoAudio As Boolean
+    ''' <summary>
+    ''' RecorderID of the file writer that records this channel's input.
+    ''' </summary>
+    Public FileWriterID As Integer
 
 #End Region
     Public Property Type() As AudioChannelType
@@ -67,7 +92,7 @@ Public Class AudioChannel
         End Get
     End Property
 
-    Public Shadows Property ChannelName() As String Implements iAudioChannel.ChannelName
+    Public Shadows Property ChannelName() As String Implements iAudioChannel.ChannelName, iChannelCommonProperties.ChannelName
         Get
             Return wChannelName
         End Get
@@ -94,7 +119,7 @@ Public Class AudioChannel
 #End Region
 
 #Region "properties"
-    Public Shadows Property ChannelNumber() As Integer Implements iAudioChannel.ChannelNumber
+    Public Shadows Property ChannelNumber() As Integer Implements iAudioChannel.ChannelNumber, iChannelCommonProperties.ChannelNumber
         Get
             Return wChannelNumber
         End Get
@@ -106,7 +131,7 @@ Public Class AudioChannel
     End Property
 
 
-    Public Shadows Property Enabled() As Boolean Implements iAudioChannel.Enabled
+    Public Shadows Property Enabled() As Boolean Implements iAudioChannel.Enabled, iChannelCommonProperties.Enabled
         Get
             Return wEnabled
         End Get
@@ -193,7 +218,7 @@ Public Class AudioChannel
         End Set
     End Property
 
-	Public Property EventsColorRGB() As Integer Implements iAudioChannel.EventsColorRGB
+	Public Property EventsColorRGB() As Integer Implements iAudioChannel.EventsColorRGB, iChannelCommonProperties.EventsColorRGB
 		Get
 			Return wEventsColorRGB
 		End Get
@@ -205,7 +230,7 @@ Public Class AudioChannel
 	Public Shared UIBackColor As Color
     Public Shared UIForeColor As Color
 
-    Public ReadOnly Property HeightPixels() As Integer Implements iAudioChannel.HeightPixels
+    Public ReadOnly Property HeightPixels() As Integer Implements iAudioChannel.HeightPixels, iChannelCommonProperties.HeightPixels
         Get
             Return wHeightPixels
         End Get
@@ -252,7 +277,7 @@ Public Class AudioChannel
         End Get
     End Property
 
-    Public Shadows Property MonitorInput() As Boolean Implements iAudioChannel.MonitorInput
+    Public Shadows Property MonitorInput() As Boolean Implements iAudioChannel.MonitorInput, iChannelCommonProperties.RecordMonitor
         Get
             Return wMonitorInput
         End Get
@@ -263,7 +288,7 @@ Public Class AudioChannel
         End Set
     End Property
 
-    Public Shadows Property Mute() As Boolean Implements iAudioChannel.Mute
+    Public Shadows Property Mute() As Boolean Implements iAudioChannel.Mute, iChannelCommonProperties.Mute
         Get
             Return Me.wMute
         End Get
@@ -301,7 +326,7 @@ Public Class AudioChannel
         End Get
     End Property
 
-    Public Shadows Property Pan() As Double Implements iAudioChannel.Pan
+    Public Shadows Property Pan() As Double Implements iAudioChannel.Pan, iChannelCommonProperties.Pan
         Get
             ' Automated values override the stored value. During playback the curve is read at the
             ' playback position; when stopped the point at index 1 is used. The converted pan is
@@ -339,7 +364,7 @@ Public Class AudioChannel
     End Property
 
 
-    Public Shadows Property Record() As Boolean Implements iAudioChannel.Record
+    Public Shadows Property Record() As Boolean Implements iAudioChannel.Record, iChannelCommonProperties.Record
         Get
             Return Me.wRecord
         End Get
@@ -390,7 +415,7 @@ Public Class AudioChannel
 #End Region
 
 #Region "properties"
-    Public Property Solo() As Boolean Implements iAudioChannel.Solo
+    Public Property Solo() As Boolean Implements iAudioChannel.Solo, iChannelCommonProperties.Solo
         Get
             Return Me.wSolo
         End Get
@@ -418,7 +443,7 @@ Public Class AudioChannel
         End Set
     End Property
 
-    Public Property TitleColorIndex() As Integer Implements iAudioChannel.TitleColorIndex
+    Public Property TitleColorIndex() As Integer Implements iAudioChannel.TitleColorIndex, iChannelCommonProperties.TitleColorIndex
         Get
             Return wTitleColorIndex
         End Get
@@ -493,6 +518,16 @@ Public Class AudioChannel
             If Automation.AutomationType = AutomationType Then Return True
         Next
         Return False
+    End Function
+
+    ''' <summary>
+    ''' The automation with this ID, or Nothing.
+    ''' </summary>
+    Public Overrides Function GetAutomation(ByVal ID As Long) As AutomationClass
+        For Each Automation As AutomationClass In Me.Automation
+            If Automation.ID = ID Then Return Automation
+        Next
+        Return Nothing
     End Function
 
     Private Function pvGetAutomation(ByVal AutomationType As AutomationClass.AutomationType_ENUM) As AutomationClass
@@ -929,7 +964,7 @@ Public Class AudioChannel
 #Region "Properties"
     Private wSelected As Boolean
 
-    Public Property Selected() As Boolean
+    Public Property Selected() As Boolean Implements iChannelCommonProperties.Selected
         Get
             Return wSelected
         End Get
@@ -1022,7 +1057,7 @@ Public Class AudioChannel
 
 
     Private wEditMode As GFTrackEditSettingsCtrl.EditModeENUM
-    Public Property EditMode() As GFTrackEditSettingsCtrl.EditModeENUM Implements iAudioChannel.EditMode
+    Public Property EditMode() As GFTrackEditSettingsCtrl.EditModeENUM Implements iAudioChannel.EditMode, iChannelCommonProperties.EditMode
         Get
             Return wEditMode
         End Get
@@ -1054,7 +1089,7 @@ Public Class AudioChannel
     ''' <summary>
     ''' The default height of 100 is scaled for the display DPI.
     ''' </summary>
-    Private wHeightPixels As Integer = DPI.ScaleY(100)
+    Private wHeightPixels As Integer = GUIControls.DPI.ScaleY(100)
 
 #End Region
 
@@ -1116,7 +1151,7 @@ Public Class AudioChannel
         End Set
     End Property
 
-    Public Property Visible() As Boolean Implements iAudioChannel.Visible
+    Public Property Visible() As Boolean Implements iAudioChannel.Visible, iChannelCommonProperties.Visible
         Get
             Return wVisible
         End Get

@@ -33,7 +33,7 @@ Public Class Clipboard_AudioEvents
         Dim MidiClock As MidiClock = Project.AudioEngine.MidiClock
 
         Dim BrushPosition As GFTrackEventsCtrlParentClass.BrushAreaStruct
-        BrushPosition = Project.GetBrushPosition(chn.ID)
+        BrushPosition = Project.ChannelBrushArea(chn.ID)
         If BrushPosition.Empty Then Return False
 
         Dim eventstobesplit As New List(Of WaveEventClass)

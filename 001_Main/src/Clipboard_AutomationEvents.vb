@@ -84,7 +84,7 @@ Public Class Clipboard_AutomationEvents
         ' BrushPosition is only filled in brush mode and is only read later when BrushCopyMode is
         ' on.
         If BrushCopyMode Then
-            BrushPosition = Project.GetBrushPosition(ChannelID)
+            BrushPosition = Project.ChannelBrushArea(ChannelID)
             If BrushPosition.Empty Then Return False
         End If
 

@@ -811,8 +811,8 @@ again:
             Dim newStartB As Double = ev.BeatPos + DifBeats  'new start beatpos after resize
             Dim EndB As Double = ev.GetEndBeatN(clock)
 
-            Dim startSample = clock.GetSample_From_BeatN(ev.BeatPos)
-            Dim newStartSample As Long = clock.GetSample_From_BeatN(ev.BeatPos + DifBeats)
+            Dim startSample = clock.GetSample_From_BeatN(ev.BeatPos, 0)
+            Dim newStartSample As Long = clock.GetSample_From_BeatN(ev.BeatPos + DifBeats, 0)
             ' This is a time in seconds, not samples: the start shift divided by the sample rate.
             ' It is negative when the start moves later.
             Dim diffSamples As Double = (startSample - newStartSample) / clock.SampleRate
@@ -822,8 +822,8 @@ again:
             If newStartB < 0 Then
                 DifBeats = -ev.BeatPos
                 newStartB = 0
-                startSample = clock.GetSample_From_BeatN(ev.BeatPos)
-                newStartSample = clock.GetSample_From_BeatN(ev.BeatPos + DifBeats)
+                startSample = clock.GetSample_From_BeatN(ev.BeatPos, 0)
+                newStartSample = clock.GetSample_From_BeatN(ev.BeatPos + DifBeats, 0)
                 diffSamples = (startSample - newStartSample) / clock.SampleRate
             End If
 
@@ -832,8 +832,8 @@ again:
                 ' Keeps at least 0.03 beats and holds the end fixed. The offset is measured again
                 ' from the unchanged BeatPos.
                 newStartB = EndB - 0.03
-                startSample = clock.GetSample_From_BeatN(ev.BeatPos)
-                newStartSample = clock.GetSample_From_BeatN(newStartB)
+                startSample = clock.GetSample_From_BeatN(ev.BeatPos, 0)
+                newStartSample = clock.GetSample_From_BeatN(newStartB, 0)
                 diffSamples = (startSample - newStartSample) / clock.SampleRate
             End If
 

@@ -114,7 +114,7 @@ Public Class MidiChannel
     ''' <summary>
     ''' The default height is scaled for the screen DPI.
     ''' </summary>
-    Private wHeightPixels As Integer = DPI.ScaleY(100)
+    Private wHeightPixels As Integer = GUIControls.DPI.ScaleY(100)
     Public ReadOnly Property HeightPixels() As Integer Implements iMidiChannel.HeightPixels
         Get
             Return wHeightPixels

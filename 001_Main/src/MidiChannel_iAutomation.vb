@@ -3,6 +3,8 @@ Option Strict On
 Partial Public Class MidiChannel_iAutomation
     Implements GUIControls.iAutomation
 
+    Private Owner As MidiChannel
+
     ''' <summary>
     ''' True if any curve of the given type exists.
     ''' </summary>

@@ -386,7 +386,7 @@ Public Class ProjectClass
             Dim AC As AudioChannel
 
             For Each AC In AudioChannels
-                If AC.Type = AudioChannel.AudioChannelType.Input Then
+                If AC.Type = Main.AudioChannel.AudioChannelType.Input Then
                     i += 1
                 End If
             Next
@@ -728,7 +728,7 @@ Public Class ProjectClass
 
             'Reset VU metering
             For Each AC As AudioChannel In Me.AudioChannels
-                If AC.Type = AudioChannel.AudioChannelType.Input And AC.Record Then
+                If AC.Type = Main.AudioChannel.AudioChannelType.Input And AC.Record Then
                     AC.VU_Meter_AlwaysOutputMode = False
                 End If
             Next
@@ -748,7 +748,7 @@ Public Class ProjectClass
 
         Dim AC As AudioChannel
         For Each AC In Me.AudioChannels
-            If AC.Type = AudioChannel.AudioChannelType.Input And AC.Record And AC.InputDeviceID > 0 Then
+            If AC.Type = Main.AudioChannel.AudioChannelType.Input And AC.Record And AC.InputDeviceID > 0 Then
                 Dim NE As New RecordedEventData
 
                 NE.FilePath = Me.AudioEngine.RecorderOBJ.GetFileWriter(AC.FileWriterID).FilePath
@@ -897,7 +897,7 @@ StartEngine:
             ' Writers are renamed with the new counter, so a take started again during this
             ' same playback writes to a new file rather than the one just finished.
             For Each AC In Me.AudioChannels
-                If AC.Type = AudioChannel.AudioChannelType.Input And AC.Record And AC.InputDeviceID > 0 Then
+                If AC.Type = Main.AudioChannel.AudioChannelType.Input And AC.Record And AC.InputDeviceID > 0 Then
                     ' Input channel with recording ON
                     Me.AudioEngine.RecorderOBJ.GetFileWriter(AC.FileWriterID).FilePath = Me.Util_GetRecordFileName(AC, Paths.AudioPath, Me.AudioEngine.RecorderOBJ.FileWriters)
                 End If
@@ -930,7 +930,7 @@ StartEngine:
         End If
 
         For Each AC As AudioChannel In Me.AudioChannels
-            If AC.Type = AudioChannel.AudioChannelType.Input And AC.Record And AC.InputDeviceID > 0 Then
+            If AC.Type = Main.AudioChannel.AudioChannelType.Input And AC.Record And AC.InputDeviceID > 0 Then
                 ' Input channel with recording ON
                 Dim DF As AudioEngine.DataFlow_ParentClass
                 For Each DF In AC.AudioEngineChannel.Inputs
@@ -1103,7 +1103,7 @@ StartEngine:
         ' Unlock runs once per armed input channel after all takes are added, and only those
         ' channels are redrawn.
         For Each AC In Me.AudioChannels
-            If AC.Type = AudioChannel.AudioChannelType.Input Then
+            If AC.Type = Main.AudioChannel.AudioChannelType.Input Then
 
                 If AC.Record And AC.InputDeviceID > 0 Then
                     AC.AudioEngineEvents.UnLockEventList()

@@ -4,9 +4,9 @@ Imports AudioEngine
 Public Class RecWavesnapshot
     Inherits WaveSnapshot
 
-    Public SourceSnapshot As AudioChannel.WaveSnapshot
+    Public SourceSnapshot As AudioEngine.AudioChannel.WaveSnapshot
 
-    Public Sub New(ByVal SourceSnapshot As AudioChannel.WaveSnapshot)
+    Public Sub New(ByVal SourceSnapshot As AudioEngine.AudioChannel.WaveSnapshot)
         Me.SourceSnapshot = SourceSnapshot
         RatioMS = SourceSnapshot.RatioMS
     End Sub

@@ -37,7 +37,7 @@ Public Class frmCloneAudioChannel
 
         With Project.AudioChannel(new_chid)
             '//Create undo
-            Dim uUndo As New UndoClass("clone channel", new_chid, UndoState.UndoStateTypeENUM.Track)
+            Dim uUndo As New UndoClass("clone channel", new_chid, UndoState.UndoStateTypeENUM.Track, 0)
             Dim uTrack As New UndoState.ChannelAdded
             uTrack.ChannelID = new_chid
             uTrack.UndoType = UndoState.UndoStateTypeENUM.Track

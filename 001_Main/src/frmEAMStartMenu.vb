@@ -176,7 +176,7 @@ Public Class frmEAMStartMenu
         ' folder name under ProjectsTemplatePath.
         If ListBox1.SelectedIndex <> 0 AndAlso ListBox1.SelectedItem IsNot Nothing Then
             Dim wTempPath As String
-            wTempPath = Util.GetAbsolutePath(GlobalSettings.ProjectsTemplatePath & "\" & ListBox1.SelectedItem.ToString)
+            wTempPath = Util.GetAbsolutePath(GlobalSettings.ProjectsTemplatePath & "\" & ListBox1.SelectedItem.ToString, False)
             ' A template must hold a project file named after its folder. Example: folder
             ' "Podcast" must contain "Podcast.eamixer".
             Dim wTempFileName = System.IO.Path.GetFileName(wTempPath) & ".eamixer"
@@ -263,7 +263,7 @@ Public Class frmEAMStartMenu
                 wProj.ChannelsOrder.Insert(0, wTrack_ID)
 
                 wProj.RaiseEvent_UpdateTracksView(Me)
-                wProj.RaiseEvent_UpdateEventsView(Me)
+                wProj.RaiseEvent_UpdateEventsView(Me, -1)
 
             End If
         End If

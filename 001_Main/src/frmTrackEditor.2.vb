@@ -347,15 +347,15 @@ Partial Public Class frmTrackEditor
     Private Sub BtnZoomIn_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnZoomIn.Click
         ' Zoom moves in DPI-scaled steps of 8 pixels per beat, clamped to 8..64. At 100% that
         ' gives eight levels.
-        Me.ViewPixelsPerBeat += DPI.ScaleX(8)
-        If Me.ViewPixelsPerBeat > DPI.ScaleX(64) Then Me.ViewPixelsPerBeat = DPI.ScaleX(64)
+        Me.ViewPixelsPerBeat += GUIControls.DPI.ScaleX(8)
+        If Me.ViewPixelsPerBeat > GUIControls.DPI.ScaleX(64) Then Me.ViewPixelsPerBeat = GUIControls.DPI.ScaleX(64)
 
         UpdateZoom()
     End Sub
 
     Private Sub BtnZoomOut_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnZoomOut.Click
-        Me.ViewPixelsPerBeat -= DPI.ScaleX(8)
-        If Me.ViewPixelsPerBeat < DPI.ScaleX(8) Then Me.ViewPixelsPerBeat = DPI.ScaleX(8)
+        Me.ViewPixelsPerBeat -= GUIControls.DPI.ScaleX(8)
+        If Me.ViewPixelsPerBeat < GUIControls.DPI.ScaleX(8) Then Me.ViewPixelsPerBeat = GUIControls.DPI.ScaleX(8)
 
         UpdateZoom()
     End Sub

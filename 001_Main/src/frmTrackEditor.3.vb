@@ -539,12 +539,12 @@ Partial Public Class frmTrackEditor
 
     Private Sub ScaleToDPI()
         ' Sizes are multiplied once here, so calling this again would scale them twice.
-        VScrollBar1.Width = DPI.ScaleX(VScrollBar1.Width)
-        HScrollBar1.Height = DPI.ScaleY(HScrollBar1.Height)
+        VScrollBar1.Width = GUIControls.DPI.ScaleX(VScrollBar1.Width)
+        HScrollBar1.Height = GUIControls.DPI.ScaleY(HScrollBar1.Height)
 
         'in DPI > 96%, we need to scale TrackEditSettingsCtrl and TrackEventsCtrl toolbars images,
         'because DPI can be an odd value, the original image is just too small.
-        If DPI.GetDpiX <> 96 Then
+        If GUIControls.DPI.GetDpiX <> 96 Then
             Try
                 Dim WorkingList() As Button = {btnEditBrush, btnEditDefault}
                 For Each ctrl As Button In WorkingList
@@ -552,7 +552,7 @@ Partial Public Class frmTrackEditor
                         If .Image IsNot Nothing Then
                             ' The button image is replaced with a resized copy for DPI other than
                             ' 96.
-                            Dim NewImage As New Bitmap(.Image, DPI.ScaleX(.Image.Width), DPI.ScaleY(.Image.Height))
+                            Dim NewImage As New Bitmap(.Image, GUIControls.DPI.ScaleX(.Image.Width), GUIControls.DPI.ScaleY(.Image.Height))
                             .Image = NewImage
                         End If
                     End With

@@ -477,7 +477,7 @@ Partial Public Class frmTrackEditor
         If chnData.IsAudioChannel = False Then
             ' On non-audio channels the area is shifted right past the name buttons, scaled for
             ' DPI.
-            rct.Offset(DPI.ScaleX(45), 0) 'name buttons
+            rct.Offset(GUIControls.DPI.ScaleX(45), 0) 'name buttons
         End If
         rct.X += 1
         GfControlContainer1.Invalidate(rct)
@@ -491,7 +491,7 @@ Partial Public Class frmTrackEditor
         Dim chnData As ChannelData = GetChannelData(ChannelID)
         Dim rct As Rectangle = chnData.TrackEventsCtrl.Rect
         If chnData.IsAudioChannel = False Then
-            rct.Offset(DPI.ScaleX(45), 0) 'name buttons
+            rct.Offset(GUIControls.DPI.ScaleX(45), 0) 'name buttons
         End If
         rct.X += 1
         GfControlContainer1.Invalidate(rct)

@@ -301,7 +301,7 @@ Partial Public Class frmTrackEditor
         If chn.TrackEventsCtrl.AutomationEditable = True And chn.TrackEventsCtrl.AutomationVisible Then
             For Each cAuto As AutomationClass In chn.TrackEventsCtrl.Automation
                 If wProject.Edit.Automation.AutomationHasSelectedPoints(cAuto) = True Then
-                    Dim CAuto2 As iAutomationCommonFunctions = cAuto
+                    Dim CAuto2 As AudioEngine.iEventsCommonFunctions = cAuto
                     Dim wUndoState As New UndoState.AutomationEvents : wUndoState.AutomationID = cAuto.ID : wUndoState.SaveState(wProject, chn.ID)
                     CAuto2.LockEventList()
                     Dim ActionDone As Boolean = False

@@ -330,11 +330,11 @@ Partial Public Class frmTrackEditor
         ' Sizes are read from the current fonts, so each call scales them again. If a font cannot
         ' be built, the previous fonts are kept.
         Try
-            RulerTimeCaptionFont = New Font(RulerTimeCaptionFont.Name.ToString(), DPI.ScaleY(CInt(RulerTimeCaptionFont.Size)), RulerTimeCaptionFont.Style, GraphicsUnit.Pixel)
-            RulerTimeCaptionFontBold = New Font(RulerTimeCaptionFontBold.Name.ToString(), DPI.ScaleY(CInt(RulerTimeCaptionFontBold.Size)), RulerTimeCaptionFontBold.Style, GraphicsUnit.Pixel)
+            RulerTimeCaptionFont = New Font(RulerTimeCaptionFont.Name.ToString(), GUIControls.DPI.ScaleY(CInt(RulerTimeCaptionFont.Size)), RulerTimeCaptionFont.Style, GraphicsUnit.Pixel)
+            RulerTimeCaptionFontBold = New Font(RulerTimeCaptionFontBold.Name.ToString(), GUIControls.DPI.ScaleY(CInt(RulerTimeCaptionFontBold.Size)), RulerTimeCaptionFontBold.Style, GraphicsUnit.Pixel)
         Catch ex As Exception
         End Try
-        RulerPen.Width = DPI.ScaleX(1)
+        RulerPen.Width = GUIControls.DPI.ScaleX(1)
     End Sub
 
     Private Sub UpdateRuler(e As PaintEventArgs)

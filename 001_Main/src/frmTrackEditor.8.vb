@@ -255,7 +255,6 @@ Partial Public Class frmTrackEditor
     ''' These fields record the view that the cached strip was drawn for. A change in any of them,
     ''' or a Nothing bitmap, forces a rebuild.
     ''' </summary>
-    Private WithEvents VideoBar_CacheBitmap As Bitmap
 
     ''' <summary>
     ''' Snapshots are redrawn into the cache only when scroll position, zoom or snapshot width

@@ -33,7 +33,7 @@ Partial Public Class frmTrackEditor
     Public WithEvents wProject As New ProjectClass
 
     Dim AddY As Integer
-    Dim EventsStartX As Integer = DPI.ScaleX(327)
+    Dim EventsStartX As Integer = GUIControls.DPI.ScaleX(327)
 
     Dim wMode As GFTrackEventsCtrlParentClass.TrackEditorModeENUM   'valore attuale della modalità scrittura/editazione
     Private pvDragDropChannelID As Long
@@ -74,9 +74,9 @@ Partial Public Class frmTrackEditor
     ''' An alpha of 200 out of 255 makes the cursor semi-transparent, so the content under it stays
     ''' visible.
     ''' </summary>
-    Dim CursorPen As New Drawing.Pen(Color.FromArgb(200, Color.Blue), DPI.ScaleX(2))
+    Dim CursorPen As New Drawing.Pen(Color.FromArgb(200, Color.Blue), GUIControls.DPI.ScaleX(2))
 
-    Dim ViewPixelsPerBeat As Integer = DPI.ScaleX(16)
+    Dim ViewPixelsPerBeat As Integer = GUIControls.DPI.ScaleX(16)
 
     Private AllowPlaybackScroll As Boolean = True
 
@@ -104,8 +104,8 @@ Partial Public Class frmTrackEditor
     Dim EvHandling_CancelAutoScroll As Boolean
     Dim Brush_SelectAllTracks As Boolean
 
-    Dim MoveTolerancePixels As Integer = DPI.ScaleX(4)
-    Dim SelectionBoxMinSize As Integer = DPI.ScaleX(4)
+    Dim MoveTolerancePixels As Integer = GUIControls.DPI.ScaleX(4)
+    Dim SelectionBoxMinSize As Integer = GUIControls.DPI.ScaleX(4)
 
 
     Dim PrevDifX As Double

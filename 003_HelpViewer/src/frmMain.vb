@@ -132,7 +132,9 @@ Public Class frmMain
         If Filename <> "" Then
             Dim VideoFilePath As String = Util.GetAbsolutePath(My.Settings.HelpPath & "\" & Filename, True)
             If IO.File.Exists(VideoFilePath) Then
-                System.Diagnostics.Process.Start(VideoFilePath)
+                ' Mono's shell start opens no files or addresses on Linux, so there xdg-open opens them;
+                ' the path leaves the program, where MONO_IOMAP does not map its backslashes.
+                If Environment.OSVersion.Platform = PlatformID.Unix Then System.Diagnostics.Process.Start("xdg-open", """" & VideoFilePath.Replace("\"c, "/"c) & """") Else System.Diagnostics.Process.Start(VideoFilePath)
             Else
                 ' A missing local file does not fall back to the online video.
                 MsgBox("Video only avilable online", MsgBoxStyle.Exclamation)
@@ -152,7 +154,7 @@ Public Class frmMain
                 OpenVideo(prevSelection.VideoFile)
             Else
                 Try
-                    System.Diagnostics.Process.Start(prevSelection.YouTubeVideoURL)
+                    If Environment.OSVersion.Platform = PlatformID.Unix Then System.Diagnostics.Process.Start("xdg-open", """" & prevSelection.YouTubeVideoURL & """") Else System.Diagnostics.Process.Start(prevSelection.YouTubeVideoURL)
                 Catch ex As Exception
                 End Try
             End If

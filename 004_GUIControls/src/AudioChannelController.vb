@@ -638,9 +638,10 @@ Partial Public Class AudioChannelController
         Next
 
 
+        Me.ClearAuxiliars()
         AuxList.Clear()
         For i As Integer = 0 To AudioChannel.TotalAux - 1
-            Me.AuxList.Add(CType(Me.AudioChannel.Aux_DataClass(i).Clone(), AuxDataClass))
+            Me.AuxList.Add(CType(Me.AudioChannel.AuxData(i).Clone(), AuxDataClass))
         Next
         Me.AuxList.Sort()
 
@@ -841,7 +842,7 @@ Jump:
                     ' After pushing the change, the panel reloads its data from the channel,
                     ' so it shows what the channel holds.
                     AudioChannel.ChangeAuxSettings(AuxID, AuxPanl.AuxData)
-                    AuxPanl.AuxData = CType(AudioChannel.Aux_DataClass(AuxID).Clone(), AuxDataClass)
+                    AuxPanl.AuxData = CType(AudioChannel.AuxData(AuxID).Clone(), AuxDataClass)
                     AuxPanl.Update()
                     AuxPanl.Redraw()
                     Exit Sub

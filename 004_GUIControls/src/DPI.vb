@@ -4,10 +4,14 @@ Imports System.Runtime.InteropServices
 ''' to pixels and back.
 ''' </summary>
 Public Class DPI
-    Private Declare Function MulDiv Lib "kernel32.dll" (nNumber As Integer,
-                                                    nNumerator As Integer,
-                                                    nDenominator As Integer) _
-                                                    As Integer
+    ''' <summary>
+    ''' Managed form of the Windows MulDiv: rounds halves away from zero and gives -1 for a zero
+    ''' denominator.
+    ''' </summary>
+    Private Shared Function MulDiv(nNumber As Integer, nNumerator As Integer, nDenominator As Integer) As Integer
+        If nDenominator = 0 Then Return -1
+        Return CInt(Math.Round(CLng(nNumber) * nNumerator / nDenominator, MidpointRounding.AwayFromZero))
+    End Function
     Private Declare Function GetDC Lib "user32" (hwnd As Integer) As Integer
     Private Declare Function GetDeviceCaps Lib "gdi32" (hdc As Integer, nIndex As Integer) As Integer
     Private Declare Function ReleaseDC Lib "user32" (hwnd As Integer, hdc As Integer) As Integer
@@ -73,12 +77,11 @@ Public Class DPI
         Return (pt * dpiY) / 72
     End Function
     Private Shared Function RESETMetrics() As Integer
-        Dim hdc As Integer
-        hdc = GetDC(0)
-        If hdc <> 0 Then
-            dpiX = GetDeviceCaps(hdc, LOGPIXELSX)
-            dpiY = GetDeviceCaps(hdc, LOGPIXELSY)
-        End If
+        ' The resolution GDI+ reports for drawing, read without the Windows desktop device context.
+        Using bmp As New Bitmap(1, 1), g As Graphics = Graphics.FromImage(bmp)
+            dpiX = CInt(g.DpiX)
+            dpiY = CInt(g.DpiY)
+        End Using
     End Function
     Private Shared Function ScaledSystemMetricX(ByRef nIndex As Integer) As Integer
         Return MulDiv(GetSystemMetrics(nIndex), BaseDPI, dpiX)

@@ -37,6 +37,11 @@ Public Class GFButton
         PreActivated = 1
         Mute = 2
         Solo = 3
+        ''' <summary>
+        ''' Plain and switched-on states of an on/off button: the Default and SkyBlue schemes.
+        ''' </summary>
+        Normal = 0
+        Highlight = 1
     End Enum
     Private DefaultColor1 As Color = Color.FromArgb(100, Color.White)
     Private DefaultColor2 As Color = Color.FromArgb(100, Color.Gray)
@@ -186,12 +191,13 @@ Public Class GFButton
         End Set
     End Property
 
-    Public Property Enabled() As Boolean
+    Public Shadows Property Enabled() As Boolean
         Get
-            Return wEnabled
+            Return MyBase.Enabled
         End Get
         Set(ByVal value As Boolean)
             wEnabled = value
+            MyBase.Enabled = value
         End Set
     End Property
 

@@ -104,8 +104,20 @@ Public Class GFControlContainer
 
         End If
     End Sub
-    <System.Runtime.InteropServices.DllImport("user32", ExactSpelling:=True, CharSet:=System.Runtime.InteropServices.CharSet.Ansi, SetLastError:=True)> _
-  Public Shared Function GetAsyncKeyState(ByVal vKey As Integer) As UShort
+    ''' <summary>
+    ''' Managed stand-in for the Windows call: the high bit is set while the Shift, Control or Alt
+    ''' key is down. Other keys read as up; they reach the controls through the owner form's key
+    ''' events (SetOwner).
+    ''' </summary>
+    Public Shared Function GetAsyncKeyState(ByVal vKey As Integer) As UShort
+        Dim Down As Keys
+        Select Case vKey
+            Case VK_SHIFT : Down = Control.ModifierKeys And Keys.Shift
+            Case VK_CONTROL : Down = Control.ModifierKeys And Keys.Control
+            Case Keys.Menu : Down = Control.ModifierKeys And Keys.Alt
+        End Select
+        If Down <> Keys.None Then Return &H8000US
+        Return 0
     End Function
     Private Const VK_SHIFT = &H10
     Private Const VK_CONTROL = &H11

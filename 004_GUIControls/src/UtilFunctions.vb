@@ -4,7 +4,20 @@
 ''' </summary>
 Module UtilFunctions
     'used to get async key states (such iShiftpressed...)
-    Private Declare Function GetAsyncKeyState Lib "user32" (ByVal vKey As Int32) As UInt16
+    ''' <summary>
+    ''' Managed stand-in for the Windows call: sets the high bit while the Shift or Control key or
+    ''' the left mouse button is down.
+    ''' </summary>
+    Private Function GetAsyncKeyState(ByVal vKey As Int32) As UInt16
+        Dim Down As Boolean
+        Select Case vKey
+            Case VK_SHIFT : Down = (Control.ModifierKeys And Keys.Shift) = Keys.Shift
+            Case VK_CONTROL : Down = (Control.ModifierKeys And Keys.Control) = Keys.Control
+            Case VK_LBUTTON : Down = (Control.MouseButtons And MouseButtons.Left) = MouseButtons.Left
+        End Select
+        If Down Then Return &H8000US
+        Return 0
+    End Function
     Private Const VK_LBUTTON As Integer = 1
     Private Const VK_SHIFT As Integer = 16
     Private Const VK_CONTROL As Integer = 17

@@ -33,6 +33,11 @@ Public Interface iMidiChannel
     ReadOnly Property AutomationInfo As iAutomation
 
     Sub SaveUndoState(ByVal Title As String, ByVal UndoType As UndoStateTypeENUM, ByVal TypeID As Integer, ByVal DataStoreMode As Integer, ByVal ForceUndo As Boolean)
+    Property EditMode As GFTrackEditSettingsCtrl.EditModeENUM
+    Sub SetHeight(ByVal NewHeight As Integer)
+    Sub RaiseEvent_UpdateProperties()
+    Sub RaiseEvent_StartPlayback()
+    Sub RaiseEvent_StopPlayback()
     Sub ClearChannelSelection()
     Sub TitleBarDoubleClick()
     Sub TitleBarRightClick()

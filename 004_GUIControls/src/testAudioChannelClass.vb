@@ -23,7 +23,7 @@ Class testAudioChannelClass
     ''' Looks up by list position. An Index outside 0 to TotalAux - 1 throws
     ''' ArgumentOutOfRangeException. The overload taking ID As Object looks up by ID instead.
     ''' </summary>
-    Public ReadOnly Property AuxData(Index As Integer) As iAudioChannelDefinitions.AuxDataClass
+    Public ReadOnly Property AuxData(Index As Integer) As iAudioChannelDefinitions.AuxDataClass Implements iAudioChannel.AuxData
         Get
             Return AuxList(Index)
         End Get
@@ -286,7 +286,7 @@ Class testAudioChannelClass
     ''' Returns the stored object itself, so changes to it alter the list entry. Returns Nothing
     ''' when no ID matches.
     ''' </summary>
-    Public ReadOnly Property AuxData(ID As Object) As AuxDataClass
+    Public ReadOnly Property AuxData(ID As Object) As AuxDataClass Implements iAudioChannel.AuxData
         Get
             For Each AuxItem As AuxDataClass In AuxList
                 If AuxItem.ID = ID Then
@@ -327,6 +327,18 @@ Class testAudioChannelClass
 
     Public Sub SaveUndoState(Title As String, UndoType As UndoStateTypeENUM, TypeID As Integer, DataStoreMode As Integer, ForceUndo As Boolean) Implements iAudioChannel.SaveUndoState
 
+    End Sub
+
+    Public Property EditMode As GFTrackEditSettingsCtrl.EditModeENUM Implements iAudioChannel.EditMode
+    Public Property VoiceRemoval As Double Implements iAudioChannel.VoiceRemoval
+    Public Property Visible As Boolean = True Implements iAudioChannel.Visible
+
+    ''' <summary>
+    ''' Removes every insert with this ID and tells the strip to rebuild its list.
+    ''' </summary>
+    Public Sub RemoveInsert(ID As Object) Implements iAudioChannel.RemoveInsert
+        InsertList.RemoveAll(Function(Ins) Ins.ID = ID)
+        RaiseEvent UpdateAllInserts(Me)
     End Sub
 
     Public ReadOnly Property ShowAutomationButton As Boolean Implements iAudioChannel.ShowAutomationButton

@@ -208,8 +208,23 @@ Public Class testMidiChannelClass
     ''' Visual Basic events can be raised only from inside this class, so this lets outside code
     ''' fire UpdateProperties with this channel as sender.
     ''' </summary>
-    Public Sub RaiseEvent_UpdateProperties()
+    Public Sub RaiseEvent_UpdateProperties() Implements iMidiChannel.RaiseEvent_UpdateProperties
         RaiseEvent UpdateProperties(Me)
+    End Sub
+    Public Sub RaiseEvent_StartPlayback() Implements iMidiChannel.RaiseEvent_StartPlayback
+        RaiseEvent StartPlayback()
+    End Sub
+    Public Sub RaiseEvent_StopPlayback() Implements iMidiChannel.RaiseEvent_StopPlayback
+        RaiseEvent StopPlayback()
+    End Sub
+    Public Property EditMode As GFTrackEditSettingsCtrl.EditModeENUM Implements iMidiChannel.EditMode
+
+    ''' <summary>
+    ''' Stores the new height and asks the strip to lay itself out again.
+    ''' </summary>
+    Public Sub SetHeight(NewHeight As Integer) Implements iMidiChannel.SetHeight
+        wHeightPixels = NewHeight
+        RaiseEvent Resize()
     End Sub
 
     ''' <summary>

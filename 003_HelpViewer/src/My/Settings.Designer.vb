@@ -46,7 +46,7 @@ Namespace My
         
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("D:\Mis Documentos\AVS4YOU\AVSVideoEditor\Output")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("{AppEXE}\Help")>  _
         Public Property HelpPath() As String
             Get
                 Return CType(Me("HelpPath"),String)

@@ -48,6 +48,15 @@ Public Interface iAudioChannel
     ''' takes the whole list at once.
     ''' </summary>
     ReadOnly Property InsertData(ByVal Index As Integer) As iAudioChannelDefinitions.InsertDataClass
+    ''' <summary>
+    ''' The Integer overload reads by list position, the Object overload by the aux's ID.
+    ''' </summary>
+    ReadOnly Property AuxData(ByVal Index As Integer) As iAudioChannelDefinitions.AuxDataClass
+    ReadOnly Property AuxData(ByVal ID As Object) As iAudioChannelDefinitions.AuxDataClass
+    Property EditMode As GFTrackEditSettingsCtrl.EditModeENUM
+    Property VoiceRemoval As Double
+    Property Visible As Boolean
+    Sub RemoveInsert(ByVal ID As Object)
 
     ''' <summary>
     ''' Shows the context menu and returns true if successful

@@ -1,0 +1,11 @@
+''' <summary>
+''' Shown by frmAddVideoFile when a dropped file cannot be opened as a video.
+''' </summary>
+Public Class frmAddVideoErrorDialog
+
+    Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
+        Me.DialogResult = System.Windows.Forms.DialogResult.OK
+        Me.Close()
+    End Sub
+
+End Class
