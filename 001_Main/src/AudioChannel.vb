@@ -543,7 +543,7 @@ Public Class AudioChannel
     ''' <summary>
     ''' An unknown AuxID changes nothing. The send's level drives the connector's Trim.
     ''' </summary>
-    Public Function ChangeAuxSettings(ByVal AuxID As Object, ByVal NewData As iAudioChannelDefinitions.AuxDataClass) As Boolean
+    Public Function ChangeAuxSettings(ByVal AuxID As Object, ByVal NewData As iAudioChannelDefinitions.AuxDataClass) As Boolean Implements iAudioChannel.ChangeAuxSettings
         Dim intlID As Long = CLng(AuxID)
         Dim auxCh As SendClass = Nothing
         For i As Integer = 0 To Sends.Count - 1
@@ -964,7 +964,7 @@ Public Class AudioChannel
 #Region "Properties"
     Private wSelected As Boolean
 
-    Public Property Selected() As Boolean Implements iChannelCommonProperties.Selected
+    Public Property Selected() As Boolean Implements iAudioChannel.Selected, iChannelCommonProperties.Selected
         Get
             Return wSelected
         End Get
@@ -1005,19 +1005,16 @@ Public Class AudioChannel
 #End Region
 
 #Region "Undo"
-    Public Sub SaveUndoState(ByVal Title As String, ByVal UndoType As UndoStateTypeENUM, ByVal TypeID As Integer, ByVal DataStoreMode As Integer, ByVal ForceUndo As Boolean)
+    Public Sub SaveUndoState(ByVal Title As String, ByVal UndoType As UndoStateTypeENUM, ByVal TypeID As Integer, ByVal DataStoreMode As Integer, ByVal ForceUndo As Boolean) Implements iAudioChannel.SaveUndoState
         ' ForceUndo skips the ShouldAddUndo check.
         If ForceUndo = False AndAlso Project.Undo.ShouldAddUndo(Me.ID, UndoType, TypeID) = False Then Exit Sub
 
         Dim tmpUndo As New UndoClass(Title, Me.ID, UndoType, TypeID)
         Select Case UndoType
-            Case UndoStateTypeENUM.ChannelSettings
+            Case UndoStateTypeENUM.SignalSettings
                 Dim ChannelProperties As New UndoState.ChannelSignalSettings
                 ChannelProperties.SaveState(Project, ID)
                 tmpUndo.States.Add(ChannelProperties)
-
-            ' Data records an undo step with no states.
-            Case UndoStateTypeENUM.Data
 
             Case UndoStateTypeENUM.FxList
                 ' Mode 1 stores only the insert list. Any other mode also stores plug-in data in
@@ -1042,14 +1039,14 @@ Public Class AudioChannel
 #End Region
 
 #Region "Properties"
-    Public ReadOnly Property ShowAutomationButton() As Boolean
+    Public ReadOnly Property ShowAutomationButton() As Boolean Implements iAudioChannel.ShowAutomationButton
         Get
             Return False
         End Get
     End Property
 
 
-    Public Shadows ReadOnly Property ShowPhaseButton() As Boolean
+    Public Shadows ReadOnly Property ShowPhaseButton() As Boolean Implements iAudioChannel.ShowPhaseButton
         Get
             Return False
         End Get
@@ -1080,7 +1077,7 @@ Public Class AudioChannel
     Private wInputID As Long = -1
     Private wInputVSTChannel As Integer = 0
     Private wOutputID As Long = -1
-    Private wAutomationMode As iAudioChannelDefinitions.AutomationMode_Enum = iAudioChannelDefinitions.AutomationMode_Enum.Off
+    Private wAutomationMode As iAudioChannelDefinitions.AutomationMode_Enum = iAudioChannelDefinitions.AutomationMode_Enum.Read
     Private wEnabled As Boolean = True
     Private wVisible As Boolean = True
     Private wChannelName As String = "Channel X"

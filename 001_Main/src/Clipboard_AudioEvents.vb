@@ -125,7 +125,7 @@ Public Class Clipboard_AudioEvents
             If CutMode Then
                 ' Here UndoState is overwritten, unlike in selection mode. The state is saved
                 ' before Brush_RemoveEvents clears the whole brush range on the channel.
-                Dim FirstState As State = New UndoState.EventsCopy
+                Dim FirstState As UndoState.UndoState_ParentClass = New UndoState.EventsCopy
                 FirstState.SaveState(Project, Me.ChannelID)
                 Me.UndoState = CType(FirstState, UndoState.UndoState_ParentClass)
 
@@ -144,10 +144,10 @@ Public Class Clipboard_AudioEvents
         Me.ChannelName = ChannelObj.ChannelName
         Me.ChannelType = ChannelType_Enum.Audio
 
-        Dim mode As GFTrackEditSettingsCtrl.EditModeENUM = CType(ChannelObj, iChannelCommonProperties).EditMode
+        Dim mode As GUIControls.GFTrackEditSettingsCtrl.EditModeENUM = CType(ChannelObj, iChannelCommonProperties).EditMode
         ' Audio events cannot be copied while the channel edits automation or is locked.
-        If mode = GFTrackEditSettingsCtrl.EditModeENUM.Auto OrElse
-            mode = GFTrackEditSettingsCtrl.EditModeENUM.Locked Then Return False
+        If mode = GUIControls.GFTrackEditSettingsCtrl.EditModeENUM.Auto OrElse
+            mode = GUIControls.GFTrackEditSettingsCtrl.EditModeENUM.Locked Then Return False
 
         If Me.BrushCopyMode Then
             ' The result is not used; success depends on AudioEvents.
@@ -168,7 +168,7 @@ Public Class Clipboard_AudioEvents
                         ' The undo state is saved once, before the first removal, and an existing
                         ' one is kept.
                         If Me.UndoState Is Nothing Then
-                            Dim UnState As State = New UndoState.EventsCopy
+                            Dim UnState As UndoState.UndoState_ParentClass = New UndoState.EventsCopy
                             UnState.SaveState(Project, Me.ChannelID)
                             Me.UndoState = CType(UnState, UndoState.UndoState_ParentClass)
                         End If

@@ -89,9 +89,9 @@ Public Class Clipboard_AutomationEvents
         End If
 
         ' Automation cannot be copied while the channel edits events or is locked.
-        Dim mode As GFTrackEditSettingsCtrl.EditModeENUM = CType(Channel, iChannelCommonProperties).EditMode
-        If mode = GFTrackEditSettingsCtrl.EditModeENUM.Events OrElse
-            mode = GFTrackEditSettingsCtrl.EditModeENUM.Locked Then Return False
+        Dim mode As GUIControls.GFTrackEditSettingsCtrl.EditModeENUM = CType(Channel, iChannelCommonProperties).EditMode
+        If mode = GUIControls.GFTrackEditSettingsCtrl.EditModeENUM.Events OrElse
+            mode = GUIControls.GFTrackEditSettingsCtrl.EditModeENUM.Locked Then Return False
 
         Dim i As Integer
         For Each auto As AutomationClass In col

@@ -43,7 +43,7 @@ Public Class Clipboard_MidiEvents
                         ' The undo state is saved once, before the first removal, and an existing
                         ' one is kept.
                         If Me.UndoState Is Nothing Then
-                            Dim UnState As State = New UndoState.EventsCopy
+                            Dim UnState As UndoState.UndoState_ParentClass = New UndoState.EventsCopy
                             UnState.SaveState(Project, Me.ChannelID)
                             Me.UndoState = CType(UnState, UndoState.UndoState_ParentClass)
                         End If

@@ -1,4 +1,4 @@
-Imports Util = AudioEngine.Util
+Imports Util = Main.Util
 Public Class EditAutomationClass
     Inherits EditParentClass
 

@@ -117,7 +117,7 @@ Public Class EffectTemplateClass
 
 retry:
                     For Each FxObj As VSTFx In oChn.AudioEngineChannel.FXList
-                        Dim tmpFXName As String = FxObj.Info.dllPath()
+                        Dim tmpFXName As String = FxObj.Info.dllPath
                         If Left(tmpFXName, 3) = "gf:" Then tmpFXName = "gf\" & Right(tmpFXName, Len(tmpFXName) - 3)
                         If tmpFXName = pnv Then
                             Project.Edit.Track.RemoveTrackFX(oChn.ID, FxObj.ObjectID)

@@ -17,6 +17,13 @@ Public Class GFEnvironment
   ''' </summary>
   Public Shared Function IsLAMEPresent() As Boolean
     If LamePrevResult Is Nothing Then
+      ' Without kernel32 (Mono), MP3 export runs the external encoder (My.Settings.MPEEncoder),
+      ' which hands on to lame: both must be there.
+      If Environment.OSVersion.Platform = PlatformID.Unix Then
+        LamePrevResult = IO.File.Exists(Util.GetAbsolutePath(My.Settings.MPEEncoder, True)) AndAlso
+          Environment.GetEnvironmentVariable("PATH").Split(IO.Path.PathSeparator).Any(Function(d) IO.File.Exists(IO.Path.Combine(d, "lame")))
+        Return LamePrevResult
+      End If
       Dim hModule As IntPtr = LoadLibrary("lame_enc.dll")
       If hModule = IntPtr.Zero Then
         LamePrevResult = False

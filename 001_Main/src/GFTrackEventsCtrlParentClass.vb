@@ -59,6 +59,12 @@ Public MustInherit Class GFTrackEventsCtrlParentClass
 #End Region
 
 #Region "Declarations"
+    ''' <summary>
+    ''' The cursor shown over the strips. The track editor sets the copy cursor here while events are
+    ''' moved in copy mode.
+    ''' </summary>
+    Public Shared DefaultCursor As Cursor = Cursors.Default
+
     Protected wProject As ProjectClass
 
     Public Mode As TrackEditorModeENUM
@@ -356,7 +362,7 @@ Public MustInherit Class GFTrackEventsCtrlParentClass
 
     Public Overrides Sub Handler_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         Dim wContainer As GFControlContainer = FindContainer()
-        If wContainer IsNot Nothing AndAlso wContainer.Cursor IsNot GFWaveformCtrl.DefaultCursor Then wContainer.Cursor = GFWaveformCtrl.DefaultCursor
+        If wContainer IsNot Nothing AndAlso wContainer.Cursor IsNot DefaultCursor Then wContainer.Cursor = DefaultCursor
     End Sub
 
     Public Overrides Sub Handler_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)

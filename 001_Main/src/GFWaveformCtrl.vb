@@ -73,7 +73,8 @@ Public Class GFWaveformCtrl
         Set(ByVal value As Boolean)
             If wSelected = value Then Exit Property
             wSelected = value
-            If ParentControl IsNot Nothing Then Redraw()
+            ' Only a control shown in a container has something to repaint.
+            If ParentControl IsNot Nothing AndAlso Owner IsNot Nothing AndAlso Owner.ParentControl IsNot Nothing Then Redraw()
         End Set
     End Property
 

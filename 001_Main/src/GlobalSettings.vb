@@ -56,6 +56,7 @@ Public Class GlobalSettings
 
     Public Shared Function LoadSettings() As Boolean
         Dim Success As Boolean = True
+        IO.Directory.CreateDirectory(SettingsPath)
         MRUList.LoadSettings(SettingsPath & "\mru.txt")
 
         Dim pth As String = Util.GetAbsolutePath(EngineSettingsPath, True)
@@ -143,9 +144,9 @@ Public Class CheckRegistrationClass
     Const GOTDKEY_Version = "2.1.1"
     Const GOTDKEY = "GOTD_KEY_PLACEHOLDER"
 
-    Private Shared KeyPath As String = "{CommonApplicationData}\Easy Audio mixer 2\reg.dat"
-    Private Shared InstallCheckPath As String = "{CommonApplicationData}\Easy Audio mixer 2\pathcheck2.dat"
-    Private Shared RegCheckPath As String = "{CommonApplicationData}\Easy Audio mixer 2\regchk.dat"
+    Private Shared KeyPath As String = "{CommonApplicationData}\Easy audio mixer 2\reg.dat"
+    Private Shared InstallCheckPath As String = "{CommonApplicationData}\Easy audio mixer 2\pathcheck2.dat"
+    Private Shared RegCheckPath As String = "{CommonApplicationData}\Easy audio mixer 2\regchk.dat"
     Public Shared UserName As String
     Public Shared RegLink As String = "http://www.vendor-site.example/registerEAM"
 
@@ -188,6 +189,7 @@ Public Class CheckRegistrationClass
     Public Shared Function CheckInstallDate() As Integer
         Dim path As String = Util.GetAbsolutePath(InstallCheckPath, False)
         If Not File.Exists(path) Then
+            Directory.CreateDirectory(IO.Path.GetDirectoryName(path))
             File.WriteAllText(path, "SettingsPath")
         End If
 

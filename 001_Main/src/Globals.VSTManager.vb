@@ -123,7 +123,7 @@ Partial Public Class VSTManager
     Private Shared Sub LoadDrateRix()
         ' A throwaway clock is used because these instances are only read for their Info.
         Dim t As New MidiClock(New Object)
-        For Each vstname As String In DrateRix.FxList.FxList
+        For Each vstname As String In DrateRix.FxList.EffectNames
             Dim g As VSTFx = DrateRix.FxList.GetNewFxObj(vstname, AE.SampleRate, t)
 
             Dim vi As New VstInfo

@@ -1,13 +1,11 @@
 Imports GUIControls
 
-Public Class MidiChannel
+Partial Public Class MidiChannel
     Inherits ChannelParentClass
     Implements iMidiChannel
     Implements iChannelCommonProperties
 
-    Public ID As Long
     Private iAutomationOBJ As New MidiChannel_iAutomation(Me)
-    Public Project As ProjectClass
     Public Automation As New List(Of AudioEngine.AutomationClass)
     Public AudioEngineChannel As AudioEngine.MidiChannel
     Public AudioEngineEvents As AudioEngine.MidiEventsData
@@ -29,7 +27,7 @@ Public Class MidiChannel
     Private wChannelNumber As Integer
     Private wChannelName As String = "Midi channel"
     Private wInput As String = "FT 1 in"
-    Private wOutput As String = "FT 1 out"
+    Private wOutputInstID As Long
     Private wEventsColorRGB As Int32 = 2
     Private wTitleColorIndex As Int32 = 2
     ''' <summary>
@@ -102,7 +100,7 @@ Public Class MidiChannel
     End Property
 
 
-    Public Property EventsColorRGB() As Integer Implements iMidiChannel.EventsColorRGB
+    Public Property EventsColorRGB() As Integer Implements iMidiChannel.EventsColorRGB, iChannelCommonProperties.EventsColorRGB
         Get
             Return wEventsColorRGB
         End Get
@@ -115,7 +113,7 @@ Public Class MidiChannel
     ''' <summary>
     ''' Read-only through the interface, so callers resize with SetHeight.
     ''' </summary>
-    Public ReadOnly Property HeightPixels() As Integer Implements iChannelCommonProperties.HeightPixels
+    Public ReadOnly Property HeightPixels() As Integer Implements iMidiChannel.HeightPixels, iChannelCommonProperties.HeightPixels
         Get
             Return wHeightPixels
         End Get
@@ -150,12 +148,6 @@ Public Class MidiChannel
             ' No equality check is made, so assigning the same value still raises both events.
             RaiseEvent MsgToProject(Me, MsgToProjectENUM.ChannelMuteChanged, Nothing, Nothing)
         End Set
-    End Property
-
-    Public ReadOnly Property OutputName() As String Implements iMidiChannel.OutputName
-        Get
-            Return wOutput
-        End Get
     End Property
 
     Public Property Pan() As Double Implements iMidiChannel.Pan, iChannelCommonProperties.Pan
@@ -207,29 +199,6 @@ Public Class MidiChannel
         ' The input name becomes the caption of the clicked item, so captions and stored names
         ' must stay identical.
         wInput = CType(sender, MenuItem).Text
-    End Sub
-
-    Public Function ShowOutputDeviceMenu(ByVal Owner As Control, ByVal X As Integer, ByVal Y As Integer) As Boolean Implements iMidiChannel.ShowOutputDeviceMenu
-        Dim Menu As New ContextMenu
-
-        Menu.MenuItems.Add("Output 1", AddressOf OutputMenu_Click)
-        Menu.MenuItems.Add("Output 2", AddressOf OutputMenu_Click)
-
-        Dim SaveOutput As String = wOutput
-        Menu.Show(Owner, New Point(X, Y))
-        Application.DoEvents()
-
-        ' Same rule as the input menu: True only when the stored output name actually changed.
-        If SaveOutput <> wOutput Then
-            Return True
-        Else
-            Return False
-        End If
-    End Function
-
-    Private Sub OutputMenu_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        ' The output name becomes the clicked item's caption.
-        wOutput = CType(sender, MenuItem).Text
     End Sub
 
     Public Property Solo() As Boolean Implements iMidiChannel.Solo, iChannelCommonProperties.Solo
@@ -337,7 +306,7 @@ Public Class MidiChannel
     ''' No bounds check is made, and no event is raised, so callers must trigger any redraw
     ''' themselves.
     ''' </summary>
-    Public Sub SetHeight(ByVal NewHeight As Integer)
+    Public Sub SetHeight(ByVal NewHeight As Integer) Implements iMidiChannel.SetHeight
         wHeightPixels = NewHeight
     End Sub
 
@@ -378,11 +347,7 @@ Public Class MidiChannel
     End Sub
 
 
-    Public Sub SaveUndoState(ByVal Title As String, ByVal UndoType As UndoStateTypeENUM, ByVal TypeID As Int32, ByVal DataStoreMode As Int32, ByVal ForceUndo As Boolean) Implements iMidiChannel.SaveUndoState
-        Throw New Exception("TODO")
-    End Sub
-
-    Public Property EditMode() As GFTrackEditSettingsCtrl.EditModeENUM Implements iMidiChannel.EditMode
+    Public Property EditMode() As GFTrackEditSettingsCtrl.EditModeENUM Implements iMidiChannel.EditMode, iChannelCommonProperties.EditMode
         Get
             Return wEditMode
         End Get
@@ -391,6 +356,16 @@ Public Class MidiChannel
         End Set
     End Property
 
+
+    ''' <summary>
+    ''' The automation with this ID, or Nothing.
+    ''' </summary>
+    Public Overrides Function GetAutomation(ByVal ID As Long) As AudioEngine.AutomationClass
+        For Each Auto As AudioEngine.AutomationClass In Automation
+            If Auto.ID = ID Then Return Auto
+        Next
+        Return Nothing
+    End Function
 
     Public ReadOnly Property AutomationInfo() As iAutomation Implements iMidiChannel.AutomationInfo
         Get

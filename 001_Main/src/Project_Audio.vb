@@ -1,5 +1,5 @@
 Imports AudioEngine
-Imports Util
+Imports Main.Util
 
 Public Class Project_Audio
 
@@ -122,6 +122,40 @@ Start:
 
     End Sub
 
+
+    ''' <summary>
+    ''' Plugs the channel's input (InputDeviceID) into its engine channel, the counterpart of
+    ''' ClearChannelInput: a VST instrument's outputs through a VSTInstrumentConnector, or a device
+    ''' (and the next one for a stereo ID) through a DeviceInput. An ID of -1, or one that matches
+    ''' nothing, leaves the channel without input.
+    ''' </summary>
+    Public Sub SetupChannelInput(ByVal ChannelID As Long)
+        Dim Chn As AudioChannel = Project.AudioChannel(ChannelID)
+        Dim InputID As Long = Chn.InputDeviceID
+        If InputID = -1 Then Exit Sub
+
+        If (InputID And VstInstrumentFlag) <> 0 Then
+            Dim Inst As VstInstruments.VstInstrument = Project.VSTi.GetVSTInstrument(InputID And IDMask)
+            If Inst Is Nothing Then Exit Sub
+            Dim Conn As New VSTInstrumentConnector
+            Conn.VSTInputObj = Inst.VSTFx
+            Conn.VSTOutputChannel = Chn.InputDeviceVSTChannel
+            Chn.AudioEngineChannel.Inputs.Add(Conn)
+        Else
+            Dim Dev As DeviceID = AE_Util.GetDeviceFromID(InputID And IDMask)
+            If Dev Is Nothing Then Exit Sub
+            Dim Din As New DeviceInput(AE.SampleRate)
+            Din.DeviceIDs(0) = Dev
+            If (InputID And StereoFlag) <> 0 Then
+                Din.DeviceIDs(1) = AE_Util.GetDeviceFromID((InputID And IDMask) + 1)
+                If Din.DeviceIDs(1) IsNot Nothing Then Din.TotalDevices = 2
+            End If
+            ' The host decides through CanEnableInput whether the device may be opened.
+            Din.MessageToHost = Project.AudioEngine.MessageToHost
+            Din.Enabled = True
+            Chn.AudioEngineChannel.Inputs.Add(Din)
+        End If
+    End Sub
 
     Public Function GetInputDeviceID_by_Name(ByVal InputName As String) As Long
 

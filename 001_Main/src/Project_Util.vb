@@ -346,10 +346,10 @@ Public Class Project_Util
     ' This counts how often each palette colour is used by Input channels; colours outside the
     ' palette are ignored. The least-used colour wins and ties go to the lowest index. For
     ' example, usage {2,1,1} returns the second colour.
-    Dim ColorUsage(ColorSettings.AudioChn_ColorList.Count - 1) As Integer
+    Dim ColorUsage(GUIControls.ColorSettings.AudioChn_ColorList.Count - 1) As Integer
     For Each audChan In Project.AudioChannels
-      If audChan.Type = AudioChannel.AudioChannelType.Input AndAlso ColorSettings.AudioChn_ColorList.Contains(audChan.EventsColorRGB) Then
-        ColorUsage(Array.IndexOf(ColorSettings.AudioChn_ColorList, audChan.EventsColorRGB)) += 1
+      If audChan.Type = AudioChannel.AudioChannelType.Input AndAlso GUIControls.ColorSettings.AudioChn_ColorList.Contains(audChan.EventsColorRGB) Then
+        ColorUsage(Array.IndexOf(GUIControls.ColorSettings.AudioChn_ColorList, audChan.EventsColorRGB)) += 1
       End If
     Next
     Dim MinUsage As Integer = 99999
@@ -360,7 +360,7 @@ Public Class Project_Util
         BestIndex = I
       End If
     Next
-    Return ColorSettings.AudioChn_ColorList(BestIndex)
+    Return GUIControls.ColorSettings.AudioChn_ColorList(BestIndex)
   End Function
 #End Region
 

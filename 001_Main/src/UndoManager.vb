@@ -666,6 +666,7 @@ Public Class ChannelRemoved
     Private Auxiliars As New AuxList
     Private AutomationStates As New List(Of AutomationObjCopy)
 
+    Private wType As AudioChannel.AudioChannelType
     Private wInputID As Long = -1
     Private wInputVSTChannel As Integer = 0
     Private wOutputID As Long = -1

@@ -22,7 +22,7 @@ Public Class frmEAMConfig
 
     Private Sub frmEAMConfig_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         chkAsio.Enabled = True
-        chkAsio.Checked = Engine.AudioMode = DriverMode_Enum.ASIO_Mode
+        chkAsio.Checked = GlobalSettings.Engine.AudioMode = DriverMode_Enum.ASIO_Mode
         MusicLibraryPaths = MusicLibrary.GetScanDirsString
         UpdateInputBoxes()
         UpdateOutputBoxes()
@@ -63,7 +63,7 @@ Public Class frmEAMConfig
         For Each item As InputDeviceItem In ListBox1.Items
             ' The default input is stored by display name, so the match goes by name. Option
             ' Compare Text makes it ignore case.
-            If item.Name = Engine.DefaultInput Then
+            If item.Name = GlobalSettings.Engine.DefaultInput Then
                 ListBox1.SelectedItem = item
                 Exit Sub
             End If
@@ -108,18 +108,18 @@ Public Class frmEAMConfig
 
         'Save the output device
         If chkAsio.Checked Then
-            Engine.AudioMode = DriverMode_Enum.ASIO_Mode
-            Engine.ASIO.DriverName = ListBox2.SelectedItem.ToString
+            GlobalSettings.Engine.AudioMode = DriverMode_Enum.ASIO_Mode
+            GlobalSettings.Engine.ASIO.DriverName = ListBox2.SelectedItem.ToString
         Else
-            Engine.AudioMode = DriverMode_Enum.WDM_KS_Mode
-            Engine.WDM.DeviceName = ListBox2.SelectedItem.ToString
+            GlobalSettings.Engine.AudioMode = DriverMode_Enum.WDM_KS_Mode
+            GlobalSettings.Engine.WDM.DeviceName = ListBox2.SelectedItem.ToString
         End If
 
         'Save the selected input device
         If ListBox1.SelectedItem IsNot Nothing Then
-            Engine.DefaultInput = ListBox1.SelectedItem.ToString
+            GlobalSettings.Engine.DefaultInput = ListBox1.SelectedItem.ToString
         Else
-            Engine.DefaultInput = ""
+            GlobalSettings.Engine.DefaultInput = ""
         End If
         Return True
     End Function

@@ -137,7 +137,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub Cursor_PositionChanged(ByVal NewPos As Double, ByVal PlayerChange As Boolean)
+    Private Sub Cursor_PositionChanged(ByVal NewPos As Double, ByVal PlayerChange As Boolean) Handles PlaybackCursor.PositionChanged
         ' Only the latest position is kept in the timer tag. Positions arriving between two ticks
         ' overwrite each other, and the label is updated from the timer's Tick handler.
         frmThreadTimer.Tag = "PositionChanged/" & GetMinutesSecsCaption(NewPos, False, False)
@@ -227,6 +227,52 @@ Partial Public Class frmMain
         End If
         ' VB treats Nothing as equal to "", so with no audio argument the start menu gets no file.
         ShowNewProjectWindow(AudioFile)
+    End Sub
+
+    Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        ' The start menu, the track editor and the volume popup reach this window through frmMainObj.
+        GlobalModule.frmMainObj = Me
+        ScaleToDPI()
+    End Sub
+
+    Private Sub frmMain_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        FormIsClosing = True
+        ' Cancel in the save-changes dialog keeps the program open.
+        If SaveFileManager.ShowSaveChangesDialog(Project, True) = MsgBoxResult.Cancel Then
+            FormIsClosing = False
+            e.Cancel = True
+            Exit Sub
+        End If
+        If Not Project Is Nothing Then
+            Project.Deactivate()
+            Project.Close()
+        End If
+        ' Recent files, window and engine settings are kept for the next start.
+        GlobalSettings.SaveSettings()
+    End Sub
+
+    Private Sub frmMain_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragEnter
+        If e.Data.GetDataPresent(DataFormats.FileDrop) Then
+            e.Effect = DragDropEffects.Copy
+        Else
+            e.Effect = DragDropEffects.None
+        End If
+    End Sub
+
+    Private Sub frmMain_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
+        ' Same as the command line in frmMain_Shown: the first project file is loaded, or the
+        ' first audio file is handed to the start menu.
+        For Each S As String In CType(e.Data.GetData(DataFormats.FileDrop), String())
+            If LCase(System.IO.Path.GetExtension(S)) = ".eamixer" OrElse ValidAudioExtension(S) Then
+                If SaveFileManager.ShowSaveChangesDialog(Project, True) = MsgBoxResult.Cancel Then Exit Sub
+                If LCase(System.IO.Path.GetExtension(S)) = ".eamixer" Then
+                    LoadProject(S)
+                Else
+                    ShowNewProjectWindow(S)
+                End If
+                Exit Sub
+            End If
+        Next
     End Sub
 
     Private Sub CreateKeyboardHandler()
@@ -426,7 +472,7 @@ Here:
         With Project
             .AudioEngine.FastBounceObj.TotalSamples = .AudioEngine.MidiClock.GetSample_From_BeatN(.Util.GetProjectLength, 0)
         End With
-        If Project.AudioEngine.Init(AudioEngine.AE.EngineRunMode_ENUM.FastBouce, 0) = False Then
+        If Project.AudioEngine.Init(AudioEngine.AE.EngineRunMode_ENUM.FastBounce, 0) = False Then
 
         Else
 
@@ -620,7 +666,7 @@ Here:
 
     End Sub
 
-    Private Sub InputToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub InputToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuAudioInput.Click
         If Project Is Nothing Then
             MsgBox("Please create a project first", MsgBoxStyle.Information, "Set audio input")
 
@@ -651,7 +697,7 @@ Here:
 
     End Sub
 
-    Private Sub mnuHelp_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub mnuHelp_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuHelp.Click
         Dim Path As String = My.Settings.HelpApp
         Path = GetAbsolutePath(Path, False)
         System.Diagnostics.Process.Start(Path)
@@ -659,7 +705,7 @@ Here:
 
     End Sub
 
-    Private Sub mnuBuy_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub mnuBuy_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuBuy.Click
         System.Diagnostics.Process.Start(CheckRegistrationClass.RegLink)
     End Sub
 
@@ -682,7 +728,7 @@ Here:
 
     End Sub
 
-    Private Sub mnuShortCuts_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuShortCuts_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuShortCuts.Click
         frmShortCuts.ShowDialog(Me)
     End Sub
 
@@ -691,7 +737,7 @@ Here:
 
     End Sub
 
-    Public Sub mnuAddVideo_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Public Sub mnuAddVideo_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuAddVideo.Click
         If Project Is Nothing Then
             MsgBox("Please create or load" & vbCrLf & _
                    "a project to a add a video file", MsgBoxStyle.Exclamation, "Add video")
@@ -711,7 +757,7 @@ Here:
     End Sub
 
 
-    Private Sub mnuRemoveVideo_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub mnuRemoveVideo_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuRemoveVideo.Click
         If Project Is Nothing Then Exit Sub
         Dim DeleteVideoAudio As Boolean = False
         Dim tmpChannelRemove As UndoState.ChannelRemoved
@@ -756,7 +802,7 @@ Here:
 
     End Sub
 
-    Private Sub mnuVideo_DropDownOpening(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub mnuVideo_DropDownOpening(ByVal sender As Object, ByVal e As EventArgs) Handles mnuVideo.DropDownOpening
         If Project IsNot Nothing Then
             Me.mnuVideoView_Snapshotbar.Checked = Project.Video.ShowVideoBar
             If Me.TrackEditor IsNot Nothing Then
@@ -768,7 +814,7 @@ Here:
     End Sub
 
 
-    Private Sub mnuVideoView_Snapshotbar_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub mnuVideoView_Snapshotbar_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuVideoView_Snapshotbar.Click
         Project.Video.ShowVideoBar = Not Project.Video.ShowVideoBar
     End Sub
 

@@ -10,7 +10,7 @@ Imports GUIControls.GUIControls_ColorScheme
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Private Sub mnuVideoView_Video_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuVideoView_Video_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuVideoView_Video.Click
         ' Both the track editor and the project are required. The message depends on whether the
         ' video window is shown now, so each click toggles it.
         If TrackEditor IsNot Nothing AndAlso Project IsNot Nothing Then
@@ -483,7 +483,7 @@ Partial Public Class frmMain
             With DirectCast(wChn, AudioChannel)
                 ' A right click resets the volume to 0 dB, and the previous value is saved for
                 ' undo first.
-                .SaveUndoState("Volume change", UndoStateTypeENUM.Audio_Channel_Mixer, UndoState.Audio_Channel_MixerSubSectionENUM.Volume, 0, False)
+                .SaveUndoState("Volume change", UndoStateTypeENUM.SignalSettings, UndoState.Audio_Channel_MixerSubSectionENUM.Volume, 0, False)
                 .Volume = 0
             End With
         End If
@@ -497,7 +497,7 @@ Partial Public Class frmMain
             With DirectCast(wChn, AudioChannel)
                 ' The undo state is saved before Volume is assigned, so undo returns to the value
                 ' from before this change.
-                .SaveUndoState("Volume change", UndoStateTypeENUM.Audio_Channel_Mixer, UndoState.Audio_Channel_MixerSubSectionENUM.Volume, 0, False)
+                .SaveUndoState("Volume change", UndoStateTypeENUM.SignalSettings, UndoState.Audio_Channel_MixerSubSectionENUM.Volume, 0, False)
                 ' AllowVolumeChange stays False only while Volume is assigned. Any properties
                 ' refresh that setting Volume causes will then leave CtrlVolume alone.
                 AllowVolumeChange = False
@@ -519,7 +519,7 @@ Partial Public Class frmMain
             With DirectCast(wChn, AudioChannel)
                 ' A right click re-centres the pan, and the previous value is saved for undo
                 ' first.
-                .SaveUndoState("Pan change", UndoStateTypeENUM.Audio_Channel_Mixer, UndoState.Audio_Channel_MixerSubSectionENUM.Pan, 0, False)
+                .SaveUndoState("Pan change", UndoStateTypeENUM.SignalSettings, UndoState.Audio_Channel_MixerSubSectionENUM.Pan, 0, False)
                 .Pan = 0
             End With
         End If
@@ -531,7 +531,7 @@ Partial Public Class frmMain
         Dim wChn As Object = Project.Channel(SelectedChannelID)
         If TypeOf wChn Is AudioChannel Then
             With DirectCast(wChn, AudioChannel)
-                .SaveUndoState("Pan change", UndoStateTypeENUM.Audio_Channel_Mixer, UndoState.Audio_Channel_MixerSubSectionENUM.Pan, 0, False)
+                .SaveUndoState("Pan change", UndoStateTypeENUM.SignalSettings, UndoState.Audio_Channel_MixerSubSectionENUM.Pan, 0, False)
                 ' This works the same way as the volume flag: the trackbar is not repositioned by
                 ' a refresh that comes from this scroll.
                 AllowPanChange = False
@@ -578,7 +578,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub Project_UpdateChannelPropertiesTab(ByVal sender As Object,
-                                                   ByVal ChannelID As Long)
+                                                   ByVal ChannelID As Long) Handles Project.UpdateChannelPropertiesTab
         If Project Is Nothing Then Exit Sub
         If SelectedChannelID = ChannelID Then
             UpdateChannelTab(SelectedChannelID)
@@ -626,7 +626,9 @@ Partial Public Class frmMain
 
 
     '*** Handlers for multiband effect panels
-    Private Sub GfEffectPanel1_ButtonClicked(ByVal Sender As GFEffectPanel, ByVal Index As Integer)
+    Private Sub GfEffectPanel1_ButtonClicked(ByVal Sender As GFEffectPanel, ByVal Index As Integer) _
+    Handles GfEffectPanel1.ButtonClicked, GfEffectPanel2.ButtonClicked, GfEffectPanel3.ButtonClicked, _
+            GfEffectPanel4.ButtonClicked, GfEffectPanel5.ButtonClicked, GfEffectPanel6.ButtonClicked
         If Project Is Nothing Then Exit Sub
 
         Dim wChn As Object = Project.Channel(SelectedChannelID)

@@ -249,7 +249,7 @@ Partial Public Class frmMain
     ''' Transparent and LightPink. In every other case it is reset to Transparent so the blink does
     ''' not stop on pink.
     ''' </summary>
-    Private Sub TimerRecReadyActive_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TimerRecReadyActive_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles TimerRecReadyActive.Tick
         If btnRecReady.Enabled AndAlso btnRecReady.Tag <> "" Then
             If btnRecReady.Tag <> "" Then
                 If btnRecReady.BackColor <> Color.Transparent Then
@@ -266,7 +266,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub btnRecReady_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnRecReady_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRecReady.Click
         If Project Is Nothing Then Exit Sub
 
         Dim doOBJ As Object = Project.Channel(SelectedChannelID)
@@ -287,7 +287,7 @@ Partial Public Class frmMain
     ''' Loads the Graphic EQ preset named by the clicked button's Tag. The undo state is saved
     ''' before the effect list changes, so undoing restores the previous list.
     ''' </summary>
-    Private Sub EQButton_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EQButton5.Click, EQButton4.Click, EQButton3.Click
+    Private Sub EQButton_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EQButton7.Click, EQButton6.Click, EQButton5.Click, EQButton4.Click, EQButton3.Click, EQButton2.Click, EQButton1.Click
         If Project Is Nothing Then Exit Sub
 
         Dim doOBJ As Object = Project.Channel(SelectedChannelID)
@@ -338,7 +338,8 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Same flow as EQButton_CheckedChanged, but for the noise gate presets.
     ''' </summary>
-    Private Sub NoiseGateButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub NoiseGateButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
+    Handles NoiseGateButton1.Click, NoiseGateButton2.Click, NoiseGateButton3.Click, NoiseGateButton4.Click, NoiseGateButton5.Click
         If Project Is Nothing Then Exit Sub
 
         Dim doOBJ As Object = Project.Channel(SelectedChannelID)
@@ -730,35 +731,35 @@ Partial Public Class frmMain
     End Function
 
 
-    Private Sub Project_evStartRecording(ByVal Cursor As PlaybackCursor)
+    Private Sub Project_evStartRecording(ByVal Cursor As PlaybackCursor) Handles Project.evStartRecording
         btnRecord.BackColor = Color.Pink
         btnRecord.ForeColor = Color.Red
 
     End Sub
 
-    Private Sub Project_evStopRecording(ByVal Cursor As PlaybackCursor)
+    Private Sub Project_evStopRecording(ByVal Cursor As PlaybackCursor) Handles Project.evStopRecording
         btnRecord.BackColor = Color.Transparent
         btnRecord.ForeColor = SystemColors.ControlText
 
     End Sub
 
-    Private Sub Project_ProjectLengthChanged(ByVal Sender As System.Object)
+    Private Sub Project_ProjectLengthChanged(ByVal Sender As System.Object) Handles Project.ProjectLengthChanged
         UpdateMusicTab()
     End Sub
 
-    Private Sub Project_UpdateEventsView(ByVal Sender As System.Object, ByVal ChannelID As Long)
+    Private Sub Project_UpdateEventsView(ByVal Sender As System.Object, ByVal ChannelID As Long) Handles Project.UpdateEventsView
         UpdateMusicTab()
     End Sub
 
-    Private Sub Project_ChangedProjectName(ByVal Sender As Object)
+    Private Sub Project_ChangedProjectName(ByVal Sender As Object) Handles Project.ChangedProjectName
         Me.Text = "Easy audio mixer - " & Project.DisplayName
     End Sub
 
-    Private Sub TrackEditor_Editor_SelectionChanged()
+    Private Sub TrackEditor_Editor_SelectionChanged() Handles TrackEditor.Editor_SelectionChanged
         UpdateMusicTab()
     End Sub
 
-    Private Sub Project_DoBackup()
+    Private Sub Project_DoBackup() Handles Project.DoBackup
         SaveFileManager.SaveProject(Project, True)
     End Sub
 
@@ -766,7 +767,7 @@ Partial Public Class frmMain
     ''' An empty caption means there is nothing to undo or redo, so the button and menu item are
     ''' disabled and show the plain label.
     ''' </summary>
-    Private Sub Project_UpdateUndoRedoList()
+    Private Sub Project_UpdateUndoRedoList() Handles Project.UpdateUndoRedoList
         Dim UndoCaption As String = Project.Undo.UndoCaption
 
         If UndoCaption = "" Then

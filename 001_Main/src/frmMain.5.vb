@@ -1,7 +1,7 @@
 Option Explicit On
 Imports System.IO
 Imports System.Windows.Forms
-Imports AudioEngine_UserClasses.VST
+Imports AudioEngine
 Imports System.Runtime.InteropServices
 
 Partial Public Class frmMain
@@ -61,7 +61,7 @@ Partial Public Class frmMain
         Me.TrackEditor.FocusChannel(CLng(Microsoft.VisualBasic.Right(chn, Len(chn) - 4)))
     End Sub
 
-    Private Sub Project_UpdateTracksView(ByVal Sender As Object)
+    Private Sub Project_UpdateTracksView(ByVal Sender As Object) Handles Project.UpdateTracksView
         ' The menu is rebuilt before the tab, so both show the current channel set.
         UpdateChannelsMenu()
         UpdateChannelTab(SelectedChannelID)
@@ -100,7 +100,7 @@ Partial Public Class frmMain
         Me.mainBar.Enabled = True
     End Sub
 
-    Private Sub btnPause_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnPause_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPause.Click
         If Project Is Nothing Then Exit Sub
 
         Me.mainBar.Enabled = False
@@ -478,7 +478,7 @@ Partial Public Class frmMain
         Next
     End Sub
 
-    Private Sub btnDelete_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub btnDelete_Click(sender As System.Object, e As System.EventArgs) Handles btnDelete.Click
         If Me.TrackEditor IsNot Nothing Then
             Dim ev As New KeyEventArgs(Keys.Delete)
             ' These buttons simulate the editor's keys (Delete, S) so toolbar and keyboard share
@@ -487,14 +487,14 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub btnSplit_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub btnSplit_Click(sender As System.Object, e As System.EventArgs) Handles btnSplit.Click
         If Me.TrackEditor IsNot Nothing Then
             Dim ev As New KeyEventArgs(Keys.S)
             TrackEditor.frmTrackEditor_KeyDown(Nothing, ev)
         End If
     End Sub
 
-    Private Sub btnClipGain_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub btnClipGain_Click(sender As System.Object, e As System.EventArgs) Handles btnClipGain.Click
         If Me.TrackEditor IsNot Nothing Then
             ' Only one gain window exists at a time. An open one is closed before a new one is
             ' shown.
@@ -517,7 +517,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Public Sub mnuSelectNone_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Public Sub mnuSelectNone_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSelectNone.Click
         If Project Is Nothing Then Exit Sub
         TrackEditor.ClearBrushSelection()
         Dim OBJ As Object
@@ -544,7 +544,7 @@ Partial Public Class frmMain
         Project.RaiseEvent_UpdateEventsView(Me, -1)
     End Sub
 
-    Private Sub mnuSelectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuSelectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSelectAll.Click
         If Project Is Nothing Then Exit Sub
         Dim projLen As Double = Project.Util.GetProjectLength
         ' Selects from -1 to length + 10, so the whole project lies inside the range. For example,
@@ -553,7 +553,7 @@ Partial Public Class frmMain
         Project.RaiseEvent_UpdateEventsView(Me, -1)
     End Sub
 
-    Private Sub mnuSelectFromTo_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuSelectFromTo_Click(sender As System.Object, e As System.EventArgs) Handles mnuSelectFromTo.Click
         If Project Is Nothing Then Exit Sub
         Dim FormOBJ As New frmSelectFrom
         FormOBJ.Project = Project
@@ -561,7 +561,7 @@ Partial Public Class frmMain
         FormOBJ.ShowDialog(Me)
     End Sub
 
-    Private Sub mnuViewCurrentVstI_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuViewCurrentVstI_Click(sender As System.Object, e As System.EventArgs) Handles mnuViewCurrentVstI.Click
         If Project Is Nothing Then Exit Sub
         ' Only one instruments window exists at a time. FormClosed resets the field, so the next
         ' request creates a new one.
@@ -579,7 +579,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub frmVSTInst_FormClosed(sender As System.Object, e As System.Windows.Forms.FormClosedEventArgs)
+    Private Sub frmVSTInst_FormClosed(sender As System.Object, e As System.Windows.Forms.FormClosedEventArgs) Handles frmVSTInst.FormClosed
         frmVSTInst = Nothing
     End Sub
 

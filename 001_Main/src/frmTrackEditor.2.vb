@@ -1,6 +1,6 @@
 Imports AudioEngine
 Imports System.Runtime.InteropServices
-Imports GuitarFreaks.Util
+Imports Main.Util
 Imports System.Drawing.Drawing2D
 Imports GUIControls
 

@@ -50,7 +50,7 @@ Partial Public Class frmTrackEditor
         End If
     End Sub
 
-    Private Sub evChangeEditMode(ByVal Sender As Main.GFTrackEditSettingsCtrl, ByVal NewMode As GFTrackEditSettingsCtrl.EditModeENUM)
+    Private Sub evChangeEditMode(ByVal Sender As GUIControls.GFTrackEditSettingsCtrl, ByVal NewMode As GFTrackEditSettingsCtrl.EditModeENUM)
         'Sub is called when the user changes editmode in the TrackControl
         Dim chn As iChannelCommonProperties = wProject.Channel(Sender.ChannelID)
         chn.EditMode = NewMode
@@ -60,16 +60,16 @@ Partial Public Class frmTrackEditor
         With chnData.TrackEventsCtrl
             Select Case NewMode
                 ' Auto edits only automation, Events only events, All both, and Locked neither.
-                Case Main.GFTrackEditSettingsCtrl.EditModeENUM.Auto
+                Case GUIControls.GFTrackEditSettingsCtrl.EditModeENUM.Auto
                     .AutomationEditable = True
                     .EventsEditable = False
-                Case Main.GFTrackEditSettingsCtrl.EditModeENUM.Events
+                Case GUIControls.GFTrackEditSettingsCtrl.EditModeENUM.Events
                     .AutomationEditable = False
                     .EventsEditable = True
-                Case Main.GFTrackEditSettingsCtrl.EditModeENUM.All
+                Case GUIControls.GFTrackEditSettingsCtrl.EditModeENUM.All
                     .AutomationEditable = True
                     .EventsEditable = True
-                Case Main.GFTrackEditSettingsCtrl.EditModeENUM.Locked
+                Case GUIControls.GFTrackEditSettingsCtrl.EditModeENUM.Locked
                     .AutomationEditable = False
                     .EventsEditable = False
             End Select

@@ -34,6 +34,8 @@ Partial Public Class frmTrackEditor
         Public TrackSettingsCtrl As New GFTrackEditSettingsCtrl
         Public AudioController As AudioChannelController
         Public MidiController As MidiChannelController
+        Public AudioChannel As AudioChannel
+        Public MidiChannel As MidiChannel
 
         Public Sub New(ByVal IsAudioChannel As Boolean)
             Me.IsAudioChannel = IsAudioChannel
@@ -304,7 +306,7 @@ Partial Public Class frmTrackEditor
 
                     Dim NearestSnapshot As Integer = Project.Video.Util_GetNearestSnapshotIndex(SecPos)
 
-                    Dim im As Image = Project.Video.Item(NearestSnapshot)
+                    Dim im As Image = Project.Video.SnapshotImage(NearestSnapshot)
                     ' If the snapshot is missing, its slot is left blank.
                     If im IsNot Nothing Then
                         ' When the ratio is not 1, the snapshot is scaled to

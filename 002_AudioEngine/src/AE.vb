@@ -51,6 +51,7 @@ Public Class AE
 
     Public Enum MessageToHostENUM
         CanEnableInput
+        StopEngine
     End Enum
     Public Delegate Function Delegate_MessageToHost(ByVal Message As MessageToHostENUM) As Integer
     Public Delegate Function Delegate_LoopMessage(ByVal Message As Integer) As Integer 'MCI_INFO msg
@@ -78,6 +79,9 @@ Public Class AE
     Public Enum DriverMode_Enum
         WDM
         ASIO
+        ' The names the settings dialog stores.
+        WDM_KS_Mode = WDM
+        ASIO_Mode = ASIO
     End Enum
 
     Public Const DEBUG_SampleRate As Integer = 44100

@@ -343,7 +343,7 @@ Public Class AE_FastBounce
         ' same amount straight back passes the block through the encoder and keeps the push queue
         ' from growing.
         BassModule.BASS_StreamPutData(outStream, Marshal.UnsafeAddrOfPinnedArrayElement(outArray, 0), AE.ASIO_BufferSize * 4)
-        BassModule.BASS_ChannelGetData(outStream, CInt(Marshal.UnsafeAddrOfPinnedArrayElement(outArray, 0)), AE.ASIO_BufferSize * 4)
+        BassModule.BASS_ChannelGetData(outStream, Marshal.UnsafeAddrOfPinnedArrayElement(outArray, 0), AE.ASIO_BufferSize * 4)
 
         h.Free()
     End Sub

@@ -332,8 +332,8 @@ Public Class AudioEventsData
             With EvObj
                 Dim IndexEndSampleN As Long = CurSampleN + .SubSampleN + RequestedSamples
                 If IndexEndSampleN > .EndSampleN Then 'Event ended
-                    If IndexEndSampleN - .EndSampleN > 1 Then 'Check if event already added any audio
-                        Dim ReadToEndLenght As Integer = IndexEndSampleN - .EndSampleN 'ReadToEndLenght + CurBufferStartSample = RequestedSamples
+                    If IndexEndSampleN - .EndSampleN < RequestedSamples Then 'Check if event already added any audio
+                        Dim ReadToEndLenght As Integer = RequestedSamples - (IndexEndSampleN - .EndSampleN) 'ReadToEndLenght + CurBufferStartSample = RequestedSamples
                         If .ConnectorOBJ.RequestData(CurSampleN + .SubSampleN, ReadToEndLenght) = RequestDataResult.Valid Then
                             Dim CurIndex As Long = CurSampleN + .SubSampleN
                             If CurIndex >= .FadeOutStartSample Then 'Does (CurSampleN + EvObj.IndexEndSampleN) belong to a FadeOut time interval?
@@ -356,7 +356,7 @@ Public Class AudioEventsData
                     ' reads it from the block start.
                     If .JustAdded Then
                         CurStart1 = .EventSamplePos - CurSampleN
-                        FixFadeIn = RequestedSamples - CurStart1
+                        FixFadeIn = CurStart1
                         .JustAdded = False
                     End If
                     Dim CurPos As Long = CurSampleN + .SubSampleN

@@ -192,6 +192,8 @@ Public Class AutomationClass
             None
             MoveClearZoneStart
             MoveClearZoneEnd
+            ZoneStartSel = MoveClearZoneStart
+            ZoneEndSel = MoveClearZoneEnd
         End Enum
         Public Sub New()
 
@@ -213,7 +215,20 @@ Public Class AutomationClass
         Separator
         Midi_Controller
         VST
+        VST_Program
         EndIndex
+        ' Other names the host uses for the same types.
+        Send = SendLevel
+        Send_SendLevel = SendLevel
+        Send_SendPan = SendPan
+        Velocity = Midi_VelocityFactor
+        VolumeVelocity = Midi_VelocityFactor
+        VST_Param = VST
+        VSTFx_Param = VST
+        ''' <summary>
+        ''' First of the plug-in types, which the host titles with CustomName_String.
+        ''' </summary>
+        Custom_AudioUnit = VST
     End Enum
 
 #Region "RunTime"

@@ -8,8 +8,15 @@ Imports System.Windows.Forms
 Public Class DPI
 #Region "DllImports"
 
-    Private Declare Function MulDiv Lib "kernel32.dll" (ByVal nNumber As Integer, _
+    ''' <summary>
+    ''' Managed form of kernel32 MulDiv: a 64-bit product divided and rounded half away from zero,
+    ''' -1 for a zero denominator.
+    ''' </summary>
+    Private Shared Function MulDiv(ByVal nNumber As Integer, _
     ByVal nNumerator As Integer, ByVal nDenominator As Integer) As Integer
+        If nDenominator = 0 Then Return -1
+        Return CInt(Math.Round(CLng(nNumber) * nNumerator / nDenominator, MidpointRounding.AwayFromZero))
+    End Function
 
     Private Declare Function GetDC Lib "user32" (ByVal hwnd As Integer) As Integer
 
@@ -19,7 +26,13 @@ Public Class DPI
     Private Declare Function ReleaseDC Lib "user32" (ByVal hwnd As Integer, _
                                       ByVal hdc As Integer) As Integer
 
-    Private Declare Function GetSystemMetrics Lib "user32" (ByVal nIndex As Integer) As Integer
+    ''' <summary>
+    ''' Managed form of user32 GetSystemMetrics for the two screen sizes this class asks for.
+    ''' </summary>
+    Private Shared Function GetSystemMetrics(ByVal nIndex As Integer) As Integer
+        If nIndex = SM_CXSCREEN Then Return Screen.PrimaryScreen.Bounds.Width
+        Return Screen.PrimaryScreen.Bounds.Height
+    End Function
 
 #End Region
 
@@ -130,19 +143,12 @@ Public Class DPI
 #Region "Resetting Values"
 
     Private Shared Function RESETMetrics() As Integer
-        Dim devCaps As Integer
-        Dim hdc As Integer
-
-        ' *** GET THE DEVICE CONTEXT FROM THE DESKTOP
-        hdc = GetDC(0)
-
-        ' If GetDC fails, both fields stay 0.
-        If (hdc <> 0) Then
-            ' *** USING THE DEVICE CAPABILITY INDEX AND THE DeviceContext
-            ' *** CALL GETDEVICECAPS AND POPULATE THE DPI DIMENSIONS
-            dpiX = GetDeviceCaps(hdc, LOGPIXELSX)
-            dpiY = GetDeviceCaps(hdc, LOGPIXELSY)
-        End If
+        ' *** GET THE DESKTOP'S GRAPHICS (THE MANAGED FORM OF ITS DEVICE CONTEXT)
+        Using g As Graphics = Graphics.FromHwnd(IntPtr.Zero)
+            ' *** POPULATE THE DPI DIMENSIONS
+            dpiX = CInt(g.DpiX)
+            dpiY = CInt(g.DpiY)
+        End Using
     End Function
 
 #End Region

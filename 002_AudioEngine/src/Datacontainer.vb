@@ -274,6 +274,10 @@ Public Structure DataInfo_Struct
         HardDisk_File = &H0
         HardwareInput = &H1
         SoftwareChannel = &HA
+        ''' <summary>
+        ''' The host's name for a device input, the source it records from.
+        ''' </summary>
+        Normal = HardwareInput
     End Enum
     Public Enum DataMode_Enum
         Interleave = &H0

@@ -86,7 +86,7 @@ Public Class MidiClock
     ''' tempo at 44100 Hz and 120 BPM there are 22050 samples per beat, so beat 4 is sample 88200.
     ''' The Double result is rounded to Long.
     ''' </summary>
-    Public Function GetSample_From_BeatN(ByVal BeatN As Double, ByRef PrevUsedTempoMap As Integer) As Long
+    Public Function GetSample_From_BeatN(ByVal BeatN As Double, Optional ByRef PrevUsedTempoMap As Integer = 0) As Long
         If TempoEvents Is Nothing Or SingleBPM_Mode = True Then 'single tempo
             Return SampleRate / (BPM / 60) * BeatN
         ElseIf PrevUsedTempoMap > TotalTempoMaps Then
@@ -162,7 +162,7 @@ Public Class MidiClock
     ''' This is the inverse of GetSample_From_BeatN. Sample 88200 at 44100 Hz and 120 BPM is beat
     ''' 4.0, and fractional beats are kept.
     ''' </summary>
-    Public Function GetBeatN_From_Sample(ByVal SampleN As Long, ByRef PrevUsedTempoMap As Integer) As Double
+    Public Function GetBeatN_From_Sample(ByVal SampleN As Long, Optional ByRef PrevUsedTempoMap As Integer = 0) As Double
         If TempoEvents Is Nothing Or SingleBPM_Mode = True Then 'single tempo
             Return SampleN / (SampleRate / (BPM / 60))
         End If

@@ -95,7 +95,7 @@ Public Class MidiWinMMOutput
                 Return False
             End If
 
-            For Each Input In Inputs
+            For Each Input As MidiDataFlow_ParentClass In Inputs
                 Input.Init(StartSampleN, BufferSize_Samples, EngineSampleRate)
             Next
 
@@ -137,12 +137,12 @@ Public Class MidiWinMMOutput
     End Sub
 
     Public Sub ReadInputs(ByVal SampleNumber As Int64, ByVal RequestedSamples As Integer)
-        For Each Input In Inputs
+        For Each Input As MidiDataFlow_ParentClass In Inputs
             Input.RequestData(SampleNumber, RequestedSamples)
         Next
 
         SyncLock ThreadLock
-            For Each Input In Inputs
+            For Each Input As MidiDataFlow_ParentClass In Inputs
                 For Each evt In Input.RawEvents
                     ' Events are cloned so the input's own events keep their block-relative
                     ' positions.
@@ -164,7 +164,7 @@ Public Class MidiWinMMOutput
 
     Public Function Start() As Boolean
         Start = True
-        For Each Input In Inputs
+        For Each Input As MidiDataFlow_ParentClass In Inputs
             ' And, unlike AndAlso, runs every Input.Start() even after one fails. The clock and
             ' thread start regardless of the result.
             Start = Start And Input.Start()
@@ -174,7 +174,7 @@ Public Class MidiWinMMOutput
     End Function
 
     Public Function [Stop]() As Boolean
-        For Each Input In Inputs
+        For Each Input As MidiDataFlow_ParentClass In Inputs
             Input.Stop()
         Next
         clock.Stop()

@@ -79,11 +79,11 @@ Public Class VSTFx
         End Function
     End Class
 
-    <DllImportAttribute("kernel32", EntryPoint:="LoadLibrary", SetLastError:=True, CharSet:=CharSet.Auto)> Private Shared Function LoadLibrary(<MarshalAs(UnmanagedType.VBByRefStr)> ByRef LibFilePath As String) As Int32
+    <DllImportAttribute("kernel32", EntryPoint:="LoadLibrary", SetLastError:=True, CharSet:=CharSet.Auto)> Private Shared Function LoadLibrary(<MarshalAs(UnmanagedType.VBByRefStr)> ByRef LibFilePath As String) As IntPtr
     End Function
-    <DllImportAttribute("kernel32", EntryPoint:="GetProcAddress", SetLastError:=True, CharSet:=CharSet.Ansi, ExactSpelling:=True)> Private Shared Function GetProcAddress(ByVal ModuleHandle As Int32, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef ProcName As String) As IntPtr
+    <DllImportAttribute("kernel32", EntryPoint:="GetProcAddress", SetLastError:=True, CharSet:=CharSet.Ansi, ExactSpelling:=True)> Private Shared Function GetProcAddress(ByVal ModuleHandle As IntPtr, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef ProcName As String) As IntPtr
     End Function
-    <DllImportAttribute("kernel32", EntryPoint:="FreeLibrary", SetLastError:=True, CharSet:=CharSet.Ansi, ExactSpelling:=True)> Private Shared Function FreeLibrary(ByVal ModuleHandle As Int32) As Integer
+    <DllImportAttribute("kernel32", EntryPoint:="FreeLibrary", SetLastError:=True, CharSet:=CharSet.Ansi, ExactSpelling:=True)> Private Shared Function FreeLibrary(ByVal ModuleHandle As IntPtr) As Integer
     End Function
 
     Private HostCanDOs() As String = {"sendVstEvents", "sendVstMidiEvent", "sendVstTimeInfo", "supplyIdle"}
@@ -262,7 +262,7 @@ Public Class VSTFx
 
     Private Function HostCallback(ByVal AEffect As IntPtr, ByVal OpCode As VstConstants.AudioMasterOpcodes, ByVal Index As Integer, ByVal value As Integer, ByVal ptr As IntPtr, ByVal opt As Single) As IntPtr
         Select Case OpCode
-            Case VstConstants.AudioMasterOpcodes.audioMasterCanDo
+            Case VstConstants.AudioMasterOpcodesX.audioMasterCanDo
                 Dim PlugCanDO_Name As String = Marshal.PtrToStringAnsi(ptr)
                 For Each curStr As String In HostCanDOs
                     ' The match is case-insensitive. Names listed in HostCanDOs answer 1, all
@@ -272,7 +272,7 @@ Public Class VSTFx
                 Return CType(0, IntPtr)
             ' VB cases do not fall through. These empty cases leave the Select and return
             ' IntPtr.Zero.
-            Case VstConstants.AudioMasterOpcodes.audioMasterWantMidi
+            Case VstConstants.AudioMasterOpcodesX.DECLARE_VST_DEPRECATED_audioMasterWantMidi
             Case VstConstants.AudioMasterOpcodes.audioMasterAutomate
             Case VstConstants.AudioMasterOpcodes.audioMasterCurrentId
                 ' Only the low 28 bits of ObjectID are returned. For example, &H12345678 gives
@@ -294,7 +294,7 @@ Public Class VSTFx
                         Call_effIdle = True
                     End If
                 End If
-            Case VstConstants.AudioMasterOpcodes.audioMasterGetTime
+            Case VstConstants.AudioMasterOpcodesX.audioMasterGetTime
                 ' Each call frees the previous block and allocates a new one. The returned pointer
                 ' stays valid only until the next time request or Free.
                 If VSTTimeInfo_Ptr.ToInt64 <> 0 Then
@@ -335,7 +335,11 @@ Public Class VSTFx
         ' The library is loaded once per instance. After that, LibFilePath is ignored until Free
         ' resets ModuleHandle.
         If ModuleHandle = 0 Then
-            ModuleHandle = LoadLibrary(LibFilePath)
+            Try
+                ModuleHandle = LoadLibrary(LibFilePath)
+            Catch ex As TypeLoadException
+                ' No Windows loader (kernel32) on this system: the plug-in does not load.
+            End Try
         End If
         If ModuleHandle = 0 Then Return Nothing
         Dim pAddressOfFunctionToCall As IntPtr = GetProcAddress(ModuleHandle, MethodName)
@@ -494,6 +498,11 @@ Public Class VSTFx
         None = 0
         RequestData = 1
         WorkDirectlyWithBuffers = 2
+        PresetsPath_Fixed = 3
+        ' Channel effects and instruments work on the buffers they are given; an instrument has
+        ' no input to request.
+        ChannelFX = WorkDirectlyWithBuffers
+        Instrument = WorkDirectlyWithBuffers
     End Enum
 
     Private dbg_InvalidValueWarningDisplayed As Boolean = False
@@ -588,7 +597,7 @@ Public Class VSTFx
     End Function
 
     <System.ComponentModel.Browsable(True)> Public Info As New VST_INFO_Class
-    Private ModuleHandle As Int32
+    Private ModuleHandle As IntPtr
     Public TmpFilePath As String = System.IO.Path.GetTempFileName
     Public PresetsPath As String = ""
 
@@ -986,6 +995,7 @@ Public Class VSTFx
         ProgramInChunkFormat = -1
         NotEqual = 0
         Equal = 1
+        Identical = Equal
     End Enum
 
     ''' <summary>

@@ -84,7 +84,7 @@ Public Class WmaEncoder
         Dim CurPosition As Integer
 
         ' Copy from input stream to output through buffer
-        Dim count As Integer = BASS_ChannelGetData(wavStream, DataPtr.ToInt32, BufferSize)
+        Dim count As Integer = BASS_ChannelGetData(wavStream, DataPtr, BufferSize)
 
         ' -1 ends encoding, and both handles are freed here, so Encode must not be called after it
         ' returns True.
@@ -95,7 +95,7 @@ Public Class WmaEncoder
             Return True
         End If
 
-        BASSWMA.BASS_WMA_EncodeWrite(wmaStream, DataPtr.ToInt32, count) ' encode from buffer
+        BASSWMA.BASS_WMA_EncodeWrite(wmaStream, DataPtr, count) ' encode from buffer
 
         CurPosition = CInt(BASS_ChannelGetPosition(wavStream, 0))
         Dim TotalLength As Integer = CInt(BASS_ChannelGetLength(wavStream, 0))

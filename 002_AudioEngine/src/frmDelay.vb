@@ -28,6 +28,57 @@ Partial Public Class frmDelay
         LoadGFControls()
     End Sub
 
+    ''' <summary>
+    ''' The left channel's knobs sit under the left separator lines (x 16 to 216), the right
+    ''' channel's under the right ones (x 280 to 480), each 60 wide at a step of 70, and the link
+    ''' button between the two groups.
+    ''' </summary>
+    Private Sub LoadGFControls()
+        Me.GfControlContainer1.BackColor = Color.WhiteSmoke
+
+        Dim Rec As New Rectangle(16, 24, 60, 70)
+        Me.DelayTimeL.Rect = Rec
+        Rec.Offset(70, 0)
+        Me.DelayFeedBackL.Rect = Rec
+        Rec.Offset(70, 0)
+        Me.DelayMixL.Rect = Rec
+        Rec.X = 280
+        Me.DelayTimeR.Rect = Rec
+        Rec.Offset(70, 0)
+        Me.DelayFeedBackR.Rect = Rec
+        Rec.Offset(70, 0)
+        Me.DelayMixR.Rect = Rec
+        Me.LinkButton.Rect = New Rectangle(222, 47, 52, 24)
+
+        Me.DelayTimeL.MinValue = DrateRix.FxDelay.MinValues(0)
+        Me.DelayTimeL.MaxValue = DrateRix.FxDelay.MaxValues(0)
+        Me.DelayTimeL.FormatString = "#0"
+        Me.DelayFeedBackL.MinValue = DrateRix.FxDelay.MinValues(1)
+        Me.DelayFeedBackL.MaxValue = DrateRix.FxDelay.MaxValues(1)
+        Me.DelayFeedBackL.FormatString = "#0%"
+        Me.DelayMixL.MinValue = DrateRix.FxDelay.MinValues(2)
+        Me.DelayMixL.MaxValue = DrateRix.FxDelay.MaxValues(2)
+        Me.DelayMixL.FormatString = "#0%"
+        Me.DelayTimeR.MinValue = DrateRix.FxDelay.MinValues(3)
+        Me.DelayTimeR.MaxValue = DrateRix.FxDelay.MaxValues(3)
+        Me.DelayTimeR.FormatString = "#0"
+        Me.DelayFeedBackR.MinValue = DrateRix.FxDelay.MinValues(4)
+        Me.DelayFeedBackR.MaxValue = DrateRix.FxDelay.MaxValues(4)
+        Me.DelayFeedBackR.FormatString = "#0%"
+        Me.DelayMixR.MinValue = DrateRix.FxDelay.MinValues(5)
+        Me.DelayMixR.MaxValue = DrateRix.FxDelay.MaxValues(5)
+        Me.DelayMixR.FormatString = "#0%"
+
+        Me.GfControlContainer1.AddControl(Me.DelayTimeL)
+        Me.GfControlContainer1.AddControl(Me.DelayFeedBackL)
+        Me.GfControlContainer1.AddControl(Me.DelayMixL)
+        Me.GfControlContainer1.AddControl(Me.DelayTimeR)
+        Me.GfControlContainer1.AddControl(Me.DelayFeedBackR)
+        Me.GfControlContainer1.AddControl(Me.DelayMixR)
+        Me.GfControlContainer1.AddControl(Me.LinkButton)
+        Me.Loaded = True
+    End Sub
+
     '-------------------------------------
     '-------------- Graphics -------------
     '-------------------------------------

@@ -21,6 +21,34 @@ Public Class GFAuxPanel
 
     Public Event SettingsChanged(AuxID As Object)
 
+    Public Sub New()
+        MyBase.New()
+        ' Send levels run from -42 to +6 dB, the range of the send automation lane.
+        minLevel = -42
+        maxLevel = 6
+        ' Default size, read by the strip to stack the panels before they are added.
+        Rect = New Rectangle(0, 0, 102, 60)
+        BackBrush = New SolidBrush(Color.WhiteSmoke)
+
+        Dim SmallFont As New Font("Arial", 10, FontStyle.Regular, GraphicsUnit.Pixel)
+        lblTitle = New GFLabel
+        lblTitle.Rect = New Rectangle(3, 1, 96, 14)
+        lblTitle.Font = New Font("Arial", 11, FontStyle.Bold, GraphicsUnit.Pixel)
+        Pot = New GFPotCtrl
+        Pot.Rect = New Rectangle(4, 16, 28, 28)
+        lblLevel = New GFLabel
+        lblLevel.Rect = New Rectangle(34, 16, 64, 14)
+        lblLevel.TextAlign = ContentAlignment.MiddleRight
+        btnPRE = New GFButton("PRE", "Send before the channel fader")
+        btnPRE.Rect = New Rectangle(34, 31, 30, 14)
+        btnPRE.Font = SmallFont
+        btnMute = New GFButton("M", "Mute this send")
+        btnMute.Rect = New Rectangle(68, 31, 30, 14)
+        btnMute.Font = SmallFont
+        PanCtrl = New GFPanControl
+        PanCtrl.Rect = New Rectangle(4, 46, 94, 12)
+    End Sub
+
     Public Sub SetColor(ByVal Index As Integer)
         Pot.SetColorByIndex(Index)
     End Sub

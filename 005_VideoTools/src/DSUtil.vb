@@ -195,13 +195,13 @@ Public Class DSUtil
         Const CLSID_SystemDeviceEnum As String = "62BE5D10-60EB-11d0-BD3B-00A0C911CE86"
         Dim SystemDeviceEnumGuid As New Guid(CLSID_SystemDeviceEnum)
 
-        pDevEnum = Activator.CreateInstance(Type.GetTypeFromCLSID(SystemDeviceEnumGuid))
+        pDevEnum = New CreateDevEnum
         pDevEnum.CreateClassEnumerator(compType, pEnum, 0)
 
         Do While pEnum.Next(1, pMoniker, followPtr) = S_OK
             list.Add(New CompressorContainer(pMoniker(0), compType))
         Loop
-        Marshal.ReleaseComObject(pDevEnum)
+        If Marshal.IsComObject(pDevEnum) Then Marshal.ReleaseComObject(pDevEnum)
         Return list
     End Function
 
@@ -575,7 +575,7 @@ Public Class DSUtil
 
 
         ' Only the graph is released. The format block behind VideoFormat is owned by the caller.
-        Marshal.ReleaseComObject(oFilterGraph)
+        If Marshal.IsComObject(oFilterGraph) Then Marshal.ReleaseComObject(oFilterGraph)
         Return hr
 
     End Function

@@ -202,7 +202,7 @@ Public Class WMUtil
                 wWidth = vih.TargetRect.Width
                 wHeight = vih.TargetRect.Height
 
-                Runtime.InteropServices.Marshal.ReleaseComObject(pStreamConfig)
+                If Runtime.InteropServices.Marshal.IsComObject(pStreamConfig) Then Runtime.InteropServices.Marshal.ReleaseComObject(pStreamConfig)
 
                 Return True
             End If

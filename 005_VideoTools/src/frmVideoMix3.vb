@@ -304,7 +304,7 @@ Public Class frmVideoMix3
         Loop
         imc.Stop()
 
-        Marshal.ReleaseComObject(fg)
+        If Marshal.IsComObject(fg) Then Marshal.ReleaseComObject(fg)
         ' EndWriting finishes the output file, after the graph has been stopped and released.
         pWriter.EndWriting()
         Me.ProgressBar1.Visible = False
@@ -555,7 +555,7 @@ Public Class frmVideoMix3
 
                 pWMWriter.WriteSample(ConnectionIndex, CurSampleTime, 0, samp)
 
-                Marshal.ReleaseComObject(samp)
+                If Marshal.IsComObject(samp) Then Marshal.ReleaseComObject(samp)
 
 
                 ' Timestamps are synthetic and ignore the grabber's SampleTime. Each written frame
@@ -587,7 +587,7 @@ Public Class frmVideoMix3
 
                     ' Stride is the buffer's upper bound divided by the height. For 640x480 RGB24
                     ' this is 921600 \ 480 = 1920.
-                    Dim b As New Bitmap(srcWidth, srcHeight, Buffer.GetUpperBound(0) \ srcHeight, System.Drawing.Imaging.PixelFormat.Format24bppRgb, pin.AddrOfPinnedObject)
+                    Dim b As Bitmap = New Bitmap(srcWidth, srcHeight, Buffer.GetUpperBound(0) \ srcHeight, System.Drawing.Imaging.PixelFormat.Format24bppRgb, pin.AddrOfPinnedObject).Clone(New Rectangle(0, 0, srcWidth, srcHeight), System.Drawing.Imaging.PixelFormat.Format24bppRgb)
                     ' Bottom-up frames are flipped so the preview is upright; top-down frames
                     ' already are.
                     If Not Flip Then
@@ -704,7 +704,7 @@ Public Class frmVideoMix3
             CurSample.GetBuffer(lpData)
             ' With no decodable stream the chunk is zero-filled silence.
             If stream = 0 Then
-                ZeroMemory(lpData, BytesPerFrame)
+                Marshal.Copy(New Byte(BytesPerFrame - 1) {}, 0, lpData, BytesPerFrame)
             Else
                 BassPrepareBuffer()
 
@@ -715,7 +715,7 @@ Public Class frmVideoMix3
             CurSample.SetLength(BytesPerFrame)
 
             pWMWriter.WriteSample(ConnectionIndex, CurSampleTime, 0, CurSample)
-            Marshal.ReleaseComObject(CurSample)
+            If Marshal.IsComObject(CurSample) Then Marshal.ReleaseComObject(CurSample)
 
             CurSampleTime += AvgTimePerFrame
             ' Counts output sample frames, which the resampling path converts back to a source

@@ -219,8 +219,9 @@ Namespace AudioEngine.Bass
     End Class
 
     ''' <summary>
-    ''' A recording channel of the stand-in input device: it delivers silence at the real rate, from
-    ''' the moment recording starts. As with the library, at most two seconds wait unread.
+    ''' A recording channel of the stand-in input device: it delivers silence at the real rate, one
+    ''' device period (BassDevice.PeriodMS) at a time from the moment recording starts. As with the
+    ''' library, at most two seconds wait unread.
     ''' </summary>
     Friend Class RecordChannel
         Inherits BassChannel
@@ -237,7 +238,8 @@ Namespace AudioEngine.Bass
 
         Public Overrides Function Available() As Integer
             SyncLock SyncRoot
-                Dim recorded As Long = CLng(Math.Floor(Clock.Elapsed.TotalSeconds * Freq)) * FrameBytes
+                Dim periods As Long = Clock.ElapsedMilliseconds \ BassDevice.PeriodMS
+                Dim recorded As Long = periods * BassDevice.PeriodMS * Freq \ 1000 * FrameBytes
                 Dim waiting As Long = recorded - Dropped - Taken
                 If waiting > MaxWaitingBytes Then
                     Dropped += waiting - MaxWaitingBytes

@@ -19,4 +19,15 @@ Namespace UndoState
         MultipleChannels
     End Enum
 
+    ''' <summary>
+    ''' TypeID of a SignalSettings undo step: which control of the channel strip changed, so that
+    ''' repeated changes of one control fold into one step (the strip controllers pass the same
+    ''' numbers).
+    ''' </summary>
+    Public Enum Audio_Channel_MixerSubSectionENUM
+        Volume = 1
+        Pan = 2
+        Trim = 3
+    End Enum
+
 End Namespace

@@ -383,6 +383,44 @@ Namespace ASIO
     End Function
 
     ''' <summary>
+    ''' Set info.channel and info.isInput first; the driver fills the rest, its name into the
+    ''' 32-character field that Init sizes.
+    ''' </summary>
+    Public Function ASIOGetChannelInfo(ByVal this As IntPtr, ByRef info As ASIOChannelInfo) As ASIOError
+        If info.name Is Nothing Then info.Init()
+        Return Me.pvgetChannelInfo.Invoke(this, info)
+    End Function
+
+    ''' <summary>
+    ''' Hands the first numChannels entries of bufferInfos to the driver, with the callback record
+    ''' built from the four callback fields, and copies back the buffer addresses the driver fills
+    ''' in. The record stays allocated while the driver may call it; ASIOExit frees it.
+    ''' </summary>
+    Public Function ASIOCreateBuffers(ByVal this As IntPtr, ByVal bufferInfos() As ASIOBufferInfo, ByVal numChannels As Integer, ByVal bufferSize As Integer) As ASIOError
+        Dim cb As CallbackAddress_Struct
+        cb.c1 = Marshal.GetFunctionPointerForDelegate(Me.bufferSwitch)
+        cb.c2 = Marshal.GetFunctionPointerForDelegate(Me.sampleRateDidChange)
+        cb.c3 = Marshal.GetFunctionPointerForDelegate(Me.asioMessage)
+        cb.c4 = Marshal.GetFunctionPointerForDelegate(Me.bufferSwitchTimeInfo)
+        If Me.Callbacks <> IntPtr.Zero Then Marshal.FreeHGlobal(Me.Callbacks)
+        Me.Callbacks = Marshal.AllocHGlobal(Marshal.SizeOf(GetType(CallbackAddress_Struct)))
+        Marshal.StructureToPtr(cb, Me.Callbacks, False)
+        Me.globalPtr1 = Me.Callbacks
+
+        Dim infoSize As Integer = Marshal.SizeOf(GetType(ASIOBufferInfo))
+        Dim infosPtr As IntPtr = Marshal.AllocHGlobal(infoSize * numChannels)
+        For i As Integer = 0 To numChannels - 1
+            Marshal.StructureToPtr(bufferInfos(i), infosPtr + i * infoSize, False)
+        Next
+        Dim err As ASIOError = Me.pvcreateBuffers.Invoke(this, infosPtr, numChannels, bufferSize, Me.Callbacks)
+        For i As Integer = 0 To numChannels - 1
+            bufferInfos(i) = CType(Marshal.PtrToStructure(infosPtr + i * infoSize, GetType(ASIOBufferInfo)), ASIOBufferInfo)
+        Next
+        Marshal.FreeHGlobal(infosPtr)
+        Return err
+    End Function
+
+    ''' <summary>
     ''' Checks a size against the limits read in ASIOInit. Returns False before a successful
     ''' ASIOInit, because the maximum is still 0 then.
     ''' </summary>
@@ -429,7 +467,7 @@ Namespace ASIO
     ''' Reordering any line here calls the wrong driver function.
     ''' </summary>
     Private Sub InitDelegates()
-        Dim vTablePtr As Int32 = Marshal.ReadInt32(Me.QueriedPointer, 0)
+        Dim vTablePtr As IntPtr = Marshal.ReadIntPtr(Me.QueriedPointer, 0)
         Dim vTableArray(31 - 1) As IntPtr ' we need 24 entries count from 0
         Marshal.Copy(CType(vTablePtr, IntPtr), vTableArray, 0, 24)
 

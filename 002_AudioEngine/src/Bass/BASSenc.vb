@@ -94,13 +94,17 @@ Friend Module BASSenc
     Public Sub ENCODENOTIFYPROC(ByVal handle As Integer, ByVal status As Integer, ByVal user As Integer)
     End Sub
 
-	Public Declare Function BASS_Encode_GetVersion Lib "bassenc.dll" () As Integer
+	Public Function BASS_Encode_GetVersion() As Integer
+		Return BassEncModule.BASS_Encode_GetVersion()
+	End Function
 
 	Public Declare Function BASS_Encode_Start Lib "bassenc.dll" (ByVal chan As Integer, ByVal cmdline As String, ByVal flags As Integer, ByVal proc As Integer, ByVal user As Integer) As Integer
 	Public Declare Function BASS_Encode_StartLimit Lib "bassenc.dll" (ByVal chan As Integer, ByVal cmdline As String, ByVal flags As Integer, ByVal proc As Integer, ByVal user As Integer, ByVal limit As Integer) As Integer
 	Public Declare Function BASS_Encode_AddChunk Lib "bassenc.dll" (ByVal handle As Integer, ByVal id As String, ByVal buffer As Integer, ByVal length As Integer) As Integer
 	Public Declare Function BASS_Encode_IsActive Lib "bassenc.dll" (ByVal chan As Integer) As Integer
-	Public Declare Function BASS_Encode_Stop Lib "bassenc.dll" (ByVal chan As Integer) As Integer
+	Public Function BASS_Encode_Stop(ByVal chan As Integer) As Integer
+		Return BassEncModule.BASS_Encode_Stop(chan)
+	End Function
 	Public Declare Function BASS_Encode_SetPaused Lib "bassenc.dll" (ByVal chan As Integer, ByVal paused As Integer) As Integer
 	Public Declare Function BASS_Encode_Write Lib "bassenc.dll" (ByVal handle As Integer, ByVal buffer As Integer, ByVal length As Integer) As Integer
 	Public Declare Function BASS_Encode_SetNotify Lib "bassenc.dll" (ByVal handle As Integer, ByVal proc As Integer, ByVal user As Integer) As Integer
@@ -110,7 +114,9 @@ Friend Module BASSenc
 	''' <summary>
 	''' ByRef passes the address of the caller's structure, not a copy of its fields.
 	''' </summary>
-	Public Declare Function BASS_Encode_StartACMFile Lib "bassenc.dll" (ByVal chan As Integer, ByRef form As WAVEFORMATEX, ByVal flags As Integer, ByVal filename As String) As Integer
+	Public Function BASS_Encode_StartACMFile(ByVal chan As Integer, ByRef form As WAVEFORMATEX, ByVal flags As Integer, ByVal filename As String) As Integer
+		Return BassEncModule.BASS_Encode_StartACMFile(chan, form.wCompFormatTag, form.nChannels, form.nSamplesPerSec, form.wBitsPerSample, flags, filename)
+	End Function
 	Public Declare Function BASS_Encode_CastInit Lib "bassenc.dll" (ByVal handle As Integer, ByVal server As String, ByVal pass As String, ByVal content As String, ByVal name As String, ByVal url As String, ByVal genre As String, ByVal desc As String, ByVal headers As String, ByVal bitrate As Integer, ByVal pub As Integer) As Integer
 	Public Declare Function BASS_Encode_CastSetTitle Lib "bassenc.dll" (ByVal handle As Integer, ByVal title As String, ByVal url As String) As Integer
 	Public Declare Function BASS_Encode_CastGetStats Lib "bassenc.dll" (ByVal handle As Integer, ByVal stype As Integer, ByVal pass As String) As Integer

@@ -184,7 +184,7 @@ Public Class FxAmpSim
 
             If Info.HasEditor <> True Then
                 'Create new generic plugin interface
-                wEditorForm = New GUIControls.frmVSTHolder
+                wEditorForm = New frmVSTHolder
                 wEditorForm.VST = Me
                 wEditorForm.CreateGUI(Me)
             End If
@@ -424,6 +424,11 @@ Public Class FxAmpSim
             Return ParamValues(Index)
         End Get
     End Property
+
+    'Param Value - normalized, 0.0 to 1.0
+    Public Function Program_GetParameter(ByVal Index As Integer) As Single
+        Return ParamValues(Index)
+    End Function
 
     'Program Name
     Public Overrides ReadOnly Property Program_GetProgramName(ByVal Index As Integer) As String
