@@ -203,7 +203,7 @@ Public Class Recorder
             ' Rounds the skip down to whole frames, so writing always resumes on a frame boundary.
             ' For example, 10.5 samples of latency at 4 bytes per frame is 42 bytes, and 42 \ 4 *
             ' 4 gives 40.
-            fwriter.BytesToSkip = CInt(CLng((wLatencySamples + fwriter.InputDeviceLatencyMS * AE.SampleRate / 1000) * BytesPerSample) \ BytesPerSample * BytesPerSample)
+            fwriter.BytesToSkip = CInt((CLng((wLatencySamples + fwriter.InputDeviceLatencyMS * AE.SampleRate / 1000) * BytesPerSample) \ BytesPerSample) * BytesPerSample)
             fwriter.Start()
             fwriter.Enabled = True
         Next

@@ -89,9 +89,11 @@ Public Class GFPanControl
             .FillRectangle(BackBrush, Rect)
             Dim CenterX As Integer = Rect.X + Rect.Width \ 2
             Dim ValueX As Integer = Rect.X + CInt((wValue + 1) / 2 * Rect.Width)
-            Using PathBrush As New SolidBrush(SomePathColor)
-                .FillRectangle(PathBrush, Math.Min(CenterX, ValueX), Rect.Y + 2, Math.Abs(ValueX - CenterX) + 1, Rect.Height - 4)
-            End Using
+            If ValueX <> CenterX Then
+                Using PathBrush As New SolidBrush(SomePathColor)
+                    .FillRectangle(PathBrush, Math.Min(CenterX, ValueX), Rect.Y + 2, Math.Abs(ValueX - CenterX), Rect.Height - 4)
+                End Using
+            End If
             ' Centre marks at the top and bottom edges, clear of the text.
             .DrawLine(Pens.Gray, CenterX, Rect.Y, CenterX, Rect.Y + 2)
             .DrawLine(Pens.Gray, CenterX, Rect.Bottom - 3, CenterX, Rect.Bottom - 1)

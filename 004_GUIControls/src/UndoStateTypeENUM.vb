@@ -5,8 +5,4 @@ Public Enum UndoStateTypeENUM
     AuxList
     FxList
     SignalSettings
-    ''' <summary>
-    ''' Same value as the host's own ChannelSettings undo type, so a conversion between the two keeps it.
-    ''' </summary>
-    ChannelSettings = 100
 End Enum

@@ -91,4 +91,20 @@ Public Class Util
 
     End Function
 
+    ''' <summary>
+    ''' A Bitmap copied from RGB24 rows at Scan0. libgdiplus reads a Format24bppRgb bitmap made over
+    ''' a caller's Scan0 as 32 bits per pixel, so the rows are copied in through LockBits.
+    ''' </summary>
+    Public Shared Function BitmapFromRGB24(ByVal Width As Integer, ByVal Height As Integer, ByVal Stride As Integer, ByVal Scan0 As IntPtr) As Bitmap
+        Dim b As New Bitmap(Width, Height, Imaging.PixelFormat.Format24bppRgb)
+        Dim data As Imaging.BitmapData = b.LockBits(New Rectangle(0, 0, Width, Height), Imaging.ImageLockMode.ReadWrite, Imaging.PixelFormat.Format24bppRgb)
+        Dim row(Width * 3 - 1) As Byte
+        For y As Integer = 0 To Height - 1
+            Runtime.InteropServices.Marshal.Copy(New IntPtr(Scan0.ToInt64 + CLng(y) * Stride), row, 0, row.Length)
+            Runtime.InteropServices.Marshal.Copy(row, 0, New IntPtr(data.Scan0.ToInt64 + CLng(y) * data.Stride), row.Length)
+        Next
+        b.UnlockBits(data)
+        Return b
+    End Function
+
 End Class

@@ -901,7 +901,7 @@ Partial Public Class frmVideoExtract
                             Marshal.Copy(pBuffer, Buffer, 0, BufferLen)
                         End If
                         Dim hnd As GCHandle = GCHandle.Alloc(Buffer, GCHandleType.Pinned)
-                        Dim Snap As Bitmap = New Bitmap(Width, Height, Buffer.GetUpperBound(0) \ Height, System.Drawing.Imaging.PixelFormat.Format24bppRgb, hnd.AddrOfPinnedObject).Clone(New Rectangle(0, 0, Width, Height), System.Drawing.Imaging.PixelFormat.Format24bppRgb)
+                        Dim Snap As Bitmap = Util.BitmapFromRGB24(Width, Height, Buffer.GetUpperBound(0) \ Height, hnd.AddrOfPinnedObject)
                         ' RGB24 data with a positive height is stored bottom-up, while a Bitmap
                         ' over scan0 reads top-down. So the image is flipped unless the header
                         ' height was negative.
@@ -974,7 +974,7 @@ Partial Public Class frmVideoExtract
             SyncLock Lock
                 If ValidData Then
                     Dim hnd As GCHandle = GCHandle.Alloc(Buffer, GCHandleType.Pinned)
-                    Dim Image As Bitmap = New Bitmap(Width, Height, Buffer.GetUpperBound(0) \ Height, System.Drawing.Imaging.PixelFormat.Format24bppRgb, hnd.AddrOfPinnedObject).Clone(New Rectangle(0, 0, Width, Height), System.Drawing.Imaging.PixelFormat.Format24bppRgb)
+                    Dim Image As Bitmap = Util.BitmapFromRGB24(Width, Height, Buffer.GetUpperBound(0) \ Height, hnd.AddrOfPinnedObject)
                     If Flip = False Then
                         Image.RotateFlip(RotateFlipType.RotateNoneFlipY)
                     End If

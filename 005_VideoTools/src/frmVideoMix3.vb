@@ -587,7 +587,7 @@ Public Class frmVideoMix3
 
                     ' Stride is the buffer's upper bound divided by the height. For 640x480 RGB24
                     ' this is 921600 \ 480 = 1920.
-                    Dim b As Bitmap = New Bitmap(srcWidth, srcHeight, Buffer.GetUpperBound(0) \ srcHeight, System.Drawing.Imaging.PixelFormat.Format24bppRgb, pin.AddrOfPinnedObject).Clone(New Rectangle(0, 0, srcWidth, srcHeight), System.Drawing.Imaging.PixelFormat.Format24bppRgb)
+                    Dim b As Bitmap = Util.BitmapFromRGB24(srcWidth, srcHeight, Buffer.GetUpperBound(0) \ srcHeight, pin.AddrOfPinnedObject)
                     ' Bottom-up frames are flipped so the preview is upright; top-down frames
                     ' already are.
                     If Not Flip Then

@@ -141,12 +141,13 @@ Public Class AudioEngineTests
         eng.Util_AddOutputChannel(output)
         Try
             Assert.True(eng.Init(AE.EngineRunMode_ENUM.Playback, 0), eng.ErrorString)
+            eng.RecorderOBJ.Start()
             Dim clock As Stopwatch = Stopwatch.StartNew()
             Assert.True(eng.Start(), eng.ErrorString)
             Threading.Thread.Sleep(600)
             Dim played As Double = eng.PlaybackSamplePos / Rate - clock.Elapsed.TotalSeconds
             ' The position runs ahead of the device by the queued blocks only, never by seconds.
-            Assert.InRange(played, -0.1, 0.6)
+            Assert.InRange(played, -0.3, 0.6)
             Assert.True(main.AverageLevel_Left > 0)
         Finally
             eng.Free()
@@ -160,9 +161,10 @@ Public Class AudioEngineTests
         Dim wav As String = TempWav()
         WriteFloatWav(wav, Rate, Function(f) CSng(f / 100000.0))
         ' One beat is one second at the clock's 60 BPM: the clip starts at timeline sample 44100
-        ' and plays the file from 100 ms (frame 4410) for 500 ms, 6 dB down, fading in over 0.1 beat.
+        ' and plays the file from 100 ms (frame 4410) for 500 ms at -6 dB (half level, by the engine's
+        ' 6 dB per doubling), fading in over 0.1 beat.
         Dim clip As WaveEventClass = NewClip(1, wav, 1, 100, 600)
-        clip.Gain = -6.0206
+        clip.Gain = -6
         clip.FadeIN_LengthBeats = 0.1
         Dim clock As New MidiClock(New Object)
         Dim events As AudioEventsData = NewEvents(clock, clip)

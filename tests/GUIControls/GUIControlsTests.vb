@@ -223,13 +223,20 @@ Public Class GUIControlsTests
 #End Region
 
 #Region "Insert panel"
+    ''' <summary>
+    ''' Three inserts in a panel inside a GFPanel, as the strip holds it: the container then hands a
+    ''' release to the pressed panel and again along the tree under the pointer.
+    ''' </summary>
     Private Shared Function NewInsertPanel(ByVal con As TestContainer) As GFInsertPanel
+        Dim Area As New GFPanel
+        Area.Rect = New Rectangle(5, 5, 200, 150)
+        con.AddControl(Area)
         Dim Panel As New GFInsertPanel
-        Panel.Rect = New Rectangle(10, 10, 100, 100)
+        Panel.Rect = New Rectangle(5, 5, 100, 100)
         For Each Name As String In {"Eq", "Compressor", "Reverb"}
             Panel.InsertList.Add(New GFInsertPanel.InsertObj(Name, "id-" & Name, False))
         Next
-        con.AddControl(Panel)
+        Area.AddControl(Panel)
         Return Panel
     End Function
 
@@ -285,6 +292,38 @@ Public Class GUIControlsTests
         con.ClickAt(Panel.Rect.X + 60, Panel.Rect.Y + 3 * Row + 5, MouseButtons.Right)
         Assert.Equal(1, WorkArea)
         Assert.Single(Menus)
+    End Sub
+#End Region
+
+#Region "Track settings strip"
+    <Fact>
+    Public Sub TrackEditSettings_ModeButtonCycles_SizeButtonsReportTheirSize()
+        Dim con As New TestContainer
+        Dim Strip As New GFTrackEditSettingsCtrl
+        Strip.Rect = New Rectangle(0, 0, 66, 60)
+        con.AddControl(Strip)
+        Strip.SetEditMode(GFTrackEditSettingsCtrl.EditModeENUM.Locked)
+        Dim Modes As New List(Of GFTrackEditSettingsCtrl.EditModeENUM)
+        Dim Sizes As New List(Of GFTrackEditSettingsCtrl.NewSizeEnum)
+        Dim Clicks As Integer
+        AddHandler Strip.ChangeEditMode, Sub(s, m) Modes.Add(m)
+        AddHandler Strip.ChangeViewSize, Sub(s, n) Sizes.Add(n)
+        AddHandler Strip.Clicked, Sub(s, b) Clicks += 1
+
+        Dim Buttons As List(Of GFButton) = Strip.GetChildControls().OfType(Of GFButton)().ToList()
+        ' After Locked the mode comes round to Auto, then Events.
+        Dim ModeButton As GFButton = Buttons.Single(Function(b) b.Text = "Locked")
+        con.ClickAt(Center(ModeButton).X, Center(ModeButton).Y, MouseButtons.Left)
+        con.ClickAt(Center(ModeButton).X, Center(ModeButton).Y, MouseButtons.Left)
+        Assert.Equal({GFTrackEditSettingsCtrl.EditModeENUM.Auto, GFTrackEditSettingsCtrl.EditModeENUM.Events}, Modes.ToArray())
+        ' The buttons S, M, L, H stand for the sizes in that order.
+        Dim Large As GFButton = Buttons.Single(Function(b) b.Text = "L")
+        con.ClickAt(Center(Large).X, Center(Large).Y, MouseButtons.Left)
+        Assert.Equal(GFTrackEditSettingsCtrl.NewSizeEnum.Large, Sizes.Single())
+        Assert.Equal(0, Clicks)
+
+        con.ClickAt(Strip.Rect.X + 33, Strip.Rect.Bottom - 4, MouseButtons.Left)
+        Assert.Equal(1, Clicks)
     End Sub
 #End Region
 

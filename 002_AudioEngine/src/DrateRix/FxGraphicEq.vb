@@ -46,6 +46,13 @@ Public Class FxGraphicEq
 	''' </summary>
 	Const Params_HiCut_Frequency = 13
 	Const Params_Gain = 14
+	''' <summary>
+	''' The names the project importer gives the first two parameter indices.
+	''' </summary>
+	Public Enum FxGraphicEQParameters
+		fWidth_Param = 0
+		mMode_Param = 1
+	End Enum
 
 #End Region
 
