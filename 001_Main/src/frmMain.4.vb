@@ -1,7 +1,7 @@
 Imports System.Math
 Imports System.IO
 Imports AudioEngine
-Imports EffectMixControl.EffectPanel
+Imports Main.GFEffectPanel
 Imports DirectShowLib
 
 Partial Public Class frmMain

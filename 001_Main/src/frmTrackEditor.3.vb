@@ -2,7 +2,7 @@ Imports System.Threading
 Imports System.Runtime.InteropServices
 Imports System.IO
 Imports AudioEngine
-Imports CustomDialogs
+Imports Main
 Imports GUIControls
 Imports Main.GlobalModule
 

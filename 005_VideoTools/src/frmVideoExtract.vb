@@ -957,7 +957,7 @@ Partial Public Class frmVideoExtract
 
             ' Names are SavePath\FilePrefix + shot number + ".jpg". An unset prefix adds nothing,
             ' and existing files with the same name are overwritten.
-            wNew.Save(SavePath & "\" & FilePrefix & Number & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+            wNew.Save(SavePath & System.IO.Path.DirectorySeparatorChar & FilePrefix & Number & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
             Me.LastShot = Number
 
         End Sub

@@ -192,8 +192,7 @@ Partial Class frmVideoMix
         '
         'frmVideoMix
         '
-        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
-        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.ClientSize = New System.Drawing.Size(630, 406)
         Me.Controls.Add(Me.btnPreview)
         Me.Controls.Add(Me.btnStart)

@@ -1,0 +1,263 @@
+Imports System.Text
+Imports VideoTools
+
+''' <summary>
+''' VideoTools' two jobs through its forms as mainModule shows them (LoadParameters, then ShowDialog
+''' with the options that start and close them), on small AVI, WAV and BMP files that each test
+''' writes: extract (snapshots and sound) and encode (picture plus sound into a video).
+''' </summary>
+Public Class VideoToolsTests
+    Implements IDisposable
+
+    Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+
+    Public Sub New()
+        Directory.CreateDirectory(Folder)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(Folder, True)
+    End Sub
+
+#Region "Test files"
+    ''' <summary>
+    ''' Writes an uncompressed AVI: Frames RGB24 frames of 8x6 pixels, FrameSecs apart, and the sound
+    ''' (Bits-bit PCM, stereo at 8000 Hz) split over the frames.
+    ''' </summary>
+    Private Function WriteAvi(ByVal Name As String, ByVal Frames As Integer, ByVal FrameSecs As Double, ByVal Bits As Short, ByVal Sound As Byte()) As String
+        Dim file As String = Path.Combine(Folder, Name)
+        Dim blockAlign As Short = CShort(2 * Bits \ 8)
+        Dim ms As New MemoryStream
+        Dim w As New BinaryWriter(ms)
+        Dim chunk = Sub(id As String, data As Byte())
+                        w.Write(Encoding.ASCII.GetBytes(id)) : w.Write(data.Length) : w.Write(data)
+                        If data.Length Mod 2 = 1 Then w.Write(CByte(0))
+                    End Sub
+        Dim list = Sub(type As String, body As Action)
+                       w.Write(Encoding.ASCII.GetBytes("LIST"))
+                       Dim sizePos As Long = ms.Position
+                       w.Write(0) : w.Write(Encoding.ASCII.GetBytes(type))
+                       body()
+                       Dim endPos As Long = ms.Position
+                       ms.Position = sizePos : w.Write(CInt(endPos - sizePos - 4)) : ms.Position = endPos
+                   End Sub
+        Dim strh = Function(type As String, scale As Integer, rate As Integer) As Byte()
+                       Dim b As New MemoryStream
+                       Dim bw As New BinaryWriter(b)
+                       bw.Write(Encoding.ASCII.GetBytes(type)) : bw.Write(New Byte(15) {}) : bw.Write(scale) : bw.Write(rate)
+                       bw.Write(New Byte(27) {})
+                       Return b.ToArray()
+                   End Function
+        w.Write(Encoding.ASCII.GetBytes("RIFF")) : w.Write(0) : w.Write(Encoding.ASCII.GetBytes("AVI "))
+        list("hdrl", Sub()
+                         chunk("avih", New Byte(55) {})
+                         If Frames > 0 Then
+                             list("strl", Sub()
+                                              chunk("strh", strh("vids", CInt(FrameSecs * 1000), 1000))
+                                              Dim bih As New MemoryStream
+                                              Dim bb As New BinaryWriter(bih)
+                                              bb.Write(40) : bb.Write(8) : bb.Write(6) : bb.Write(1S) : bb.Write(24S) : bb.Write(New Byte(23) {})
+                                              chunk("strf", bih.ToArray())
+                                          End Sub)
+                         End If
+                         list("strl", Sub()
+                                          chunk("strh", strh("auds", blockAlign, 8000 * blockAlign))
+                                          Dim wfx As New MemoryStream
+                                          Dim wb As New BinaryWriter(wfx)
+                                          wb.Write(1S) : wb.Write(2S) : wb.Write(8000) : wb.Write(8000 * blockAlign) : wb.Write(blockAlign) : wb.Write(Bits)
+                                          chunk("strf", wfx.ToArray())
+                                      End Sub)
+                     End Sub)
+        list("movi", Sub()
+                         Dim parts As Integer = Math.Max(1, Frames)
+                         Dim per As Integer = (Sound.Length \ blockAlign \ parts) * blockAlign
+                         For i As Integer = 0 To parts - 1
+                             If Frames > 0 Then
+                                 Dim frame(24 * 6 - 1) As Byte
+                                 For p As Integer = 0 To frame.Length - 1 : frame(p) = CByte((p * 5 + i * 40) Mod 256) : Next
+                                 chunk("00db", frame)
+                             End If
+                             Dim size As Integer = If(i = parts - 1, Sound.Length - per * i, per)
+                             chunk(If(Frames > 0, "01wb", "00wb"), Sound.Skip(per * i).Take(size).ToArray())
+                         Next
+                     End Sub)
+        ms.Position = 4 : w.Write(CInt(ms.Length - 8))
+        IO.File.WriteAllBytes(file, ms.ToArray())
+        Return file
+    End Function
+
+    Private Shared Function Tone(ByVal Samples As Integer) As Short()
+        Return Enumerable.Range(0, Samples).Select(Function(i) CShort(Math.Sin(i / 10.0) * 8000 + (i Mod 7))).ToArray()
+    End Function
+
+    Private Shared Function ToBytes(ByVal Samples As Short()) As Byte()
+        Dim b(Samples.Length * 2 - 1) As Byte
+        Buffer.BlockCopy(Samples, 0, b, 0, b.Length)
+        Return b
+    End Function
+
+    Private Shared Function WavData(ByVal file As String, ByRef FormatTag As Short, ByRef Bits As Short) As Byte()
+        Dim b As Byte() = IO.File.ReadAllBytes(file)
+        FormatTag = BitConverter.ToInt16(b, 20)
+        Bits = BitConverter.ToInt16(b, 34)
+        Return b.Skip(44).Take(BitConverter.ToInt32(b, 40)).ToArray()
+    End Function
+
+    Private Function ExtractParameters(ByVal Source As String, ByVal IntervalSecs As Double, ByVal AudioOnly As Boolean) As vtParameters
+        Dim p As New vtParameters
+        p.Mode = vtParameters.ModeEnum.Extract
+        With p.ExtractOptions
+            .SourceVideo = Source
+            .SnapshotsFolder = Folder
+            .OutputAudioFile = Path.Combine(Folder, "sound.wav")
+            .FrameIntervalSecs = IntervalSecs
+            .SnapFilesPrefix = "AAAA-"
+            .ExtractAudioOnly = AudioOnly
+            .StartWhenLoaded = True
+            .CloseWhenFinished = True
+            .ReadOnlyTextBoxes = True
+        End With
+        Return p
+    End Function
+
+    Private Shared Sub RunExtract(ByVal p As vtParameters)
+        Dim frm As New frmVideoExtract
+        frm.LoadParameters(p)
+        frm.ShowDialog()
+    End Sub
+
+    Private Function Snaps() As Integer()
+        Return Directory.GetFiles(Folder, "AAAA-*.jpg").Select(Function(f) CInt(Path.GetFileNameWithoutExtension(f).Substring(5))).OrderBy(Function(n) n).ToArray()
+    End Function
+#End Region
+
+    <Fact>
+    Public Sub Extract_SavesOneSnapshotPerIntervalAndTheSound()
+        Dim sound As Byte() = ToBytes(Tone(2 * 8000 * 5))
+        Dim p As vtParameters = ExtractParameters(WriteAvi("clip.avi", 10, 0.5, 16, sound), 2, False)
+
+        RunExtract(p)
+
+        Assert.Equal(0, p.Result.ExitCode)
+        Assert.Equal(2, p.Result.TotalSnaps)
+        Assert.Equal(New Integer() {0, 1, 2}, Snaps())
+        Using snap As New Bitmap(Path.Combine(Folder, "AAAA-1.jpg"))
+            Assert.Equal(New Size(120, 80), snap.Size)
+        End Using
+        Dim tag, bits As Short
+        Assert.Equal(sound, WavData(p.ExtractOptions.OutputAudioFile, tag, bits))
+        Assert.Equal(1S, tag)
+    End Sub
+
+    <Fact>
+    Public Sub Extract_NumbersSnapshotsByIntervalAndSkipsIntervalsWithoutFrames()
+        ' Frames at 0, 2 and 4 s with a 0.5 s interval fall in intervals 0, 4 and 8.
+        Dim p As vtParameters = ExtractParameters(WriteAvi("slow.avi", 3, 2, 16, ToBytes(Tone(2 * 8000 * 6))), 0.5, False)
+
+        RunExtract(p)
+
+        Assert.Equal(New Integer() {0, 4, 8}, Snaps())
+        Assert.Equal(8, p.Result.TotalSnaps)
+    End Sub
+
+    <Fact>
+    Public Sub Extract_Writes24BitSoundAsFloat()
+        Dim samples As Integer() = {0, 4194304, -8388608, 8388607, -1, 123456}
+        Dim sound As Byte() = samples.SelectMany(Function(s) BitConverter.GetBytes(s).Take(3)).ToArray()
+        Dim p As vtParameters = ExtractParameters(WriteAvi("deep.avi", 0, 0, 24, sound), 2, True)
+
+        RunExtract(p)
+
+        Assert.Equal(0, p.Result.ExitCode)
+        Dim tag, bits As Short
+        Dim data As Byte() = WavData(p.ExtractOptions.OutputAudioFile, tag, bits)
+        Assert.Equal(3S, tag)
+        Assert.Equal(32S, bits)
+        Dim floats As Single() = Enumerable.Range(0, data.Length \ 4).Select(Function(i) BitConverter.ToSingle(data, i * 4)).ToArray()
+        Assert.Equal(samples.Select(Function(s) CSng(s / 8388608)).ToArray(), floats)
+    End Sub
+
+    <Fact>
+    Public Sub Extract_MissingSourceLeavesNonZeroExitCode()
+        Dim p As vtParameters = ExtractParameters(Path.Combine(Folder, "none.avi"), 2, False)
+        ' The missing source's message box is closed as soon as it shows.
+        Dim closer As New Timer With {.Interval = 100}
+        AddHandler closer.Tick, Sub() SendKeys.Send("{ENTER}")
+        closer.Start()
+
+        RunExtract(p)
+
+        closer.Stop()
+        Assert.NotEqual(0, p.Result.ExitCode)
+        Assert.Empty(Snaps())
+    End Sub
+
+    <Fact>
+    Public Sub Encode_PictureAndSoundGiveVideoOfTheSoundsLengthAndSavePlayChoice()
+        Dim picture As String = Path.Combine(Folder, "still.bmp")
+        Using b As New Bitmap(16, 12)
+            b.Save(picture, Imaging.ImageFormat.Bmp)
+        End Using
+        ' 1.5 s of stereo 44100 Hz sound, the profile's own format.
+        Dim sound As Byte() = ToBytes(Tone(2 * 44100 * 3 \ 2))
+        Dim wav As String = Path.Combine(Folder, "song.wav")
+        Using w As New BinaryWriter(IO.File.Create(wav))
+            w.Write(Encoding.ASCII.GetBytes("RIFF")) : w.Write(36 + sound.Length) : w.Write(Encoding.ASCII.GetBytes("WAVEfmt "))
+            w.Write(16) : w.Write(1S) : w.Write(2S) : w.Write(44100) : w.Write(44100 * 4) : w.Write(4S) : w.Write(16S)
+            w.Write(Encoding.ASCII.GetBytes("data")) : w.Write(sound.Length) : w.Write(sound)
+        End Using
+        Dim p As New vtParameters
+        p.Mode = vtParameters.ModeEnum.Encode
+        With p.EncodeOptions
+            .SourceVideo = picture
+            .SourceAudio = wav
+            .OutputFile = Path.Combine(Folder, "out.wmv")
+            .StartWhenLoaded = True
+            .CloseWhenFinished = True
+            .OptionPlayVideoFile = True
+        End With
+        p.Result.OptionPlayVideoFile = True
+
+        ' The profile that the program reads from "{AppExe}\WM Profiles", here from beside the tests.
+        WMUtil.Init()
+        Dim prx As String = IO.File.ReadAllText(Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "WM Profiles"), "*.prx")(0))
+        Dim profile As WindowsMediaLib.IWMProfile = Nothing
+        WMUtil.pManager.LoadProfileByData(prx, profile)
+        WMUtil.ProfileList.Add(New WMUtil.ProfileContainer(profile, prx))
+
+        ' frmEncodeFinished: the user unticks "Play video file" and clicks OK.
+        Dim answer As New Timer With {.Interval = 100}
+        AddHandler answer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms
+                                        Dim done As frmEncodeFinished = TryCast(f, frmEncodeFinished)
+                                        If done IsNot Nothing AndAlso done.CheckBox1.Checked Then
+                                            done.CheckBox1.Checked = False
+                                            done.OK_Button.PerformClick()
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+        answer.Start()
+        Dim frm As New frmVideoMix3
+        frm.LoadParameters(p)
+        frm.ShowDialog()
+        answer.Stop()
+
+        Assert.False(p.Result.OptionPlayVideoFile)
+        ' The output is an AVI of whole one-second frames of the picture, carrying the sound.
+        Dim avi As Byte() = IO.File.ReadAllBytes(p.EncodeOptions.OutputFile)
+        Assert.Equal("AVI ", Encoding.ASCII.GetString(avi, 8, 4))
+        Dim frames As Integer = 0
+        Dim audio As New List(Of Byte)
+        Dim pos As Integer = Encoding.ASCII.GetString(avi).IndexOf("movi") + 4
+        While Encoding.ASCII.GetString(avi, pos, 4) <> "idx1"
+            Dim size As Integer = BitConverter.ToInt32(avi, pos + 4)
+            If Encoding.ASCII.GetString(avi, pos, 4) = "00db" Then frames += 1 Else audio.AddRange(avi.Skip(pos + 8).Take(size))
+            pos += 8 + size + (size And 1)
+        End While
+        Assert.Equal(sound, audio.Take(sound.Length).ToArray())
+        Assert.Equal(frames * 44100 * 4, audio.Count)
+        Assert.InRange(frames, 2, 3)
+    End Sub
+
+End Class
