@@ -57,6 +57,18 @@ Public Class AudioChannel
             Return wType
         End Get
         Set(ByVal value As AudioChannelType)
+            ' An engine node made for another type (a loaded project adds each track as an input
+            ' channel first) is replaced by one in the engine list of the new type.
+            If AudioEngineChannel IsNot Nothing AndAlso value <> wType Then
+                With Project.AudioEngine
+                    .InputChannels.Remove(AudioEngineChannel)
+                    .SubGroupsChannels.Remove(AudioEngineChannel)
+                    .AuxiliarChannels.Remove(AudioEngineChannel)
+                    .MainChannels.Remove(AudioEngineChannel)
+                End With
+                wType = value
+                AudioEngineChannel = Project.Audio.Create_AE_AudioChannel(Me)
+            End If
             wType = value
             ' Only Input channels can record, so every other type hides the record button when its
             ' type is assigned.

@@ -111,10 +111,10 @@ Partial Public Class VSTManager
     ''' stripped. Any other path gets a blank VSTFx, which the caller must then load with LoadVST.
     ''' </summary>
     Public Shared Function GetVSTObj(ByVal dllVstPath As String, ByVal SampleRate As Integer, ByVal MidiClock As AudioEngine.MidiClock) As AudioEngine.VSTFx
-        If StrComp(Left(dllVstPath, "3"), "BRIRETO\", CompareMethod.Text) = 0 Then
-            Return DrateRix.FxList.GetNewFxObj(Replace(dllVstPath, "BRIRETO\", "", 1, -1, CompareMethod.Text), SampleRate, MidiClock)
-        ElseIf StrComp(Left(dllVstPath, "3"), "BRIRETO:", CompareMethod.Text) = 0 Then
-            Return DrateRix.FxList.GetNewFxObj(Replace(dllVstPath, "BRIRETO:", "", 1, -1, CompareMethod.Text), SampleRate, MidiClock)
+        If StrComp(Left(dllVstPath, "3"), "gf\", CompareMethod.Text) = 0 Then
+            Return DrateRix.FxList.GetNewFxObj(Replace(dllVstPath, "gf\", "", 1, -1, CompareMethod.Text), SampleRate, MidiClock)
+        ElseIf StrComp(Left(dllVstPath, "3"), "gf:", CompareMethod.Text) = 0 Then
+            Return DrateRix.FxList.GetNewFxObj(Replace(dllVstPath, "gf:", "", 1, -1, CompareMethod.Text), SampleRate, MidiClock)
         Else
             Return New VSTFx(SampleRate, MidiClock)
         End If
@@ -133,7 +133,7 @@ Partial Public Class VSTManager
                 .NonCompatible = False
                 ' The built-in prefix routes this path back to the built-in list in GetVSTObj and
                 ' GetVstInfo.
-                .Path = "BRIRETO\" & vstname
+                .Path = "gf\" & vstname
                 .Valid = True
 
                 .VstINFO = g.Info
@@ -223,7 +223,7 @@ jmp:
     Public Shared Function GetVstInfo(ByVal FilePath As String) As VstInfo
         ' Turns the ":" form into "\" to match paths stored by LoadDrateRix. The lookup ignores
         ' case and returns Nothing if no entry matches.
-        If StrComp(Left(FilePath, "3"), "BRIRETO:", CompareMethod.Text) = 0 Then FilePath = Replace(FilePath, "BRIRETO:", "BRIRETO\", 1, 1, CompareMethod.Text)
+        If StrComp(Left(FilePath, "3"), "gf:", CompareMethod.Text) = 0 Then FilePath = Replace(FilePath, "gf:", "gf\", 1, 1, CompareMethod.Text)
 
         For Each it In VSTList
             If StrComp(it.Path, FilePath, CompareMethod.Text) = 0 Then Return it

@@ -155,6 +155,8 @@ Public MustInherit Class GFControlClass
 							ex.Source + Chr(13) + Chr(10) + _
 							ex.StackTrace + Chr(13) + Chr(10) + Chr(13) + Chr(10)
 				End Try
+				' Not added to a container yet: Redraw and the other callers expect Nothing.
+				Return Nothing
 			End If
 
 			If TypeOf ParentControl Is GFControlContainer Then

@@ -37,6 +37,13 @@ Public Class ChannelsTests
             Assert.True(P.AudioChannel(AudioID).ShowRecordButton)
             Assert.False(P.AudioChannel(MusicID).ShowRecordButton)
             Assert.False(P.AudioChannel(SubID).ShowRecordButton)
+
+            ' A loaded project adds each track as a recording channel and then sets its type.
+            Dim Loaded As AudioChannel = P.AudioChannel(.AddNewAudioTrack())
+            Dim AsInput As AudioEngine.AudioChannel = Loaded.AudioEngineChannel
+            Loaded.Type = AudioChannel.AudioChannelType.SubGroup
+            Assert.Contains(Loaded.AudioEngineChannel, P.AudioEngine.SubGroupsChannels)
+            Assert.DoesNotContain(AsInput, P.AudioEngine.InputChannels)
         End With
     End Sub
 

@@ -26,7 +26,7 @@ Public Class StartFixture
     Public StartProject As ProjectClass
     Private Invoker As Control
     Private ReadOnly Answered As New HashSet(Of Form)
-    Private WithEvents Answering As Timer
+    Private WithEvents Answering As System.Windows.Forms.Timer
 
     Public Sub New()
         Dim Ready As New ManualResetEvent(False)
@@ -41,7 +41,7 @@ Public Class StartFixture
         UI.Start()
         Ready.WaitOne()
         Run(Sub()
-                Answering = New Timer With {.Interval = 100, .Enabled = True}
+                Answering = New System.Windows.Forms.Timer With {.Interval = 100, .Enabled = True}
                 Frm = New frmMain()
                 Frm.Show()
                 StartProject = Frm.Project

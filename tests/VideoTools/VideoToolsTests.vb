@@ -182,7 +182,11 @@ Public Class VideoToolsTests
         Dim p As vtParameters = ExtractParameters(Path.Combine(Folder, "none.avi"), 2, False)
         ' The missing source's message box is closed as soon as it shows.
         Dim closer As New Timer With {.Interval = 100}
-        AddHandler closer.Tick, Sub() SendKeys.Send("{ENTER}")
+        AddHandler closer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                        If f.GetType().Name.Contains("MessageBox") Then f.Close()
+                                    Next
+                                End Sub
         closer.Start()
 
         RunExtract(p)
@@ -220,7 +224,7 @@ Public Class VideoToolsTests
 
         ' The profile that the program reads from "{AppExe}\WM Profiles", here from beside the tests.
         WMUtil.Init()
-        Dim prx As String = IO.File.ReadAllText(Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "WM Profiles"), "*.prx")(0))
+        Dim prx As String = IO.File.ReadAllText(Directory.GetFiles(Path.Combine(Path.GetDirectoryName(GetType(VideoToolsTests).Assembly.Location), "WM Profiles"), "*.prx")(0))
         Dim profile As WindowsMediaLib.IWMProfile = Nothing
         WMUtil.pManager.LoadProfileByData(prx, profile)
         WMUtil.ProfileList.Add(New WMUtil.ProfileContainer(profile, prx))

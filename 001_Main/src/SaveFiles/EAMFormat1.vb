@@ -480,7 +480,7 @@ Startover:
             Dim sPath As String = sVst.dllPath
 
             If StrComp(Left(sPath, 3), "gf:") = 0 Then
-                sPath = Replace(sPath, "gf:", "BRIRETO\", 1, -1, CompareMethod.Text)
+                sPath = Replace(sPath, "gf:", "gf\", 1, -1, CompareMethod.Text)
             End If
 
 
