@@ -1,5 +1,7 @@
 Public Class TagReaderClass
-    Public Declare Function TAGS_Read Lib "tags.dll" (ByVal handle As Int32, ByVal fmt As String) As Int32
+    Public Shared Function TAGS_Read(ByVal handle As Int32, ByVal fmt As String) As IntPtr
+        Return AudioEngine.Bass.BassTags.TAGS_Read(handle, fmt)
+    End Function
 
     Public Declare Function TAGS_GetLastErrorDesc Lib "tags.dll" () As Int32
     Public Declare Function TAGS_GetVersion Lib "tags.dll" () As Int32
@@ -18,7 +20,7 @@ Public Class TagReaderClass
     Public Shared ThreadLock As New Object
     Public Sub New(ByVal FilePath As String)
         SyncLock ThreadLock
-            ChDrive(Util.GetAbsolutePath(GlobalSettings.DLLPath, False))
+            If IO.Path.VolumeSeparatorChar = ":"c Then ChDrive(Util.GetAbsolutePath(GlobalSettings.DLLPath, False))
             ChDir(Util.GetAbsolutePath(GlobalSettings.DLLPath, False))
             wStream = AudioEngine.Bass.BassModule.BASS_StreamCreateFileEX(0, FilePath, 0, 0, 2097152)
             If wStream = 0 Then Exit Sub
@@ -45,16 +47,16 @@ Public Class TagReaderClass
             Me.Composer = GetTag("%COMP")
             Me.Copyright = GetTag("%COPY")
 
-            ChDrive(Util.GetAbsolutePath(GlobalSettings.DLLPath, False))
+            If IO.Path.VolumeSeparatorChar = ":"c Then ChDrive(Util.GetAbsolutePath(GlobalSettings.DLLPath, False))
             ChDir(Util.GetAbsolutePath(GlobalSettings.DLLPath, False))
             AudioEngine.Bass.BassModule.BASS_StreamFree(wStream)
 
         End SyncLock
     End Sub
     Private Function GetTag(ByVal Tag As String) As String
-        Dim gRetPtr As Int32 = TAGS_Read(wStream, Tag)
-        If gRetPtr = 0 Then Return ""
-        Dim pPtr As System.IntPtr = New System.IntPtr(gRetPtr)
+        Dim gRetPtr As IntPtr = TAGS_Read(wStream, Tag)
+        If gRetPtr = IntPtr.Zero Then Return ""
+        Dim pPtr As System.IntPtr = gRetPtr
         Dim wRet As String = Runtime.InteropServices.Marshal.PtrToStringAnsi(pPtr)
         Return wRet
     End Function

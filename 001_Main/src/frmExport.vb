@@ -19,6 +19,9 @@ Public Class frmExport
     Private Working As Boolean
 
     Private Sub frmExport_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+        ' The result is set only after Working is cleared, because setting DialogResult closes the
+        ' window and FormClosing refuses while Working is set.
+        Dim Result As DialogResult = DialogResult.Cancel
         Working = True
         Application.DoEvents()
 
@@ -31,22 +34,20 @@ Public Class frmExport
                     ProgressBar1.Value = FixBound(CInt(CurPercentage * 100), 0, 100)
                     Application.DoEvents()
                 Loop
-                Me.DialogResult = DialogResult.OK
+                Result = DialogResult.OK
             Else
                 lblStatus.Text = "Exporting..."
                 ' Start renders the whole project before it returns, reporting through UpdateStatus.
                 If AudioEngineOBJ.Start() Then
-                    Me.DialogResult = DialogResult.OK
+                    Result = DialogResult.OK
                 Else
                     MsgBox("Error: " & AudioEngineOBJ.ErrorString, MsgBoxStyle.Exclamation, "Export")
-                    Me.DialogResult = DialogResult.Cancel
                 End If
             End If
         Finally
             Working = False
+            Me.DialogResult = Result
         End Try
-
-        Me.Close()
     End Sub
 
     Private Sub FastBounceObj_UpdateStatus(ByVal Percentage As Integer) Handles FastBounceObj.UpdateStatus

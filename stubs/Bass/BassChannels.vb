@@ -83,6 +83,26 @@ Namespace AudioEngine.Bass
             TotalFrames = reader.Length \ reader.WaveFormat.BlockAlign
         End Sub
 
+        ''' <summary>The text items of the file's LIST/INFO chunk (INAM, IART, ...), for the tags stand-in.</summary>
+        Public Function InfoTags() As Dictionary(Of String, String)
+            Dim tags As New Dictionary(Of String, String)
+            SyncLock SyncRoot
+                For Each chunk As RiffChunk In Reader.ExtraChunks
+                    If chunk.IdentifierAsString <> "LIST" Then Continue For
+                    Dim data As Byte() = Reader.GetChunkData(chunk)
+                    If data.Length < 4 OrElse Text.Encoding.ASCII.GetString(data, 0, 4) <> "INFO" Then Continue For
+                    Dim p As Integer = 4
+                    While p + 8 <= data.Length
+                        Dim size As Integer = BitConverter.ToInt32(data, p + 4)
+                        If size < 0 OrElse p + 8 + size > data.Length Then Exit While
+                        tags(Text.Encoding.ASCII.GetString(data, p, 4)) = Text.Encoding.Default.GetString(data, p + 8, size).TrimEnd(ChrW(0))
+                        p += 8 + size + (size And 1)
+                    End While
+                Next
+            End SyncLock
+            Return tags
+        End Function
+
         Public Overrides Function Available() As Integer
             Return 0
         End Function

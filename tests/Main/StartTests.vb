@@ -63,24 +63,26 @@ Public Class StartFixture
 
     ''' <summary>
     ''' Each window once: "No" to a question, the first input of the input list, and Create in the
-    ''' start menu with the project in a new folder.
+    ''' start menu with the project in a new folder. The click runs after the tick, so that the
+    ''' windows it opens are answered too.
     ''' </summary>
     Private Sub Answering_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Answering.Tick
         For Each F As Form In Application.OpenForms.Cast(Of Form)().ToList()
             If Not F.Visible OrElse Not Answered.Add(F) Then Continue For
+            Dim Answer As Button = Nothing
             Select Case F.GetType().Name
                 Case "frmEAMStartMenu"
                     CType(F.Controls.Find("ListBox1", True)(0), ListBox).SelectedIndex = 0
                     F.Controls.Find("TextBox2", True)(0).Text = Path.Combine(Path.GetTempPath(), "eam start " & Guid.NewGuid().ToString("N"))
-                    CType(F.Controls.Find("btnCreateNew", True)(0), Button).PerformClick()
+                    Answer = CType(F.Controls.Find("btnCreateNew", True)(0), Button)
                 Case "frmChooseInput"
                     CType(F.Controls.Find("ListBox1", True)(0), ListBox).SelectedIndex = 0
-                    CType(F.Controls.Find("OK_Button", True)(0), Button).PerformClick()
+                    Answer = CType(F.Controls.Find("OK_Button", True)(0), Button)
                 Case "MessageBoxForm"
                     Dim Buttons = F.Controls.OfType(Of Button)()
-                    Dim Answer = If(Buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = "No"), Buttons.FirstOrDefault())
-                    If Answer IsNot Nothing Then Answer.PerformClick() Else F.Close()
+                    Answer = If(Buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = "No"), Buttons.FirstOrDefault())
             End Select
+            If Answer IsNot Nothing Then F.BeginInvoke(CType(AddressOf Answer.PerformClick, MethodInvoker))
         Next
     End Sub
 
