@@ -129,19 +129,19 @@ Partial Public Class EditTrackClass : Inherits EditParentClass
     ''' </summary>
     Public Function AddNewAudioTrack() As Long
         Dim Name As String = "Channel " & GetAudioChannelNumber(AudioChannel.AudioChannelType.Input, False)
-        Dim ChannelID As Long = pvAddAudioTrack(AudioChannel.AudioChannelType.Input, Project.IDCounter, Name, pvFirstOutputID())
+        Dim ChannelID As Long = pvAddAudioTrack(AudioChannel.AudioChannelType.Input, -1, Name, pvFirstOutputID())
         Project.AudioChannel(ChannelID).EventsColorRGB = Project.Util.GetNextAudioChannelColor()
         Return ChannelID
     End Function
 
     Public Function AddNewAuxiliar() As Long
         Dim Name As String = "Aux " & GetAudioChannelNumber(AudioChannel.AudioChannelType.Aux, False)
-        Return pvAddAudioTrack(AudioChannel.AudioChannelType.Aux, Project.IDCounter, Name, pvFirstOutputID())
+        Return pvAddAudioTrack(AudioChannel.AudioChannelType.Aux, -1, Name, pvFirstOutputID())
     End Function
 
     Public Function AddNewSubGroup() As Long
         Dim Name As String = "SubGroup " & GetAudioChannelNumber(AudioChannel.AudioChannelType.SubGroup, False)
-        Return pvAddAudioTrack(AudioChannel.AudioChannelType.SubGroup, Project.IDCounter, Name, pvFirstOutputID())
+        Return pvAddAudioTrack(AudioChannel.AudioChannelType.SubGroup, -1, Name, pvFirstOutputID())
     End Function
 
     ''' <summary>
@@ -157,7 +157,7 @@ Partial Public Class EditTrackClass : Inherits EditParentClass
             End If
         Next
         Dim Name As String = "Main " & GetAudioChannelNumber(AudioChannel.AudioChannelType.Main, False)
-        Return pvAddAudioTrack(AudioChannel.AudioChannelType.Main, Project.IDCounter, Name, OutputID)
+        Return pvAddAudioTrack(AudioChannel.AudioChannelType.Main, -1, Name, OutputID)
     End Function
 
     ''' <summary>
@@ -229,12 +229,13 @@ Partial Public Class EditTrackClass : Inherits EditParentClass
     End Function
 
     ''' <summary>
-    ''' Makes the channel, its engine node and its place at the end of ChannelsOrder, joins its
-    ''' messages to the project's ChannelEventsHandler, then routes it.
+    ''' Makes the channel (under ChannelID, or under a new ID for -1), its engine node and its place
+    ''' at the end of ChannelsOrder, joins its messages to the project's ChannelEventsHandler, then
+    ''' routes it.
     ''' </summary>
     Private Function pvAddAudioTrack(ByVal Type As AudioChannel.AudioChannelType, ByVal ChannelID As Long, ByVal Name As String, ByVal OutputID As Long) As Long
         Dim Chn As New AudioChannel(Project)
-        Chn.ID = ChannelID
+        If ChannelID <> -1 Then Chn.ID = ChannelID
         Chn.Type = Type
         Chn.ChannelName = Name
         Chn.ShowInput = (Type = AudioChannel.AudioChannelType.Input)

@@ -65,6 +65,8 @@ Public Class Project_Audio
     ''' </summary>
     Public Function Create_AE_AudioChannel(ByVal SrcChannel As AudioChannel) As AudioEngine.AudioChannel
         Dim AEChannel As New AudioEngine.AudioChannel(AE.SampleRate)
+        ' The engine plays, and the project file saves, the automation that the channel edits.
+        AEChannel.AutomationObjs = SrcChannel.Automation
 
         Select Case SrcChannel.Type
             Case AudioChannel.AudioChannelType.Input

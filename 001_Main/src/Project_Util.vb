@@ -152,9 +152,9 @@ Public Class Project_Util
     If FilesInDir Is Nothing Then Exit Sub
     Dim FilesDeleted As Boolean = False
     For I = 0 To FilesInDir.Count - 1
-      ' Paths are compared lower-cased and in full. This only matches when event FilePath holds
-      ' the same full path that Directory.GetFiles returns for AudioPath.
-      Dim Actual As String = LCase(FilesInDir(I))
+      ' Paths are compared lower-cased and in full, rebuilt the way events name their files
+      ' (AudioPath & "\" & name): under Mono GetFiles joins the name with "/".
+      Dim Actual As String = LCase(Project.Paths.AudioPath & "\" & Path.GetFileName(FilesInDir(I)))
       Dim Used As Boolean = False
       For Each tmpStr In UsedFiles
         If tmpStr = Actual Then Used = True : Exit For

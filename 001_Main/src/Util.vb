@@ -9,7 +9,15 @@ Imports System.Drawing
 ''' not the state of any event.
 ''' </summary>
 Public Class Util
-    Private Declare Function GetAsyncKeyState Lib "user32" (ByVal vKey As Integer) As UShort
+    ''' <summary>Managed stand-in for the user32 call (no user32 under Mono): the high bit while the key or button is down.</summary>
+    Private Shared Function GetAsyncKeyState(ByVal vKey As Integer) As UShort
+        Select Case vKey
+            Case VK_LBUTTON : If (Control.MouseButtons And MouseButtons.Left) = MouseButtons.Left Then Return &H8000US
+            Case VK_SHIFT : If (Control.ModifierKeys And Keys.Shift) = Keys.Shift Then Return &H8000US
+            Case VK_CONTROL : If (Control.ModifierKeys And Keys.Control) = Keys.Control Then Return &H8000US
+        End Select
+        Return 0
+    End Function
     Private Const VK_LBUTTON As Integer = 1
     Private Const VK_SHIFT As Integer = 16
     Private Const VK_CONTROL As Integer = 17

@@ -22,7 +22,8 @@ Partial Public Class frmMain
             Project = Nothing
         End If
         If Not TrackEditor Is Nothing Then
-            TrackEditor.Close()
+            ' Dispose, not Close: Mono ignores Close while a modal window (the start menu) is open.
+            TrackEditor.Dispose()
         End If
         Project = New ProjectClass()
         ' On this failure the previous project is already gone and Project holds the new object,
@@ -379,7 +380,7 @@ Here:
             Project = Nothing
         End If
         If Not TrackEditor Is Nothing Then
-            TrackEditor.Close()
+            TrackEditor.Dispose()
         End If
         If Me.CheckAndConvert_EAM1Project(FileName) Then
             If Not TrackEditor Is Nothing Then
@@ -619,7 +620,8 @@ Here:
     End Sub
 
     Private Sub mnuForum_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuWebsite.Click
-        System.Diagnostics.Process.Start("http://www.dalnezo.com")
+        ' Mono's shell start opens no addresses on Linux, so there xdg-open opens them.
+        If Environment.OSVersion.Platform = PlatformID.Unix Then System.Diagnostics.Process.Start("xdg-open", "http://www.dalnezo.com") Else System.Diagnostics.Process.Start("http://www.dalnezo.com")
     End Sub
 
     Private Sub mnuCleanUp_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuCleanUp.Click
@@ -699,14 +701,16 @@ Here:
 
     Private Sub mnuHelp_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuHelp.Click
         Dim Path As String = My.Settings.HelpApp
-        Path = GetAbsolutePath(Path, False)
+        ' The full path: under Mono a "\" left in it would start the program outside its own
+        ' folder, where its libraries are not found.
+        Path = System.IO.Path.GetFullPath(GetAbsolutePath(Path, False))
         System.Diagnostics.Process.Start(Path)
 
 
     End Sub
 
     Private Sub mnuBuy_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuBuy.Click
-        System.Diagnostics.Process.Start(CheckRegistrationClass.RegLink)
+        If Environment.OSVersion.Platform = PlatformID.Unix Then System.Diagnostics.Process.Start("xdg-open", """" & CheckRegistrationClass.RegLink & """") Else System.Diagnostics.Process.Start(CheckRegistrationClass.RegLink)
     End Sub
 
 

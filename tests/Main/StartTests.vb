@@ -44,6 +44,10 @@ Public Class StartFixture
                 Answering = New System.Windows.Forms.Timer With {.Interval = 100, .Enabled = True}
                 Frm = New frmMain()
                 Frm.Show()
+                Dim Deadline As Date = Now.AddSeconds(60)
+                Do While Frm.Project Is Nothing AndAlso Now < Deadline
+                    Application.DoEvents()
+                Loop
                 StartProject = Frm.Project
             End Sub)
     End Sub
