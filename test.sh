@@ -8,7 +8,7 @@ dotnet build tests/Tests.vbproj -nologo -v q -clp:ErrorsOnly
 runner="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 log=$(mktemp)
 set +e
-MONO_IOMAP=all xvfb-run -a mono "$runner" tests/bin/Tests.dll -noappdomain -noshadow -parallel none 2>&1 | tee "$log"
+MONO_IOMAP=all timeout -k 10 1800 xvfb-run -a mono "$runner" tests/bin/Tests.dll -noappdomain -noshadow -parallel none 2>&1 | tee "$log"
 rc=${PIPESTATUS[0]}
 set -e
 summary=$(grep -E "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+" "$log" | tail -1)

@@ -1065,7 +1065,7 @@ Public Class AudioChannel
     End Property
 
 
-    Private wEditMode As GFTrackEditSettingsCtrl.EditModeENUM
+    Private wEditMode As GFTrackEditSettingsCtrl.EditModeENUM = GFTrackEditSettingsCtrl.EditModeENUM.All
     Public Property EditMode() As GFTrackEditSettingsCtrl.EditModeENUM Implements iAudioChannel.EditMode, iChannelCommonProperties.EditMode
         Get
             Return wEditMode

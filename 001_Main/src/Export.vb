@@ -79,6 +79,7 @@ Public Class Export
                     Application.DoEvents()
 
                     System.IO.File.Delete(Project.AudioEngine.FastBounceObj.FilePath)
+                    Return True
 
                 End If
 

@@ -56,6 +56,10 @@ Partial Public Class VSTManager
 
         VstInstrumentsContextMenu.MenuItems.Clear()
         CreateVSTMenu(False, VstInstrumentsContextMenu)
+
+        ' Instruments > Load: its items' Tag is the path that frmMain.VSTLoadInstrument_Click loads.
+        frmMainObj.mnuInst_Load.DropDownItems.Clear()
+        CreateVSTMenu2(False, frmMainObj.mnuInst_Load, AddressOf frmMainObj.VSTLoadInstrument_Click)
     End Sub
 
 End Class

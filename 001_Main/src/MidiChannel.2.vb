@@ -28,13 +28,13 @@ Partial Public Class MidiChannel
     Private wChannelName As String = "Midi channel"
     Private wInput As String = "FT 1 in"
     Private wOutputInstID As Long
-    Private wEventsColorRGB As Int32 = 2
+    Private wEventsColorRGB As Int32 = Color.DodgerBlue.ToArgb
     Private wTitleColorIndex As Int32 = 2
     ''' <summary>
     ''' Scaled for the current DPI. After construction it changes only through SetHeight.
     ''' </summary>
     Private wHeightPixels As Integer = DPI.ScaleY(100)
-    Private wEditMode As GFTrackEditSettingsCtrl.EditModeENUM
+    Private wEditMode As GFTrackEditSettingsCtrl.EditModeENUM = GFTrackEditSettingsCtrl.EditModeENUM.All
 
 
     Public Event UpdateAutomatedProperties As iMidiChannel.UpdateAutomatedPropertiesEventHandler Implements iMidiChannel.UpdateAutomatedProperties

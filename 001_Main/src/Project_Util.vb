@@ -159,7 +159,9 @@ Public Class Project_Util
       For Each tmpStr In UsedFiles
         If tmpStr = Actual Then Used = True : Exit For
       Next
-      If Not Used Then UnUsedFiles.Add(Actual)
+      ' The file is sent away under its own name: a lower-cased path finds no file where names
+      ' keep their case.
+      If Not Used Then UnUsedFiles.Add(FilesInDir(I))
     Next
     Dim TotalJobs As Integer = 1
     For Each tmpfile In UnUsedFiles
@@ -172,8 +174,9 @@ Public Class Project_Util
       End If
       Try
         ' Files go to the recycle bin. A failed delete is skipped and does not count toward
-        ' FilesDeleted.
-        My.Computer.FileSystem.DeleteFile(tmpfile, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
+        ' FilesDeleted. (FileIO.FileSystem itself: Mono's My.Computer.FileSystem.DeleteFile
+        ' deletes folders only.)
+        FileIO.FileSystem.DeleteFile(tmpfile, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
         FilesDeleted = True
       Catch ex As Exception
       End Try

@@ -285,6 +285,8 @@ Public Class frmEAMStartMenu
             Me.Enabled = False
             Application.DoEvents()
             frmMainObj.LoadProject(wItem.FilePath)
+            ' Enabled again first: Mono does not close a disabled window.
+            Me.Enabled = True
             Me.Close()
         End If
     End Sub

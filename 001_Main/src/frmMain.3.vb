@@ -273,7 +273,7 @@ Partial Public Class frmMain
         ' This splits the untrimmed Filter, so extra spaces produce empty words. InStr finds an
         ' empty word at position 1, so empty words never exclude a file.
         wFilterA = Split(Filter, " ")
-        wRootDirectory = Util.GetAbsolutePath(GlobalSettings.EffectsTemplatePath & "\", False)
+        wRootDirectory = Replace(Util.GetAbsolutePath(GlobalSettings.EffectsTemplatePath & "\", False), "\", Path.DirectorySeparatorChar)
 
         For Each wFullPath As String In wGetF.FilesResult
             Dim wFilter_OK As Boolean = True
@@ -301,11 +301,11 @@ Partial Public Class frmMain
 
 
         For Each wFullPath As String In wFileList
-            Dim wFilePath As String = Replace(Path.GetDirectoryName(wFullPath), wRootDirectory, "", , , CompareMethod.Text)
+            Dim wFilePath As String = Replace(Replace(Path.GetDirectoryName(wFullPath), wRootDirectory, "", , , CompareMethod.Text), Path.DirectorySeparatorChar, "\")
             ' GetDirectoryName drops the trailing backslash, so the Replace above cannot strip the
             ' root from files that sit directly in the root. Those files are mapped to "" here and
             ' attach to the root nodes.
-            If StrComp(Path.GetDirectoryName(wFullPath) + "\", wRootDirectory, CompareMethod.Text) = 0 Then wFilePath = ""
+            If StrComp(Path.GetDirectoryName(wFullPath) + Path.DirectorySeparatorChar, wRootDirectory, CompareMethod.Text) = 0 Then wFilePath = ""
 
             ' wPath and wNodes cache the last folder, so consecutive files in the same folder skip
             ' the search.

@@ -301,6 +301,9 @@ Partial Public Class frmTrackEditor
         End If
 
         Me.AddHandler_iGFTrackEventCtrl(CType(Itm.TrackEventsCtrl, iGFTrackEventCtrl))
+        ' The lane edits what the channel's edit mode allows, as evChangeEditMode sets it.
+        Itm.TrackEventsCtrl.EventsEditable = (CommonProps.EditMode = GUIControls.GFTrackEditSettingsCtrl.EditModeENUM.Events OrElse CommonProps.EditMode = GUIControls.GFTrackEditSettingsCtrl.EditModeENUM.All)
+        Itm.TrackEventsCtrl.AutomationEditable = (CommonProps.EditMode = GUIControls.GFTrackEditSettingsCtrl.EditModeENUM.Auto OrElse CommonProps.EditMode = GUIControls.GFTrackEditSettingsCtrl.EditModeENUM.All)
 
         With Itm.TrackEventsCtrl
             .Rect.Y = ControlY

@@ -6,11 +6,22 @@ Imports Main
 ''' takes it out of all three and hands on what was routed to it.
 ''' </summary>
 Public Class ChannelsTests
+    Implements IDisposable
 
-    Private Shared Function NewProject() As ProjectClass
+    Private Projects As New List(Of ProjectClass)
+
+    Private Function NewProject() As ProjectClass
         If Not AudioEngine.AE.Global_Initialized Then Assert.True(AudioEngine.AE.Global_Init(0), AudioEngine.AE.Global_Init_ERRORMSG)
-        Return New ProjectClass()
+        Projects.Add(New ProjectClass())
+        Return Projects.Last()
     End Function
+
+    ' Closes each project as the program does, which stops its engine thread.
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each P As ProjectClass In Projects
+            P.Close()
+        Next
+    End Sub
 
     <Fact>
     Public Sub AddTracks_EachKindJoinsProjectOrderAndEngine()

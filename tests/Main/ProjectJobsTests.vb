@@ -1,0 +1,501 @@
+Imports System.Reflection
+Imports System.Threading
+Imports AudioEngine
+Imports Main
+
+''' <summary>
+''' The main window on its own window thread, as its start leaves it for the start menu: the audio
+''' engine started (once per process, so only when nothing started it), frmMainObj set by its Load,
+''' the effects list scanned and its track editor made. frmMain is not shown, so its start does not
+''' run again. Each newly shown window is answered once: by Answer when a test sets one, message
+''' boxes with the button named Reply (their text is kept in Messages), the input list with its
+''' first input.
+''' </summary>
+Public Class ProjectJobsFixture
+    Implements IDisposable
+
+    Public Frm As frmMain
+    Public Folder As String
+    Public Tone As String
+    Public Answer As Action(Of Form)
+    Public Reply As String = "No"
+    Public ReadOnly Messages As New List(Of String)
+    Private Invoker As Control
+    Private ReadOnly Answered As New HashSet(Of Form)
+    Private AnswerFailure As Exception
+    Private WithEvents Answering As System.Windows.Forms.Timer
+
+    Public Sub New()
+        Folder = Path.Combine(Path.GetTempPath(), "eam project jobs " & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Folder)
+        Tone = Path.Combine(Folder, "tone.wav")
+        WriteTone(Tone)
+        Dim Ready As New ManualResetEvent(False)
+        Dim UI As New Thread(Sub()
+                                 Invoker = New Control()
+                                 Invoker.CreateControl()
+                                 Ready.Set()
+                                 Application.Run()
+                             End Sub)
+        UI.IsBackground = True
+        UI.SetApartmentState(ApartmentState.STA)
+        UI.Start()
+        Ready.WaitOne()
+        Run(Sub()
+                Answering = New System.Windows.Forms.Timer With {.Interval = 100, .Enabled = True}
+                If Not AE.Global_Initialized Then Assert.True(AE.Global_Init(0), AE.Global_Init_ERRORMSG)
+                Frm = New frmMain()
+                GetType(Form).GetMethod("OnLoad", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Frm, New Object() {EventArgs.Empty})
+                VSTManager.ScanVSTs()
+                Frm.TrackEditor = New frmTrackEditor()
+            End Sub)
+    End Sub
+
+    ''' <summary>One second of a 440 Hz tone, 16-bit stereo at 44100 Hz.</summary>
+    Public Shared Sub WriteTone(ByVal FileName As String)
+        Using W As New BinaryWriter(File.Create(FileName))
+            W.Write("RIFF".ToCharArray()) : W.Write(36 + 44100 * 4) : W.Write("WAVEfmt ".ToCharArray())
+            W.Write(16) : W.Write(CShort(1)) : W.Write(CShort(2)) : W.Write(44100) : W.Write(44100 * 4) : W.Write(CShort(4)) : W.Write(CShort(16))
+            W.Write("data".ToCharArray()) : W.Write(44100 * 4)
+            For i As Integer = 0 To 44099
+                Dim S As Short = CShort(8000 * Math.Sin(2 * Math.PI * 440 * i / 44100))
+                W.Write(S) : W.Write(S)
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>Runs Work on the window thread, where the modal windows it opens are answered.</summary>
+    Public Sub Run(ByVal Work As Action)
+        Dim Failure As Exception = Nothing
+        Dim Done As IAsyncResult = Invoker.BeginInvoke(CType(Sub()
+                                                             Try
+                                                                 Work()
+                                                             Catch ex As Exception
+                                                                 Failure = ex
+                                                             End Try
+                                                         End Sub, MethodInvoker))
+        ' A window that its answer left open fails the test instead of holding the run.
+        Assert.True(Done.AsyncWaitHandle.WaitOne(60000), "The window thread is still inside a window.")
+        If Failure Is Nothing Then Failure = AnswerFailure
+        AnswerFailure = Nothing
+        If Failure IsNot Nothing Then Throw New Exception(Failure.ToString(), Failure)
+    End Sub
+
+    ''' <summary>Calls one of the main window's handlers, as its menu item or button does.</summary>
+    Public Sub Handler(ByVal Name As String)
+        Run(Sub() GetType(frmMain).GetMethod(Name, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).Invoke(Frm, New Object() {Frm, EventArgs.Empty}))
+    End Sub
+
+    Public Shared Function Find(Of T As Control)(ByVal F As Form, ByVal Name As String) As T
+        Return CType(F.Controls.Find(Name, True)(0), T)
+    End Function
+
+    Private Sub Answering_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Answering.Tick
+        For Each F As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If Not F.Visible OrElse Not Answered.Add(F) Then Continue For
+            Try
+                AnswerForm(F)
+            Catch ex As Exception
+                ' The test fails on it, instead of waiting on a window left open.
+                AnswerFailure = ex
+                F.Close()
+            End Try
+        Next
+    End Sub
+
+    Private Sub AnswerForm(ByVal F As Form)
+        Select Case F.GetType().Name
+            Case "MessageBoxForm"
+                Messages.Add(CStr(F.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F)))
+                Dim Buttons = F.Controls.OfType(Of Button)()
+                Dim B = If(Buttons.FirstOrDefault(Function(x) x.Text.Replace("&", "") = Reply), Buttons.FirstOrDefault())
+                If B IsNot Nothing Then B.PerformClick() Else F.Close()
+            Case "frmChooseInput"
+                Find(Of ListBox)(F, "ListBox1").SelectedIndex = 0
+                Find(Of Button)(F, "OK_Button").PerformClick()
+            Case Else
+                If Answer IsNot Nothing Then Answer(F)
+        End Select
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Run(Sub()
+                If Frm.Project IsNot Nothing Then Frm.Project.Deactivate()
+                Frm.Dispose()
+            End Sub)
+        Invoker.BeginInvoke(CType(Sub() Application.ExitThread(), MethodInvoker))
+    End Sub
+End Class
+
+''' <summary>
+''' Jobs 1, 2, 3 and 14 from the main window: new project from the start menu, open and save,
+''' an older project converted, and the Project tools, Options and Help menus.
+''' </summary>
+Public Class ProjectJobsTests
+    Implements IClassFixture(Of ProjectJobsFixture)
+
+    Private ReadOnly Fx As ProjectJobsFixture
+
+    Public Sub New(ByVal Fx As ProjectJobsFixture)
+        Me.Fx = Fx
+        Fx.Answer = Nothing
+        Fx.Reply = "No"
+        Fx.Messages.Clear()
+    End Sub
+
+    ''' <summary>Each channel in order: name, type, mix, events, effects and automation.</summary>
+    Private Shared Function Describe(ByVal P As ProjectClass) As String()
+        Return P.ChannelsOrder.Select(Function(ID As Long) As String
+                                          Dim C As Main.AudioChannel = P.AudioChannel(ID)
+                                          Return String.Join(" | ", C.ChannelName, C.Type, C.IsMusicChannel, C.Volume, C.Pan, C.Mute,
+                                              String.Join(",", C.AudioEngineEvents.EventsList.Select(Function(Ev) Ev.Title & "@" & Ev.BeatPos & " " & Path.GetFileName(Ev.FilePath))),
+                                              String.Join(",", C.AudioEngineChannel.FXList.Select(Function(F) F.DisplayName & "=" & F.Program_GetParamValue(0))),
+                                              String.Join(",", C.Automation.Select(Function(A) A.AutomationType.ToString() & ":" & String.Join(";", A.Points.Select(Function(Pt) Pt.BeatN & "=" & Pt.Value)))))
+                                      End Function).ToArray()
+    End Function
+
+    ''' <summary>Project > New: fills the start menu as a user does and presses Create.</summary>
+    Private Sub CreateFromStartMenu(ByVal Template As String, ByVal Name As String, Optional ByVal Check As Action(Of Form) = Nothing)
+        Fx.Answer = Sub(Menu)
+                        If TypeOf Menu IsNot frmEAMStartMenu Then Exit Sub
+                        If Check IsNot Nothing Then Check(Menu)
+                        Dim Templates = ProjectJobsFixture.Find(Of ListBox)(Menu, "ListBox1")
+                        Templates.SelectedIndex = Templates.Items.IndexOf(Template)
+                        ProjectJobsFixture.Find(Of TextBox)(Menu, "TextBox1").Text = Name
+                        ProjectJobsFixture.Find(Of TextBox)(Menu, "TextBox2").Text = Path.Combine(Fx.Folder, Name)
+                        ProjectJobsFixture.Find(Of Button)(Menu, "btnCreateNew").PerformClick()
+                    End Sub
+        Fx.Handler("NewToolStripMenuItem_Click")
+    End Sub
+
+    <Fact>
+    Public Sub NewProject_StartMenuMakesFolderFileAndDefaultChannels_EmptyOrFromTemplate()
+        Dim Templates As String = Path.Combine(Fx.Folder, "Projects")
+        Directory.CreateDirectory(Templates)
+        Dim Setting As String = GlobalSettings.ProjectsTemplatePath
+        GlobalSettings.ProjectsTemplatePath = Templates
+        Try
+            NewProject_FromStartMenu(Templates)
+        Finally
+            GlobalSettings.ProjectsTemplatePath = Setting
+        End Try
+    End Sub
+
+    Private Sub NewProject_FromStartMenu(ByVal Templates As String)
+        CreateFromStartMenu("2 Channels - No effects", "Song",
+                            Sub(Menu)
+                                ' The proposed folder is under My Documents, named after the project.
+                                Assert.Equal(Environment.GetFolderPath(Environment.SpecialFolder.Personal) & "\Easy audio mixer 2\Project 1",
+                                             ProjectJobsFixture.Find(Of TextBox)(Menu, "TextBox2").Text)
+                            End Sub)
+        Dim Song As String = Path.Combine(Fx.Folder, "Song")
+        Assert.True(File.Exists(Path.Combine(Song, "Song.eamixer")))
+        Assert.True(Directory.Exists(Path.Combine(Song, "Audio")))
+        Assert.True(Directory.Exists(Path.Combine(Song, "undo")))
+        Assert.Equal("Song.eamixer", Fx.Frm.Project.FileName)
+        Assert.Same(Fx.Frm.Project, Fx.Frm.TrackEditor.Project)
+        Assert.Equal(New String() {"Channel 1", "Music 1", "Main 1"}, Fx.Frm.Project.ChannelsOrder.Select(Function(ID) Fx.Frm.Project.AudioChannel(ID).ChannelName).ToArray())
+
+        ' A template is a folder of the Projects folder holding a project of its own name.
+        Fx.Run(Sub()
+                   Fx.Frm.Project.AudioChannel(Fx.Frm.Project.ChannelsOrder(0)).ChannelName = "Voice"
+                   Assert.True(SaveFileManager.SaveProject(Fx.Frm.Project, False))
+               End Sub)
+        Dim Podcast As String = Path.Combine(Templates, "Podcast")
+        My.Computer.FileSystem.CopyDirectory(Song, Podcast)
+        File.Move(Path.Combine(Podcast, "Song.eamixer"), Path.Combine(Podcast, "Podcast.eamixer"))
+        Directory.Move(Path.Combine(Podcast, "FxData", "Song"), Path.Combine(Podcast, "FxData", "Podcast"))
+
+        CreateFromStartMenu("Podcast", "Show")
+        Dim Show As String = Path.Combine(Fx.Folder, "Show")
+        Assert.True(File.Exists(Path.Combine(Show, "Show.eamixer")))
+        Assert.False(File.Exists(Path.Combine(Show, "Podcast.eamixer")))
+        Assert.True(Directory.Exists(Path.Combine(Show, "FxData", "Show")))
+        Assert.Equal("Show.eamixer", Fx.Frm.Project.FileName)
+        Assert.Equal(Show, Path.GetFullPath(Fx.Frm.Project.Paths.MainPath))
+        Assert.Equal(New String() {"Voice", "Music 1", "Main 1"}, Fx.Frm.Project.ChannelsOrder.Select(Function(ID) Fx.Frm.Project.AudioChannel(ID).ChannelName).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub SaveThenEachOpen_ReadsBackChannelsEventsEffectsAndAutomation()
+        Dim Mix As String = Path.Combine(Fx.Folder, "Mix", "Mix.eamixer")
+        Dim Saved() As String = Nothing
+        Fx.Run(Sub()
+                   Assert.True(Fx.Frm.CreateNewProject(Mix, True))
+                   Dim P As ProjectClass = Fx.Frm.Project
+                   Dim Music As Main.AudioChannel = P.AudioChannels.First(Function(c) c.IsMusicChannel)
+                   Music.AudioEngineEvents.LockEventList()
+                   P.Edit.Events.AddAudioEvent(Music.ID, 2, New AudioFileInfo(Fx.Tone), True).Title = "Intro"
+                   Music.AudioEngineEvents.UnLockEventList()
+                   Music.Volume = -3
+                   Music.Pan = 0.25
+                   Music.Mute = True
+                   Dim Reverb As VSTFx = VSTManager.GetVSTObj("gf:Reverb", AE.SampleRate, P.AudioEngine.MidiClock)
+                   Assert.True(Reverb.LoadVST("gf:Reverb"))
+                   Reverb.Program_SetParameter(0, 0.75)
+                   Music.AddVstToChannel(Reverb, "gf:Reverb", False)
+                   Dim Auto As New AutomationClass(P.IDCounter, P.IDCounter)
+                   Auto.AutomationType = AutomationClass.AutomationType_ENUM.Volume
+                   Auto.DestinationID = Music.ID
+                   For Each Beat As Integer In {1, 5}
+                       Auto.Points.Add(New AutomationClass.AutomationPointClass With {.ID = P.IDCounter, .BeatN = Beat, .Value = Beat / 10})
+                   Next
+                   Music.Automation.Add(Auto)
+                   Saved = Describe(P)
+               End Sub)
+        Fx.Handler("btnSave_Click")
+        ' The event's file was copied into the project, and the effect's settings kept beside it.
+        Assert.True(File.Exists(Path.Combine(Fx.Folder, "Mix", "Audio", "tone.wav")))
+        Assert.NotEmpty(Directory.GetFiles(Path.Combine(Fx.Folder, "Mix", "FxData", "Mix")))
+        Assert.Contains("Reverb", Saved(1))
+        Assert.Contains("Volume:-1=0.5;0=0.5;1=0.1;5=0.5", Saved(1))
+
+        ' The start menu's recent list.
+        Dim Before As ProjectClass = Fx.Frm.Project
+        Fx.Answer = Sub(Menu)
+                        If TypeOf Menu IsNot frmEAMStartMenu Then Exit Sub
+                        Dim Recent = ProjectJobsFixture.Find(Of ListBox)(Menu, "ListBox2")
+                        Recent.SelectedItem = Recent.Items.Cast(Of Object)().First(Function(i) i.ToString().StartsWith("Mix   ("))
+                        GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Recent, New Object() {EventArgs.Empty})
+                    End Sub
+        Fx.Handler("NewToolStripMenuItem_Click")
+        Assert.NotSame(Before, Fx.Frm.Project)
+        Assert.Equal(Saved, Describe(Fx.Frm.Project))
+
+        ' Project > Recent: each item's text is the file it opens.
+        Before = Fx.Frm.Project
+        Fx.Run(Sub() Fx.Frm.MRUItem_Click(New ToolStripMenuItem(GlobalSettings.MRUList.Files(0)), EventArgs.Empty))
+        Assert.NotSame(Before, Fx.Frm.Project)
+        Assert.Equal(Saved, Describe(Fx.Frm.Project))
+
+        ' Project > Open, through its file dialog.
+        Before = Fx.Frm.Project
+        Fx.Answer = Sub(F)
+                        If F.Text <> "Open project" Then Exit Sub
+                        Dim Dialog As Object = GetType(frmMain).GetProperty("OpenFileDialog1", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Fx.Frm)
+                        CType(GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Dialog), ComboBox).Text = Mix
+                        CType(GetType(FileDialog).GetField("openSaveButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Dialog), Button).PerformClick()
+                    End Sub
+        Fx.Handler("mnuOpen_Click")
+        Assert.NotSame(Before, Fx.Frm.Project)
+        Assert.Equal(Saved, Describe(Fx.Frm.Project))
+
+        ' Project > Save as: a copy of the project folder under the new name, saved there.
+        Fx.Answer = Sub(F)
+                        If TypeOf F IsNot frmSaveAs Then Exit Sub
+                        ProjectJobsFixture.Find(Of TextBox)(F, "TextBox1").Text = "Mix copy"
+                        ProjectJobsFixture.Find(Of TextBox)(F, "TextBox2").Text = Fx.Folder
+                        ProjectJobsFixture.Find(Of Button)(F, "OK_Button").PerformClick()
+                    End Sub
+        Fx.Handler("mnuSaveAs_Click")
+        Dim Copy As String = Path.Combine(Fx.Folder, "Mix copy")
+        Assert.Equal("Mix copy.eamixer", Fx.Frm.Project.FileName)
+        Assert.True(File.Exists(Path.Combine(Copy, "Audio", "tone.wav")))
+        Assert.NotEmpty(Directory.GetFiles(Path.Combine(Copy, "FxData", "Mix copy")))
+        Fx.Run(Sub() Fx.Frm.LoadProject(Path.Combine(Copy, "Mix copy.eamixer")))
+        Assert.Equal(Saved, Describe(Fx.Frm.Project))
+        Assert.StartsWith(Path.Combine(Copy, "Audio"), Path.GetFullPath(Fx.Frm.Project.AudioChannels.First(Function(c) c.IsMusicChannel).AudioEngineEvents.EventsList(0).FilePath))
+        ' The original stays as it was saved.
+        Fx.Run(Sub() Fx.Frm.LoadProject(Mix))
+        Assert.Equal(Saved, Describe(Fx.Frm.Project))
+    End Sub
+
+    ''' <summary>
+    ''' A project of the first version: its file, in the XML its reader reads ("type: value"
+    ''' elements, no empty elements), and the audio folder beside it.
+    ''' </summary>
+    Private Shared Sub WriteOldProject(ByVal FileName As String, ByVal Tone As String)
+        Dim Audio As String = Path.Combine(Path.GetDirectoryName(FileName), Path.GetFileNameWithoutExtension(FileName) & " - Audio files")
+        Directory.CreateDirectory(Audio)
+        File.Copy(Tone, Path.Combine(Audio, "take.wav"))
+        Dim Channel = Function(Title As String, Mode As Integer, Volume As Integer, Pan As Integer, Fx As String, Events As String) _
+            "<Channel_Class><Title>str: " & Title & "</Title><Volume>int: " & Volume & "</Volume><Pan>int: " & Pan & "</Pan>" &
+            "<Mute>bool: false</Mute><ChannelMode>int: " & Mode & "</ChannelMode><FX><FX_ChainList><TotalN>int: 1</TotalN>" &
+            "<FxChain item=""1""><FX_Chain_Class><TotalFx>int: " & If(Fx = "", 0, 1) & "</TotalFx>" & Fx & "</FX_Chain_Class></FxChain></FX_ChainList></FX>" &
+            "<Events><ChannelDataClass>" & Events & "</ChannelDataClass></Events></Channel_Class>"
+        Dim Reverb As String = "<Fx item=""0""><Enabled>bool: true</Enabled><Data><Fx_Data_Class><FxType>str: Reverb</FxType>" &
+            "<fReverbTime>float: 2000</fReverbTime></Fx_Data_Class></Data></Fx>"
+        Dim Take As String = "<EventsA_Size>int: 0</EventsA_Size><EventData item=""0""><EventType>int: 0</EventType><TimePos>float: 2000</TimePos>" &
+            "<EventOBJData><Event_Wave_Class><FilePath>str: take.wav</FilePath><Title>str: Take 1</Title><StartMS>float: 0</StartMS>" &
+            "<EndMS>float: 1000</EndMS></Event_Wave_Class></EventOBJData></EventData>"
+        File.WriteAllText(FileName, "<?xml version=""1.0""?>" & vbCrLf & "<AudioProject><FileVersion>1.0</FileVersion><Data><ProjectFile_Class>" &
+            "<Marks><MarkList_Class><TotalN>int: -1</TotalN></MarkList_Class></Marks>" &
+            "<Metronome><Metronome_Class><wMetronome_TimeMs>int: 500</wMetronome_TimeMs></Metronome_Class></Metronome>" &
+            "<MusicChannelArray_C>int: 1</MusicChannelArray_C><MusicChannel item=""0"">" & Channel("Backing", 0, 50, 50, Reverb, Take) & "</MusicChannel>" &
+            "<VoiceChannelArray_C>int: 1</VoiceChannelArray_C><VoiceChannel item=""0"">" & Channel("Vocals", 1, 100, 0, "", "<EventsA_Size>int: -1</EventsA_Size>") & "</VoiceChannel>" &
+            "</ProjectFile_Class></Data></AudioProject>")
+    End Sub
+
+    <Fact>
+    Public Sub OlderProject_IsConvertedIntoItsOwnFolderAndShown()
+        Dim Old As String = Path.Combine(Fx.Folder, "Old.audioproj")
+        WriteOldProject(Old, Fx.Tone)
+        ' What Project > Open does with the file it is given.
+        Fx.Run(Sub() Fx.Frm.LoadProject(Old))
+        Dim Converted As String = Path.Combine(Fx.Folder, "Old", "Old.eamixer")
+        Assert.Contains(Fx.Messages, Function(m) m.StartsWith("The project has been converted"))
+        Assert.True(File.Exists(Converted))
+        Assert.Equal("Old.eamixer", Fx.Frm.Project.FileName)
+        Assert.Same(Fx.Frm.Project, Fx.Frm.TrackEditor.Project)
+        Dim Shown() As String = Describe(Fx.Frm.Project)
+        Assert.Equal(3, Shown.Length)
+        ' Music first; volume 50 % is -6 dB and pan 50 is half right; positions in ms become beats at 60 BPM.
+        Assert.StartsWith("Backing | Input | True | -6 | 0.5 | False | Take 1@2 take.wav | Reverb=", Shown(0))
+        Assert.StartsWith("Vocals | Input | False | 0 | 0 | False |  | ", Shown(1))
+        Assert.StartsWith("Main 1 | Main", Shown(2))
+        ' The clip's file is copied into the new project.
+        Assert.True(File.Exists(Path.Combine(Fx.Folder, "Old", "Audio", "take.wav")))
+        ' It was saved in the new format: opening the new file shows the same project.
+        Fx.Run(Sub() Fx.Frm.LoadProject(Converted))
+        Assert.Equal(Shown, Describe(Fx.Frm.Project))
+    End Sub
+
+    <Fact>
+    Public Sub CleanUp_SendsOnlyUnusedAudioFilesAway_AndClearsUndo()
+        Dim Used As String = Nothing
+        Dim Unused As String = Path.Combine(Fx.Folder, "Clean", "Audio", "unused.wav")
+        Fx.Run(Sub()
+                   Assert.True(Fx.Frm.CreateNewProject(Path.Combine(Fx.Folder, "Clean", "Clean.eamixer"), True))
+                   Dim P As ProjectClass = Fx.Frm.Project
+                   Dim ID As Long = P.ChannelsOrder(0)
+                   P.AudioChannel(ID).AudioEngineEvents.LockEventList()
+                   Used = P.Edit.Events.AddAudioEvent(ID, 0, New AudioFileInfo(Fx.Tone), True).FilePath
+                   P.AudioChannel(ID).AudioEngineEvents.UnLockEventList()
+                   P.Undo.AddUndo(New UndoClass("add file", ID, UndoState.UndoStateTypeENUM.ChannelCopy, 0))
+               End Sub)
+        File.Copy(Fx.Tone, Unused)
+        Fx.Reply = "Yes"
+        Fx.Handler("mnuCleanUp_Click")
+        Assert.Contains("Clean up complete !", Fx.Messages)
+        Assert.True(File.Exists(Used))
+        Assert.False(File.Exists(Unused))
+        Assert.Equal("", Fx.Frm.Project.Undo.UndoCaption)
+        Assert.True(Fx.Frm.Enabled)
+        Assert.Empty(Application.OpenForms.OfType(Of frmCleanUp)().Where(Function(f) f.Visible))
+    End Sub
+
+    <Fact>
+    Public Sub Configuration_ChosenDevicesAreKeptAcrossStarts()
+        Dim EngineXml As String = Util.GetAbsolutePath("{CommonApplicationData}\Easy audio mixer 2\Settings\Engine.xml", True)
+        Dim Kept As String = If(File.Exists(EngineXml), File.ReadAllText(EngineXml), Nothing)
+        Dim Input As String = Nothing, Output As String = Nothing
+        Try
+            Fx.Answer = Sub(F)
+                            If TypeOf F IsNot frmEAMConfig Then Exit Sub
+                            Dim Inputs = ProjectJobsFixture.Find(Of ListBox)(F, "ListBox1")
+                            Inputs.SelectedIndex = Inputs.Items.Count - 1
+                            Input = Inputs.SelectedItem.ToString()
+                            Dim Outputs = ProjectJobsFixture.Find(Of ListBox)(F, "ListBox2")
+                            Outputs.SelectedIndex = 0
+                            Output = Outputs.SelectedItem.ToString()
+                            ProjectJobsFixture.Find(Of Button)(F, "btnOK").PerformClick()
+                        End Sub
+            Fx.Handler("ConfigurationToolStripMenuItem_Click")
+            Assert.NotNull(Output)
+            ' What the window's closing keeps, and the next start reads.
+            Fx.Run(Sub()
+                       Assert.True(GlobalSettings.SaveSettings())
+                       GlobalSettings.Engine = New GlobalSettings.EngineSettings
+                       Assert.True(GlobalSettings.LoadSettings())
+                   End Sub)
+            Assert.Equal(Input, GlobalSettings.Engine.DefaultInput)
+            Assert.Equal(Output, GlobalSettings.Engine.WDM.DeviceName)
+            Assert.Equal(AE.DriverMode_Enum.WDM, GlobalSettings.Engine.AudioMode)
+        Finally
+            If Kept IsNot Nothing Then File.WriteAllText(EngineXml, Kept)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Help_StartsHelpViewerBesideMain_ThroughTheHelpAppSetting()
+        Dim Viewer As String = Path.Combine(Path.GetDirectoryName(GetType(frmMain).Assembly.Location), "HelpViewer.exe")
+        Assert.True(File.Exists(Viewer), "HelpViewer.exe is built beside Main.exe")
+        Dim Running = Function() Directory.GetDirectories("/proc").Select(Function(d) Path.GetFileName(d)).Where(Function(d) d.All(AddressOf Char.IsDigit)).
+                          Where(Function(d)
+                                    Try
+                                        Return File.ReadAllText("/proc/" & d & "/cmdline").Contains(Viewer)
+                                    Catch ex As Exception
+                                        Return False
+                                    End Try
+                                End Function).Select(Function(d) CInt(d)).ToList()
+        Dim Earlier = Running()
+        ' Here the program running is the test runner, so the setting names the folder that
+        ' "{AppEXE}\HelpViewer.exe" names when Main.exe runs.
+        Dim Settings As Object = GetType(frmMain).Assembly.GetType("Main.My.MySettings").GetProperty("Default", BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic).GetValue(Nothing)
+        Dim Setting As String = Settings("HelpApp")
+        Assert.Equal("{AppEXE}\HelpViewer.exe", Setting)
+        Settings("HelpApp") = Path.GetDirectoryName(Viewer) & "\HelpViewer.exe"
+        Try
+            Fx.Handler("mnuHelp_Click")
+        Finally
+            Settings("HelpApp") = Setting
+        End Try
+        Dim Started As New List(Of Integer)
+        For i As Integer = 1 To 50
+            Started = Running().Except(Earlier).ToList()
+            If Started.Count > 0 Then Exit For
+            Thread.Sleep(100)
+        Next
+        Assert.Single(Started)
+        ' It finds its own libraries and keeps running.
+        Thread.Sleep(4000)
+        Dim Viewer_Process As Process = Process.GetProcessById(Started(0))
+        Assert.False(Viewer_Process.HasExited)
+        Viewer_Process.Kill()
+    End Sub
+
+    <Fact>
+    Public Sub ShortcutsWebsiteBuyAndAbout()
+        ' Shortcuts lists every shortcut key of the main menu.
+        Dim Listed As New List(Of String)
+        Fx.Answer = Sub(F)
+                        If TypeOf F IsNot frmShortCuts Then Exit Sub
+                        For Each Item As ListViewItem In ProjectJobsFixture.Find(Of ListView)(F, "ListView1").Items
+                            Listed.Add(Item.Text)
+                        Next
+                        ProjectJobsFixture.Find(Of Button)(F, "OK_Button").PerformClick()
+                    End Sub
+        Fx.Handler("mnuShortCuts_Click")
+        Dim MenuKeys As New List(Of String)
+        Dim Walk As Action(Of ToolStripItemCollection) = Sub(Items)
+                                                              For Each Mi As ToolStripMenuItem In Items.OfType(Of ToolStripMenuItem)()
+                                                                  If Mi.ShortcutKeys <> Keys.None Then MenuKeys.Add(If((Mi.ShortcutKeys And Keys.Control) = Keys.Control, "Ctrl+", "") & (Mi.ShortcutKeys And Keys.KeyCode).ToString())
+                                                                  Walk(Mi.DropDownItems)
+                                                              Next
+                                                          End Sub
+        Walk(Fx.Frm.Controls.OfType(Of MenuStrip)().First().Items)
+        Assert.NotEmpty(MenuKeys)
+        Assert.Empty(MenuKeys.Except(Listed))
+
+        ' The website and Buy links go to the browser (here a script the browser setting names).
+        Dim Opened As String = Path.Combine(Fx.Folder, "opened.txt")
+        ' xdg-open takes the browser setting as a command: a path without spaces.
+        Dim Browser As String = Path.Combine(Path.GetTempPath(), "eam-browser-" & Guid.NewGuid().ToString("N") & ".sh")
+        File.WriteAllText(Browser, "#!/bin/sh" & vbLf & "echo ""$1"" >> """ & Opened & """" & vbLf)
+        Process.Start("chmod", "+x """ & Browser & """").WaitForExit()
+        Environment.SetEnvironmentVariable("BROWSER", Browser)
+        Try
+            Fx.Handler("mnuForum_Click")
+            Fx.Handler("mnuBuy_Click")
+        Finally
+            Environment.SetEnvironmentVariable("BROWSER", Nothing)
+        End Try
+        For i As Integer = 1 To 50
+            If File.Exists(Opened) AndAlso File.ReadAllLines(Opened).Length = 2 Then Exit For
+            Thread.Sleep(100)
+        Next
+        Assert.Equal(New String() {"http://www.dalnezo.com", CheckRegistrationClass.RegLink}, File.ReadAllLines(Opened).OrderBy(Function(l) l.Length).ToArray())
+
+        ' About shows the unregistered state: no registration file, the licence check in force.
+        Dim Shown As String = Nothing
+        Fx.Answer = Sub(F)
+                        If TypeOf F IsNot frmEAMAbout Then Exit Sub
+                        Shown = ProjectJobsFixture.Find(Of Label)(F, "LabelUserName").Text
+                        ProjectJobsFixture.Find(Of Button)(F, "OKButton").PerformClick()
+                    End Sub
+        Fx.Handler("mnuAbout_Click")
+        Assert.False(CheckRegistrationClass.IsFullVersion)
+        Assert.Equal("Shareware version", Shown)
+    End Sub
+
+End Class
