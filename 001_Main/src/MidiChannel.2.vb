@@ -55,6 +55,8 @@ Partial Public Class MidiChannel
         Me.ID = Project.IDCounter
         ' Only the events data is created here. The engine channel is assigned later by the owner.
         Me.AudioEngineEvents = New AudioEngine.MidiEventsData
+        ' The engine's Init reads the events through the project's clock.
+        Me.AudioEngineEvents.MidiClock = Project.AudioEngine.MidiClock
     End Sub
 
 

@@ -524,6 +524,8 @@ Public Class ProjectClass
     Private Sub AudioEngine_evMessageToHost(ByVal Message As AudioEngine_AE.MessageToHostENUM, ByRef ReturnValue As Integer) Handles AudioEngine.evMessageToHost
         ReturnValue = 0
         Select Case Message
+            Case AudioEngine_AE.MessageToHostENUM.CanEnableInput
+                ReturnValue = -1
             Case AudioEngine_AE.MessageToHostENUM.StopEngine
                 If Not Me.AudioEngine.IsRunning OrElse Me.AudioEngine.CurrentRunMode = AudioEngine_AE.EngineRunMode_ENUM.Idle Then
                     ReturnValue = -1

@@ -740,7 +740,11 @@ Public Class ChannelRemoved
     End Sub
 
     Private Sub SaveMidiChannelSettings(ByVal Project As ProjectClass, ByVal chn As MidiChannel)
-
+        SignalSettings.SaveState(Project, ChannelID)
+        Events.SaveState(Project, ChannelID)
+        wChannelName = chn.ChannelName
+        wEventsColorRGB = chn.EventsColorRGB
+        wTitleColorIndex = chn.TitleColorIndex
     End Sub
 
     Private Sub RestoreAudioTrack(ByVal Project As ProjectClass)
@@ -776,7 +780,19 @@ Public Class ChannelRemoved
     End Sub
 
     Private Sub RestoreMidiTrack(ByVal Project As ProjectClass)
+        ' As RestoreAudioTrack: the track comes back under its old ChannelID.
+        Dim NewID As Long = Project.Edit.Track.AddNewMidiTrack()
+        Dim mchn As MidiChannel = Project.MidiChannel(NewID)
+        mchn.ID = ChannelID
+        Project.ChannelsOrder(Project.ChannelsOrder.IndexOf(NewID)) = ChannelID
+        mchn.ChannelName = wChannelName
+        mchn.EventsColorRGB = wEventsColorRGB
+        mchn.TitleColorIndex = wTitleColorIndex
 
+        Project.RaiseEvent_UpdateTracksView(Me)
+
+        SignalSettings.RestoreState(Project, ChannelID)
+        Events.RestoreState(Project, ChannelID)
     End Sub
 
     Public Sub New()

@@ -8,7 +8,8 @@ Partial Public Class frmMainVolume
     End Sub
 
     Private Sub TrackBar1_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TrackBar1.LostFocus
-        Me.Close()
+        ' On Mono the slider also loses focus while the closing popup is disposed.
+        If Not Me.Disposing Then Me.Close()
     End Sub
 
     Private Sub TrackBar1_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TrackBar1.Scroll

@@ -368,7 +368,7 @@ Partial Public Class frmTrackEditor
             Dim trovato As Boolean = False
             For Each id As Long In wProject.ChannelsOrder
                 'first on the list of existing channels in the project there is the top channel
-                If tmp.ID = id Then trovato = (wProject.Channel(id).Visible = False)
+                If tmp.ID = id Then trovato = wProject.Channel(id).Visible
             Next
             'if the channel has been deleted
             If trovato = False Then

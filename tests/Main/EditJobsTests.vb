@@ -79,7 +79,9 @@ Public Class EditJobsFixture
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Run(Sub()
-                Frm.Project.Deactivate()
+                Closer.Stop()
+                ' Closed as the program closes a project, which stops its engine thread.
+                Frm.Project.Close()
                 Frm.Dispose()
             End Sub)
         Invoker.BeginInvoke(CType(Sub() Application.ExitThread(), MethodInvoker))
@@ -218,17 +220,34 @@ Public Class EditJobsTests
                    Assert.Equal(2, Events(Chn).Count)
                    Click("btnRedo")
                    Assert.Single(Events(Chn))
+
+                   ' A channel that gets its row while Locked (a clone copies the mode) keeps its events.
+                   Dim Locked As AudioChannel = P.AudioChannel(P.Edit.Track.AddNewAudioTrack())
+                   Locked.EditMode = GUIControls.GFTrackEditSettingsCtrl.EditModeENUM.Locked
+                   Locked.AudioEngineEvents.LockEventList()
+                   P.Edit.Events.AddAudioEvent(Locked.ID, 4, New AudioEngine.AudioFileInfo(Fx.Wav), True).Selected = True
+                   Locked.AudioEngineEvents.UnLockEventList()
+                   Fx.Frm.TrackEditor.UpdateChannelsControls()
+                   Click("btnDelete")
+                   Assert.Single(Locked.AudioEngineEvents.EventsList)
+                   Assert.True(P.Edit.Track.RemoveChannel(Locked.ID))
+                   P.RaiseEvent_UpdateTracksView(Me)
                End Sub)
     End Sub
 
     <Fact>
     Public Sub Channels_AddEachKindFromChannelMenu_ThenChannelTab()
         Fx.Run(Sub()
-                   ' A MIDI channel, taken away again by its undo (the project file keeps no MIDI channel).
+                   ' A MIDI channel, undone, redone, and undone again (the project file keeps no MIDI channel).
                    Dim Before As List(Of Long) = P.ChannelsOrder.ToList()
                    Click("mnuAddMidiChannel")
                    Dim MidiID As Long = P.ChannelsOrder.Except(Before).Single()
                    Assert.Equal("Midi 1", CType(P.Channel(MidiID), MidiChannel).ChannelName)
+                   Click("btnUndo")
+                   Assert.Null(P.Channel(MidiID))
+                   Click("btnRedo")
+                   Assert.Equal("Midi 1", CType(P.Channel(MidiID), MidiChannel).ChannelName)
+                   Assert.Contains(MidiID, P.ChannelsOrder)
                    Click("btnUndo")
                    Assert.Null(P.Channel(MidiID))
                    For Each Item As String In {"mnuAddAudioChannel", "mnuAddMusicChannel", "mnuAddAuxiliar", "mnuAddSubGroup"}
@@ -258,8 +277,63 @@ Public Class EditJobsTests
                    Assert.Equal(0.0, Aux.Pan)
                    Click("btnClearMute")
                    Assert.False(Aux.Mute)
+                   ' Voice removal of a music channel reaches its engine channel.
+                   Dim Music As AudioChannel = P.AudioChannel(Added(1))
+                   Music.Selected = True
+                   CType(Fx.Frm.Controls.Find("TrkBarVoiceRemoval", True)(0), TrackBar).Value = 60
+                   Assert.Equal(0.6, Music.AudioEngineChannel.VoiceRemoval, 6)
+                   ' The master volume's popup sets the output factor.
+                   Click("btnVolume")
+                   Dim Master As Form = Application.OpenForms.Cast(Of Form)().Single(Function(f) TypeOf f Is frmMainVolume)
+                   CType(Master.Controls.Find("TrackBar1", True)(0), TrackBar).Value = 50
+                   Assert.Equal(0.5, AudioEngine.AE_WDM.WDM_VolumeFactor, 6)
+                   CType(Master.Controls.Find("TrackBar1", True)(0), TrackBar).Value = 100
+                   Master.Close()
+
+                   ' Hidden in its properties, the channel's row leaves the editor; shown again, it comes back.
+                   Aux.Visible = False
+                   P.RaiseEvent_UpdateTracksView(Me)
+                   Assert.DoesNotContain(Aux.ID, RowChannels())
+                   Assert.Contains(Added(0), RowChannels())
+                   Aux.Visible = True
+                   P.RaiseEvent_UpdateTracksView(Me)
+                   Assert.Contains(Aux.ID, RowChannels())
                End Sub)
     End Sub
+
+    <Fact>
+    Public Sub FadesAndCrossfade_FollowTheCursorAndTheOverlap_MoveStopsAtZero()
+        Fx.Run(Sub()
+                   Dim Chn As AudioChannel = ChannelWithEvent()
+                   Dim A As AudioEngine.WaveEventClass = Events(Chn)(0)
+                   Dim Len As Double = A.GetEndBeatN(P.AudioEngine.MidiClock) - A.BeatPos
+                   Chn.AudioEngineEvents.LockEventList()
+                   Dim B As AudioEngine.WaveEventClass = P.Edit.Events.AddAudioEvent(Chn.ID, 4 + Len - 1, New AudioEngine.AudioFileInfo(Fx.Wav), True)
+                   Chn.AudioEngineEvents.UnLockEventList()
+                   B.Selected = True
+                   ' The one beat where the two overlap becomes A's fade-out and B's fade-in.
+                   P.Edit.Events.CrossfadeSelectedEvents()
+                   Assert.Equal(1.0, A.FadeOUT_LengthBeats, 6)
+                   Assert.Equal(1.0, B.FadeIN_LengthBeats, 6)
+                   Assert.Equal(0.0, A.FadeIN_LengthBeats)
+
+                   ' A fade-in up to the cursor; a longer one than there is room for shortens the fade-out.
+                   Assert.True(P.Edit.Events.SetFadeIn_ByCursorPos(A.ID, 5, Chn.ID))
+                   Assert.Equal(1.0, A.FadeIN_LengthBeats, 6)
+                   Assert.False(P.Edit.Events.SetFadeIn_ByCursorPos(A.ID, 4 + Len + 1, Chn.ID))
+                   P.Edit.Events.SetFadeIn(A.ID, Len - 0.25, Chn.ID)
+                   Assert.Equal(0.25, A.FadeOUT_LengthBeats, 6)
+
+                   P.Edit.Events.MoveEvent(B.ID, -100, Chn.ID)
+                   Assert.Equal(0.0, B.BeatPos)
+               End Sub)
+    End Sub
+
+    ''' <summary>The channels that have a row in the track editor.</summary>
+    Private Function RowChannels() As List(Of Long)
+        Dim Container As Control = Fx.Frm.TrackEditor.Controls.Find("GfControlContainer1", True)(0)
+        Return CType(Container, GUIControls.GFControlContainer).ChildControls.OfType(Of GUIControls.GFTrackEditSettingsCtrl)().Select(Function(s) s.ChannelID).ToList()
+    End Function
 
     ''' <summary>Clicks the Automation button of the channel's row in the track editor.</summary>
     Private Sub ClickAutomationButton(ByVal ChannelID As Long)

@@ -252,13 +252,15 @@ Public Class ProjectJobsTests
 
         ' The start menu's recent list.
         Dim Before As ProjectClass = Fx.Frm.Project
-        Fx.Answer = Sub(Menu)
-                        If TypeOf Menu IsNot frmEAMStartMenu Then Exit Sub
-                        Dim Recent = ProjectJobsFixture.Find(Of ListBox)(Menu, "ListBox2")
-                        Recent.SelectedItem = Recent.Items.Cast(Of Object)().First(Function(i) i.ToString().StartsWith("Mix   ("))
-                        GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Recent, New Object() {EventArgs.Empty})
-                    End Sub
-        Fx.Handler("NewToolStripMenuItem_Click")
+        ' (Shown without its modal loop: Mono closes no window while another thread's modal window,
+        ' such as a start menu left by an earlier test, is open.)
+        Fx.Run(Sub()
+                   Dim Menu As New frmEAMStartMenu
+                   Menu.Show()
+                   Dim Recent = ProjectJobsFixture.Find(Of ListBox)(Menu, "ListBox2")
+                   Recent.SelectedItem = Recent.Items.Cast(Of Object)().First(Function(i) i.ToString().StartsWith("Mix   ("))
+                   GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Recent, New Object() {EventArgs.Empty})
+               End Sub)
         Assert.NotSame(Before, Fx.Frm.Project)
         Assert.Equal(Saved, Describe(Fx.Frm.Project))
 

@@ -96,6 +96,7 @@ Public Class EAMFormat1
     Public BPM As Double
     Public TimeSignature As Double
     Public AudioChannelsList As New List(Of AudioChannel)
+    Public MidiChannelsList As New List(Of AudioChannel)  'los midi channels (sus IDs tambien estan en ChannelsOrder)
     Public ProjectSettings As Project_Settings
     Public SavePath As String
     Public TrackEditorAlign As Double
@@ -210,7 +211,7 @@ Public Class EAMFormat1
         Me.VideoInfo = Project.Video.GetSaveData1
 
         'crear el array para guardar las nuevas id's
-        ReDim NewIDsArray(Project.AudioChannels.Count)
+        ReDim NewIDsArray(Project.AudioChannels.Count + Project.MidiChannels.Count)
         Dim X As Integer = 0
         'para id cada canal del proyecto, crear un canal de grabacion
         Dim FxFolder As String = FxInfo.GetWorkFolder(Project, FilePath)
@@ -311,6 +312,12 @@ Public Class EAMFormat1
             Me.AudioChannelsList.Add(savechn)
             X += 1
 
+        Next
+        For Each wMidi As Main.MidiChannel In Project.MidiChannels
+            Me.MidiChannelsList.Add(New AudioChannel With {.ID = Me.GetIDCounter, .Name = wMidi.ChannelName, .Pan = wMidi.Pan, .Volume = wMidi.Volume, .Muted = wMidi.Mute, .EventsColorRGB = wMidi.EventsColorRGB, .TitleColorIndex = wMidi.TitleColorIndex, .ChannelHeight = wMidi.HeightPixels})
+            Me.NewIDsArray(X).NewID = Me.MidiChannelsList(Me.MidiChannelsList.Count - 1).ID
+            Me.NewIDsArray(X).OldID = wMidi.ID
+            X += 1
         Next
 
         'crear una lista temporal para almacenar el new channel order
@@ -417,6 +424,11 @@ Startover:
             LoadChannelFX(Chn, NewChn, Project)
             LoadChannelAutomation(Chn, NewChn, Project)
             NewChn.SetHeight(Chn.ChannelHeight * DpiFactor)
+        Next
+        For Each Chn As AudioChannel In MidiChannelsList
+            Dim NewMidi As Main.MidiChannel = Project.MidiChannel(Project.Edit.Track.AddNewMidiTrack)
+            NewMidi.ID = Chn.ID : NewMidi.ChannelName = Chn.Name : NewMidi.Pan = Chn.Pan : NewMidi.Volume = CInt(Chn.Volume) : NewMidi.Mute = Chn.Muted
+            NewMidi.EventsColorRGB = Chn.EventsColorRGB : NewMidi.TitleColorIndex = Chn.TitleColorIndex : NewMidi.SetHeight(CInt(Chn.ChannelHeight * DpiFactor))
         Next
 
 
