@@ -613,7 +613,7 @@ Public Class Project_Util
       .FrameIntervalSecs = 2
       .OutputAudioFile = AudioPath
       .ReadOnlyTextBoxes = True
-      .SnapshotsFolder = Project.Paths.VideoSnapshotsPath
+      .SnapshotsFolder = Path.GetFullPath(Project.Paths.VideoSnapshotsPath)
       .SnapFilesPrefix = AddVideoFile_GetFilePrefix(.SnapshotsFolder)
       .SourceVideo = VideoPath
       .StartWhenLoaded = True
@@ -629,7 +629,7 @@ Public Class Project_Util
     Dim VTApp As Boolean = True
     Try
       Proces.StartInfo.UseShellExecute = False
-      Proces.StartInfo.FileName = Util.GetAbsolutePath(My.Settings.VideoTools, False)
+      Proces.StartInfo.FileName = Path.GetFullPath(Util.GetAbsolutePath(My.Settings.VideoTools, False))
       Proces.StartInfo.CreateNoWindow = True
       ' The path is quoted so a temp path with spaces stays one argument.
       Proces.StartInfo.Arguments = """" & TempPath & """"

@@ -149,7 +149,7 @@ Public Class Project_VideoInfo
         If TotalSnapshots > 0 Then
             ' ReDim gives TotalSnapshots + 1 slots, so 10 snapshots means files 0 to 10.
             ReDim wImage(TotalSnapshots)
-            Dim Prefix As String = Project.Paths.VideoSnapshotsPath & "\"
+            Dim Prefix As String = System.IO.Path.GetFullPath(Project.Paths.VideoSnapshotsPath) & System.IO.Path.DirectorySeparatorChar
             Dim ErrCount As Integer = 0
             Dim First As Boolean = True
             For n As Integer = 0 To TotalSnapshots

@@ -43,7 +43,7 @@ Public Class frmAddVideoFile
 
     Private Sub ReleaseFilterGraph()
         If Not (fg Is Nothing) Then
-            Marshal.ReleaseComObject(fg)
+            If Marshal.IsComObject(fg) Then Marshal.ReleaseComObject(fg)
         End If
     End Sub
 
@@ -56,7 +56,7 @@ Public Class frmAddVideoFile
             hr = imc.Stop()
             DsError.ThrowExceptionForHR(hr)
 
-            Marshal.ReleaseComObject(fg)
+            If Marshal.IsComObject(fg) Then Marshal.ReleaseComObject(fg)
         End If
 
         fg = New FilterGraph
@@ -152,7 +152,7 @@ Public Class frmAddVideoFile
         End If
 
         'release COM references
-        Marshal.ReleaseComObject(dev)
+        If Marshal.IsComObject(dev) Then Marshal.ReleaseComObject(dev)
 
         'get interface that contains size info 
         Dim wnd As IVideoWindow = CType(fg, IVideoWindow)

@@ -127,7 +127,7 @@ Public Class frmEAMExport
                 ejecutable.StartInfo.UseShellExecute = False
                 ' Both export video buttons start the same helper. It reads its whole job from the
                 ' parameter file passed as the only argument.
-                ejecutable.StartInfo.FileName = Util.GetAbsolutePath(My.Settings.VideoTools, False)
+                ejecutable.StartInfo.FileName = System.IO.Path.GetFullPath(Util.GetAbsolutePath(My.Settings.VideoTools, False))
                 ejecutable.StartInfo.CreateNoWindow = True
                 ' The path is quoted so that spaces in the temp folder reach the helper as a
                 ' single argument.
@@ -211,7 +211,7 @@ Public Class frmEAMExport
             Try
                 'creo el proceso y ejecuto
                 ejecutable.StartInfo.UseShellExecute = False
-                ejecutable.StartInfo.FileName = Util.GetAbsolutePath(My.Settings.VideoTools, False)
+                ejecutable.StartInfo.FileName = System.IO.Path.GetFullPath(Util.GetAbsolutePath(My.Settings.VideoTools, False))
                 ejecutable.StartInfo.CreateNoWindow = True
                 ejecutable.StartInfo.Arguments = String.Concat("""", VideoToolsFile, """")
                 ejecutable.Start()

@@ -226,7 +226,7 @@ Public Class frmVideoPreview
         If fg IsNot Nothing Then
             Try
                 imc.Stop()
-                Marshal.ReleaseComObject(fg)
+                If Marshal.IsComObject(fg) Then Marshal.ReleaseComObject(fg)
             Catch ex As Exception
             End Try
         End If
@@ -238,7 +238,7 @@ Public Class frmVideoPreview
             Dim hr As Integer
             hr = imc.Stop()
             DsError.ThrowExceptionForHR(hr)
-            Marshal.ReleaseComObject(fg)
+            If Marshal.IsComObject(fg) Then Marshal.ReleaseComObject(fg)
         End If
         fg = New FilterGraph
         ifg2 = fg

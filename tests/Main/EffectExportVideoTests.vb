@@ -67,6 +67,8 @@ Public Class EffectExportVideoTests
     ''' (which does not tick inside its own handler) answers that one too.
     ''' </summary>
     Private Sub Answering_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Answering.Tick
+        ' Once this class is done, the windows of the next test classes are not this timer's.
+        If Frm.IsDisposed Then Answering.Enabled = False : Return
         For Each F As Form In Application.OpenForms.Cast(Of Form)().ToList()
             If Not F.Visible OrElse Handled.Contains(F) Then Continue For
             Dim Buttons As List(Of Button) = F.Controls.OfType(Of Button)().ToList()

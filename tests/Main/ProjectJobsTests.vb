@@ -91,6 +91,8 @@ Public Class ProjectJobsFixture
     End Function
 
     Private Sub Answering_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Answering.Tick
+        ' Once this fixture is done, the windows of the next test classes are not this timer's.
+        If Frm.IsDisposed Then Answering.Enabled = False : Return
         For Each F As Form In Application.OpenForms.Cast(Of Form)().ToList()
             If Not F.Visible OrElse Not Answered.Add(F) Then Continue For
             Try

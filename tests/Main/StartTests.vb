@@ -71,6 +71,8 @@ Public Class StartFixture
     ''' windows it opens are answered too.
     ''' </summary>
     Private Sub Answering_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Answering.Tick
+        ' Once the start tests are done, the windows of the next test classes are not this timer's.
+        If Finished Then Answering.Enabled = False : Return
         For Each F As Form In Application.OpenForms.Cast(Of Form)().ToList()
             If Not F.Visible OrElse Not Answered.Add(F) Then Continue For
             Dim Answer As Button = Nothing
@@ -90,8 +92,11 @@ Public Class StartFixture
         Next
     End Sub
 
+    Private Finished As Boolean
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Run(Sub() Frm.Close())
+        Finished = True
         Invoker.BeginInvoke(CType(Sub() Application.ExitThread(), MethodInvoker))
     End Sub
 End Class
