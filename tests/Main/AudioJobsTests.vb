@@ -18,7 +18,7 @@ Public Class AudioJobsFixture
     Public Answer As Action(Of Form)
     ''' <summary>What went wrong in an answer (the window is then closed).</summary>
     Public AnswerFailure As Exception
-    Private StartedHere As Boolean
+    Private StartedHere As Boolean, Unshown As Boolean
     Private Invoker As Control
     Private ReadOnly Answered As New HashSet(Of Form)
     Private WithEvents Answering As System.Windows.Forms.Timer
@@ -30,8 +30,6 @@ Public Class AudioJobsFixture
         WriteTone(Tone, 2)
         Frm = Application.OpenForms.OfType(Of frmMain)().FirstOrDefault(Function(f) Not f.IsDisposed)
         If Frm Is Nothing Then
-            ' The program's start, once per process: its audio engine initializes once.
-            Assert.False(AE.Global_Initialized, "The engine started without a main window.")
             Dim Ready As New ManualResetEvent(False)
             Dim UI As New Thread(Sub()
                                      Invoker = New Control()
@@ -47,7 +45,17 @@ Public Class AudioJobsFixture
             Run(Sub()
                     Answering = New System.Windows.Forms.Timer With {.Interval = 100, .Enabled = True}
                     Frm = New frmMain()
-                    Frm.Show()
+                    If AE.Global_Initialized Then
+                        ' The engine starts once per process: after another class's main window, this
+                        ' one is joined as its Load and Shown do, and the start menu's Create is made.
+                        Unshown = True
+                        GetType(Form).GetMethod("OnLoad", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Frm, New Object() {EventArgs.Empty})
+                        VSTManager.ScanVSTs()
+                        Frm.TrackEditor = New frmTrackEditor()
+                        Frm.CreateNewProject(Path.Combine(Folder, "Start", "Start.eamixer"), True)
+                    Else
+                        Frm.Show()
+                    End If
                 End Sub)
             Assert.True(WaitFor(Function() Frm.Project IsNot Nothing, 60000), "The start menu made no project.")
         Else
@@ -147,7 +155,13 @@ Public Class AudioJobsFixture
                 Answering.Enabled = False
                 If Frm.Project IsNot Nothing AndAlso Frm.Project.IsPlayingOrRecording Then Frm.Project.StopPlayback(False)
             End Sub)
-        If StartedHere Then
+        If Unshown Then
+            Run(Sub()
+                    Frm.Project.Deactivate()
+                    Frm.Dispose()
+                End Sub)
+            Invoker.BeginInvoke(CType(Sub() Application.ExitThread(), MethodInvoker))
+        ElseIf StartedHere Then
             Answer = Nothing
             Run(Sub() Frm.Close())
             Invoker.BeginInvoke(CType(Sub() Application.ExitThread(), MethodInvoker))

@@ -56,7 +56,7 @@ Public Class VideoJobsTests
     ''' </summary>
     Private Sub Answering_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Answering.Tick
         For Each F As Form In Application.OpenForms.Cast(Of Form)().ToList()
-            If F Is Frm OrElse Not F.Visible OrElse Handled.Contains(F) Then Continue For
+            If F Is Frm OrElse TypeOf F Is frmVideoPreview OrElse Not F.Visible OrElse Handled.Contains(F) Then Continue For
             Handled.Add(F)
             If TypeOf F Is frmAddVideoFile Then
                 Dim Data As New DataObject(DataFormats.FileDrop, New String() {DropFile})
@@ -115,6 +115,9 @@ Public Class VideoJobsTests
         Assert.True(Frm.Project.Video.TotalSnapshots >= 2, "snapshots: " & Frm.Project.Video.TotalSnapshots)
         Assert.NotEmpty(Directory.GetFiles(Frm.Project.Paths.VideoSnapshotsPath.Replace("\", "/"), "*.jpg"))
         Assert.NotNull(Frm.Project.Video.SnapshotImage(0))
+        ' The snapshot bar is turned on and the preview window opened for the new video.
+        Assert.True(Frm.Project.Video.ShowVideoBar)
+        Assert.True(Frm.TrackEditor.IsVideoVisible())
         Assert.Equal(Before + 1, Frm.Project.AudioChannels.Count)
         Dim Top As Main.AudioChannel = Frm.Project.AudioChannel(Frm.Project.ChannelsOrder(0))
         Assert.Equal("Video", Top.ChannelName)
