@@ -222,6 +222,20 @@ Public Class EffectExportVideoTests
     End Sub
 
     <Fact>
+    Public Sub QuickPresets_LoadTheirSettings_TheChannelTabShowsThemAgain()
+        Dim C = Chn(0)
+        Ctl(Of RadioButton)("EQButton5").PerformClick()
+        CallHandler("GfEffectPanel1_ButtonClicked", Ctl(Of GFEffectPanel)("GfEffectPanel1"), 2)
+        Dim Compressor As VSTFx = C.AudioEngineChannel.FXList.Single(Function(fx) LCase(fx.Info.dllPath) = "gf:compressor")
+        Dim Fresh As VSTFx = DrateRix.FxList.GetNewFxObj("Compressor", 44100, Nothing)
+        Assert.NotEqual(Fresh.Program_GetParamValue(2), Compressor.Program_GetParamValue(2))
+        Frm.UpdateChannelTab(Chn(1).ID)
+        Frm.UpdateChannelTab(Chn(0).ID)
+        Assert.True(Ctl(Of RadioButton)("EQButton5").Checked)
+        Assert.Equal(2, Ctl(Of GFEffectPanel)("GfEffectPanel1").SelectedButtonIndex)
+    End Sub
+
+    <Fact>
     Public Sub InsertMenu_AddsTheBuiltInEffectAndOpensItsEditor()
         Dim C = Chn(1)
         PickFromInsertMenu(C, "Reverb")
