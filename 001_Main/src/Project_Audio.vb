@@ -26,6 +26,17 @@ Public Class Project_Audio
     Public Sub ShowAuxWorkAreaContextMenu(ByVal OwnerCtrl As Control, ByVal X As Integer, ByVal Y As Integer)
         ' The answer is reset so a dismissed menu leaves Nothing.
         AuxWorkAreaContextMenuAnswer = Nothing
+        ' "Insert send" offers the project's aux channels, each item tagged with its aux's ID.
+        With AuxWorkAreaContextMenu.MenuItems(0)
+            .MenuItems.Clear()
+            For Each Chn As AudioChannel In Project.AudioChannels
+                If Chn.Type = AudioChannel.AudioChannelType.Aux Then
+                    Dim Item As New MenuItem(Chn.ChannelName, AddressOf AuxWorkAreaContextMenu_Click)
+                    Item.Tag = Chn.ID
+                    .MenuItems.Add(Item)
+                End If
+            Next
+        End With
         AuxWorkAreaContextMenu.Show(OwnerCtrl, New Point(X, Y))
     End Sub
     Private Sub AuxWorkAreaContextMenu_Click(ByVal sender As MenuItem, ByVal e As EventArgs)
@@ -134,7 +145,8 @@ Start:
     Public Sub SetupChannelInput(ByVal ChannelID As Long)
         Dim Chn As AudioChannel = Project.AudioChannel(ChannelID)
         Dim InputID As Long = Chn.InputDeviceID
-        If InputID = -1 Then Exit Sub
+        ' Only input channels record from a device; the engine starts no other channel's inputs.
+        If InputID = -1 OrElse Chn.Type <> AudioChannel.AudioChannelType.Input Then Exit Sub
 
         If (InputID And VstInstrumentFlag) <> 0 Then
             Dim Inst As VstInstruments.VstInstrument = Project.VSTi.GetVSTInstrument(InputID And IDMask)

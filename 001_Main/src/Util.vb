@@ -208,6 +208,18 @@ Public Shared Function GetMinutesSecsCaption(ByVal TimeSecs As Double, ByVal Alw
 
 End Function
 
+''' <summary>
+''' Hands a file or an address to the desktop's opener. Mono's shell start opens none on Linux, so
+''' there xdg-open opens it.
+''' </summary>
+Public Shared Sub ShellOpen(ByVal Target As String)
+    If Environment.OSVersion.Platform = PlatformID.Unix Then
+        System.Diagnostics.Process.Start("xdg-open", """" & Target & """")
+    Else
+        System.Diagnostics.Process.Start(Target)
+    End If
+End Sub
+
 Public Shared Function IsLButtonPressed() As Boolean
     ' Only the high bit &H8000 means "down right now". The low bit is ignored.
     If (GetAsyncKeyState(VK_LBUTTON) And &H8000) Then

@@ -613,15 +613,14 @@ Here:
         ' Once this value is above 30 the process ends, whichever button is pressed.
         If CheckRegistrationClass.CheckInstallDate() > 30 Then
             If MsgBox("The evaluation period has ended. If you wish to continue using the software, " & vbCrLf & "you will need to purchase Easy audio mixer. Click OK to get more information" & vbCrLf & "about the ordering process.", MsgBoxStyle.OkCancel, "Trial period") = MsgBoxResult.Ok Then
-                System.Diagnostics.Process.Start(CheckRegistrationClass.RegLink)
+                ShellOpen(CheckRegistrationClass.RegLink)
             End If
             End
         End If
     End Sub
 
     Private Sub mnuForum_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuWebsite.Click
-        ' Mono's shell start opens no addresses on Linux, so there xdg-open opens them.
-        If Environment.OSVersion.Platform = PlatformID.Unix Then System.Diagnostics.Process.Start("xdg-open", "http://www.dalnezo.com") Else System.Diagnostics.Process.Start("http://www.dalnezo.com")
+        ShellOpen("http://www.dalnezo.com")
     End Sub
 
     Private Sub mnuCleanUp_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuCleanUp.Click
@@ -710,7 +709,7 @@ Here:
     End Sub
 
     Private Sub mnuBuy_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuBuy.Click
-        If Environment.OSVersion.Platform = PlatformID.Unix Then System.Diagnostics.Process.Start("xdg-open", """" & CheckRegistrationClass.RegLink & """") Else System.Diagnostics.Process.Start(CheckRegistrationClass.RegLink)
+        ShellOpen(CheckRegistrationClass.RegLink)
     End Sub
 
 
