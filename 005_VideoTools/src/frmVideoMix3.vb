@@ -550,7 +550,15 @@ Public Class frmVideoMix3
                 Dim ptr As IntPtr
                 samp.GetBuffer(ptr)
 
-                Marshal.Copy(Buffer, 0, ptr, BufferSize)
+                ' The writer's input is bottom-up RGB24, so a top-down frame goes in last row first.
+                If Flip Then
+                    Dim Stride As Integer = BufferSize \ srcHeight
+                    For y As Integer = 0 To srcHeight - 1
+                        Marshal.Copy(Buffer, (srcHeight - 1 - y) * Stride, New IntPtr(ptr.ToInt64 + CLng(y) * Stride), Stride)
+                    Next
+                Else
+                    Marshal.Copy(Buffer, 0, ptr, BufferSize)
+                End If
                 samp.SetLength(BufferSize)
 
                 pWMWriter.WriteSample(ConnectionIndex, CurSampleTime, 0, samp)

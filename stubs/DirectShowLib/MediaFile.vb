@@ -19,6 +19,7 @@ Namespace DirectShowLib
         Public HasVideo As Boolean
         Public Width As Integer
         Public Height As Integer
+        Public TopDown As Boolean
         Public AvgTimePerFrame As Long
         Public Still As Boolean
         Public VideoChunks As New List(Of Chunk)
@@ -151,6 +152,7 @@ Namespace DirectShowLib
                 If bits = 24 AndAlso compression = 0 Then
                     Width = w
                     Height = Math.Abs(h)
+                    TopDown = h < 0
                     If sh.Rate > 0 Then AvgTimePerFrame = CLng(sh.Scale * 10000000.0 / sh.Rate)
                     HasVideo = True
                     sh.Usable = True
@@ -221,7 +223,7 @@ Namespace DirectShowLib
             If AvgTimePerFrame > 0 Then vih.BitRate = CInt(Math.Min(Integer.MaxValue, FrameSize * 8.0 * 10000000.0 / AvgTimePerFrame))
             vih.BmiHeader.Size = 40
             vih.BmiHeader.Width = Width
-            vih.BmiHeader.Height = Height
+            vih.BmiHeader.Height = If(TopDown, -Height, Height)
             vih.BmiHeader.Planes = 1
             vih.BmiHeader.BitCount = 24
             vih.BmiHeader.ImageSize = FrameSize

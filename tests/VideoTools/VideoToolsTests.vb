@@ -22,9 +22,10 @@ Public Class VideoToolsTests
 #Region "Test files"
     ''' <summary>
     ''' Writes an uncompressed AVI: Frames RGB24 frames of 8x6 pixels, FrameSecs apart, and the sound
-    ''' (Bits-bit PCM, stereo at 8000 Hz) split over the frames.
+    ''' (Bits-bit PCM, stereo at 8000 Hz) split over the frames. TopDown stores the same pictures
+    ''' top-down (a negative height, the rows in reverse).
     ''' </summary>
-    Private Function WriteAvi(ByVal Name As String, ByVal Frames As Integer, ByVal FrameSecs As Double, ByVal Bits As Short, ByVal Sound As Byte()) As String
+    Private Function WriteAvi(ByVal Name As String, ByVal Frames As Integer, ByVal FrameSecs As Double, ByVal Bits As Short, ByVal Sound As Byte(), Optional ByVal TopDown As Boolean = False) As String
         Dim file As String = Path.Combine(Folder, Name)
         Dim blockAlign As Short = CShort(2 * Bits \ 8)
         Dim ms As New MemoryStream
@@ -56,7 +57,7 @@ Public Class VideoToolsTests
                                               chunk("strh", strh("vids", CInt(FrameSecs * 1000), 1000))
                                               Dim bih As New MemoryStream
                                               Dim bb As New BinaryWriter(bih)
-                                              bb.Write(40) : bb.Write(8) : bb.Write(6) : bb.Write(1S) : bb.Write(24S) : bb.Write(New Byte(23) {})
+                                              bb.Write(40) : bb.Write(8) : bb.Write(If(TopDown, -6, 6)) : bb.Write(1S) : bb.Write(24S) : bb.Write(New Byte(23) {})
                                               chunk("strf", bih.ToArray())
                                           End Sub)
                          End If
@@ -74,7 +75,7 @@ Public Class VideoToolsTests
                          For i As Integer = 0 To parts - 1
                              If Frames > 0 Then
                                  Dim frame(24 * 6 - 1) As Byte
-                                 For p As Integer = 0 To frame.Length - 1 : frame(p) = CByte((p * 5 + i * 40) Mod 256) : Next
+                                 For p As Integer = 0 To frame.Length - 1 : frame(If(TopDown, (5 - p \ 24) * 24 + p Mod 24, p)) = CByte((p * 5 + i * 40) Mod 256) : Next
                                  chunk("00db", frame)
                              End If
                              Dim size As Integer = If(i = parts - 1, Sound.Length - per * i, per)
@@ -147,6 +148,19 @@ Public Class VideoToolsTests
         Dim tag, bits As Short
         Assert.Equal(sound, WavData(p.ExtractOptions.OutputAudioFile, tag, bits))
         Assert.Equal(1S, tag)
+    End Sub
+
+    <Fact>
+    Public Sub Extract_TopDownClipGivesTheSnapshotsOfTheSameClipStoredBottomUp()
+        Dim sound As Byte() = ToBytes(Tone(2 * 8000 * 2))
+        Dim snap As String = Path.Combine(Folder, "AAAA-0.jpg")
+        RunExtract(ExtractParameters(WriteAvi("up.avi", 4, 0.5, 16, sound), 2, False))
+        Dim upright As Byte() = IO.File.ReadAllBytes(snap)
+        IO.File.Delete(snap)
+
+        RunExtract(ExtractParameters(WriteAvi("down.avi", 4, 0.5, 16, sound, True), 2, False))
+
+        Assert.Equal(upright, IO.File.ReadAllBytes(snap))
     End Sub
 
     <Fact>
