@@ -743,7 +743,7 @@ Public Class frmVideoMix3
             SampleCount = BytesPerFrame / WaveFmt.nBlockAlign
 
             Dim InternalSamples As Integer
-            InternalSamples = CInt(SampleCount * StreamInfo.chans / FreqFactor)
+            InternalSamples = CInt(SampleCount * StreamInfo.chans * FreqFactor)
             Dim ret As Integer
 
 
@@ -810,7 +810,7 @@ Public Class frmVideoMix3
 
             For i = 0 To SampleCount * WaveFmt.nChannels Step WaveFmt.nChannels
 
-                wT = CLng(i * FreqFactor) And ModLen
+                wT = CLng(i / WaveFmt.nChannels * StreamInfo.chans * FreqFactor) And ModLen
 
                 Buffer(i) = CShort(Me.tmpBuffer(wT) \ wDivider)
                 Buffer(i + LeftChanR) = CShort(Me.tmpBuffer(wT + RightChanL) \ rDivider)

@@ -97,6 +97,16 @@ Public Class VideoToolsTests
         Return b
     End Function
 
+    Private Function WriteWav(ByVal Name As String, ByVal Rate As Integer, ByVal Channels As Short, ByVal Sound As Byte()) As String
+        Dim wav As String = Path.Combine(Folder, Name)
+        Using w As New BinaryWriter(IO.File.Create(wav))
+            w.Write(Encoding.ASCII.GetBytes("RIFF")) : w.Write(36 + Sound.Length) : w.Write(Encoding.ASCII.GetBytes("WAVEfmt "))
+            w.Write(16) : w.Write(1S) : w.Write(Channels) : w.Write(Rate) : w.Write(Rate * Channels * 2) : w.Write(CShort(Channels * 2)) : w.Write(16S)
+            w.Write(Encoding.ASCII.GetBytes("data")) : w.Write(Sound.Length) : w.Write(Sound)
+        End Using
+        Return wav
+    End Function
+
     Private Shared Function WavData(ByVal file As String, ByRef FormatTag As Short, ByRef Bits As Short) As Byte()
         Dim b As Byte() = IO.File.ReadAllBytes(file)
         FormatTag = BitConverter.ToInt16(b, 20)
@@ -126,6 +136,72 @@ Public Class VideoToolsTests
         frm.LoadParameters(p)
         frm.ShowDialog()
     End Sub
+
+    ''' <summary>
+    ''' Encodes a 16x12 picture with the sound as mainModule does, with the profile that the program
+    ''' reads from "{AppExe}\WM Profiles", here from beside the tests; in frmEncodeFinished the user
+    ''' unticks "Play video file" and clicks OK.
+    ''' </summary>
+    Private Function RunEncode(ByVal Wav As String) As vtParameters
+        Dim picture As String = Path.Combine(Folder, "still.bmp")
+        Using b As New Bitmap(16, 12)
+            b.Save(picture, Imaging.ImageFormat.Bmp)
+        End Using
+        Dim p As New vtParameters
+        p.Mode = vtParameters.ModeEnum.Encode
+        With p.EncodeOptions
+            .SourceVideo = picture
+            .SourceAudio = Wav
+            .OutputFile = Path.Combine(Folder, "out.wmv")
+            .StartWhenLoaded = True
+            .CloseWhenFinished = True
+            .OptionPlayVideoFile = True
+        End With
+        p.Result.OptionPlayVideoFile = True
+
+        WMUtil.Init()
+        Dim prx As String = IO.File.ReadAllText(Directory.GetFiles(Path.Combine(Path.GetDirectoryName(GetType(VideoToolsTests).Assembly.Location), "WM Profiles"), "*.prx")(0))
+        Dim profile As WindowsMediaLib.IWMProfile = Nothing
+        WMUtil.pManager.LoadProfileByData(prx, profile)
+        WMUtil.ProfileList.Add(New WMUtil.ProfileContainer(profile, prx))
+
+        Dim answer As New Timer With {.Interval = 100}
+        AddHandler answer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms
+                                        Dim done As frmEncodeFinished = TryCast(f, frmEncodeFinished)
+                                        If done IsNot Nothing AndAlso done.CheckBox1.Checked Then
+                                            done.CheckBox1.Checked = False
+                                            done.OK_Button.PerformClick()
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+        answer.Start()
+        Dim frm As New frmVideoMix3
+        frm.LoadParameters(p)
+        frm.ShowDialog()
+        answer.Stop()
+        Return p
+    End Function
+
+    ''' <summary>
+    ''' The sound chunks of an AVI file that the encode wrote, and its count of video frames.
+    ''' </summary>
+    Private Shared Function AviSound(ByVal file As String, ByRef Frames As Integer) As Byte()
+        Dim avi As Byte() = IO.File.ReadAllBytes(file)
+        Dim audio As New List(Of Byte)
+        Dim pos As Integer = Encoding.ASCII.GetString(avi).IndexOf("movi") + 4
+        While Encoding.ASCII.GetString(avi, pos, 4) <> "idx1"
+            Dim size As Integer = BitConverter.ToInt32(avi, pos + 4)
+            If Encoding.ASCII.GetString(avi, pos, 4) = "00db" Then Frames += 1 Else audio.AddRange(avi.Skip(pos + 8).Take(size))
+            pos += 8 + size + (size And 1)
+        End While
+        Return audio.ToArray()
+    End Function
+
+    Private Shared Function Crossings(ByVal Samples As Short()) As Integer
+        Return Enumerable.Range(1, Samples.Length - 1).Count(Function(i) (Samples(i - 1) < 0) <> (Samples(i) < 0))
+    End Function
 
     Private Function Snaps() As Integer()
         Return Directory.GetFiles(Folder, "AAAA-*.jpg").Select(Function(f) CInt(Path.GetFileNameWithoutExtension(f).Substring(5))).OrderBy(Function(n) n).ToArray()
@@ -212,70 +288,35 @@ Public Class VideoToolsTests
 
     <Fact>
     Public Sub Encode_PictureAndSoundGiveVideoOfTheSoundsLengthAndSavePlayChoice()
-        Dim picture As String = Path.Combine(Folder, "still.bmp")
-        Using b As New Bitmap(16, 12)
-            b.Save(picture, Imaging.ImageFormat.Bmp)
-        End Using
         ' 1.5 s of stereo 44100 Hz sound, the profile's own format.
         Dim sound As Byte() = ToBytes(Tone(2 * 44100 * 3 \ 2))
-        Dim wav As String = Path.Combine(Folder, "song.wav")
-        Using w As New BinaryWriter(IO.File.Create(wav))
-            w.Write(Encoding.ASCII.GetBytes("RIFF")) : w.Write(36 + sound.Length) : w.Write(Encoding.ASCII.GetBytes("WAVEfmt "))
-            w.Write(16) : w.Write(1S) : w.Write(2S) : w.Write(44100) : w.Write(44100 * 4) : w.Write(4S) : w.Write(16S)
-            w.Write(Encoding.ASCII.GetBytes("data")) : w.Write(sound.Length) : w.Write(sound)
-        End Using
-        Dim p As New vtParameters
-        p.Mode = vtParameters.ModeEnum.Encode
-        With p.EncodeOptions
-            .SourceVideo = picture
-            .SourceAudio = wav
-            .OutputFile = Path.Combine(Folder, "out.wmv")
-            .StartWhenLoaded = True
-            .CloseWhenFinished = True
-            .OptionPlayVideoFile = True
-        End With
-        p.Result.OptionPlayVideoFile = True
 
-        ' The profile that the program reads from "{AppExe}\WM Profiles", here from beside the tests.
-        WMUtil.Init()
-        Dim prx As String = IO.File.ReadAllText(Directory.GetFiles(Path.Combine(Path.GetDirectoryName(GetType(VideoToolsTests).Assembly.Location), "WM Profiles"), "*.prx")(0))
-        Dim profile As WindowsMediaLib.IWMProfile = Nothing
-        WMUtil.pManager.LoadProfileByData(prx, profile)
-        WMUtil.ProfileList.Add(New WMUtil.ProfileContainer(profile, prx))
-
-        ' frmEncodeFinished: the user unticks "Play video file" and clicks OK.
-        Dim answer As New Timer With {.Interval = 100}
-        AddHandler answer.Tick, Sub()
-                                    For Each f As Form In Application.OpenForms
-                                        Dim done As frmEncodeFinished = TryCast(f, frmEncodeFinished)
-                                        If done IsNot Nothing AndAlso done.CheckBox1.Checked Then
-                                            done.CheckBox1.Checked = False
-                                            done.OK_Button.PerformClick()
-                                            Exit For
-                                        End If
-                                    Next
-                                End Sub
-        answer.Start()
-        Dim frm As New frmVideoMix3
-        frm.LoadParameters(p)
-        frm.ShowDialog()
-        answer.Stop()
+        Dim p As vtParameters = RunEncode(WriteWav("song.wav", 44100, 2, sound))
 
         Assert.False(p.Result.OptionPlayVideoFile)
         ' The output is an AVI of whole one-second frames of the picture, carrying the sound.
-        Dim avi As Byte() = IO.File.ReadAllBytes(p.EncodeOptions.OutputFile)
-        Assert.Equal("AVI ", Encoding.ASCII.GetString(avi, 8, 4))
-        Dim frames As Integer = 0
-        Dim audio As New List(Of Byte)
-        Dim pos As Integer = Encoding.ASCII.GetString(avi).IndexOf("movi") + 4
-        While Encoding.ASCII.GetString(avi, pos, 4) <> "idx1"
-            Dim size As Integer = BitConverter.ToInt32(avi, pos + 4)
-            If Encoding.ASCII.GetString(avi, pos, 4) = "00db" Then frames += 1 Else audio.AddRange(avi.Skip(pos + 8).Take(size))
-            pos += 8 + size + (size And 1)
-        End While
+        Assert.Equal("AVI ", Encoding.ASCII.GetString(IO.File.ReadAllBytes(p.EncodeOptions.OutputFile), 8, 4))
+        Dim frames As Integer
+        Dim audio As Byte() = AviSound(p.EncodeOptions.OutputFile, frames)
         Assert.Equal(sound, audio.Take(sound.Length).ToArray())
-        Assert.Equal(frames * 44100 * 4, audio.Count)
+        Assert.Equal(frames * 44100 * 4, audio.Length)
         Assert.InRange(frames, 2, 3)
+    End Sub
+
+    <Fact>
+    Public Sub Encode_SoundAtAnotherRateOrInMonoKeepsItsLengthAndPitch()
+        ' 1.5 s of a tone, stereo at 48000 Hz and mono at 44100 Hz, into the profile's 44100 Hz stereo.
+        For Each format As Integer() In {New Integer() {48000, 2}, New Integer() {44100, 1}}
+            Dim sine As Short() = Tone(format(0) * format(1) * 3 \ 2)
+            Dim frames As Integer
+            Dim audio As Byte() = AviSound(RunEncode(WriteWav(format(0) & ".wav", format(0), CShort(format(1)), ToBytes(sine))).EncodeOptions.OutputFile, frames)
+
+            Dim source As Short() = sine.Where(Function(s, i) i Mod format(1) = 0).ToArray()
+            Dim left As Short() = Enumerable.Range(0, audio.Length \ 4).Select(Function(i) BitConverter.ToInt16(audio, i * 4)).ToArray()
+            ' The sound lasts 1.5 s at the output's rate and crosses zero as often as the source.
+            Assert.InRange(Array.FindLastIndex(left, Function(s) s <> 0) + 1, 44100 * 3 \ 2 - 2, 44100 * 3 \ 2 + 2)
+            Assert.InRange(Crossings(left), Crossings(source) - 2, Crossings(source) + 2)
+        Next
     End Sub
 
 End Class
