@@ -7,7 +7,12 @@ Public Class frmEncodeFinished
     ''' </summary>
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
         If CheckBox1.Checked Then
-            Process.Start(VideoFile)
+            ' Mono's shell start opens no files on Linux, so there xdg-open opens it.
+            If Environment.OSVersion.Platform = PlatformID.Unix Then
+                Process.Start("xdg-open", """" & VideoFile & """")
+            Else
+                Process.Start(VideoFile)
+            End If
         End If
 
         If Not (Pars Is Nothing) Then
