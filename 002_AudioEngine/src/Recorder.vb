@@ -68,7 +68,7 @@ Public Class Recorder
             End SyncLock
 
 
-            If FloatBuffer.Count < SamplesAvailable Then ReDim FloatBuffer((SamplesAvailable + AE.ASIO_BufferSize) * fwriter.TotalChannels)
+            If FloatBuffer.Count <= SamplesAvailable * fwriter.TotalChannels Then ReDim FloatBuffer((SamplesAvailable + AE.ASIO_BufferSize) * fwriter.TotalChannels)
             If fwriter.TotalChannels = 1 Then
                 If fwriterBufferIndex = 0 Then
                     Array.Copy(fwriter.DataBuffer_1_L, FloatBuffer, SamplesAvailable)

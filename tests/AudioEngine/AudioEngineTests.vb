@@ -253,6 +253,8 @@ Public Class AudioEngineTests
             For b As Integer = 0 To blocks - 1
                 source.RequestData(b * AE.ASIO_BufferSize, AE.ASIO_BufferSize)
                 writer.RequestData(b * AE.ASIO_BufferSize, AE.ASIO_BufferSize)
+                ' A disk pass that comes late finds half of the blocks waiting.
+                If b = blocks \ 2 Then rec.WriteToDisk()
             Next
             rec.StopRecording()
             ' The engine's WDM output latency is left out of the file.
