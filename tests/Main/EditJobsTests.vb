@@ -1,111 +1,27 @@
-Imports System.Threading
 Imports Main
-
-''' <summary>
-''' The main window with a new project, as the start menu's Create leaves it (CreateNewProject with
-''' its default channels, the track editor inside the window), on its own window thread. The engine
-''' is initialized only when nothing has yet; frmMain is not shown, so its start does not run again.
-''' </summary>
-Public Class EditJobsFixture
-    Implements IDisposable
-
-    Public Frm As frmMain
-    Public Wav As String
-    ''' <summary>Messages that came up, closed so that a failing step does not wait on them.</summary>
-    Public ReadOnly Messages As New List(Of String)
-    Private Invoker As Control
-    Private WithEvents Closer As System.Windows.Forms.Timer
-
-    Public Sub New()
-        Dim Ready As New ManualResetEvent(False)
-        Dim UI As New Thread(Sub()
-                                 Invoker = New Control()
-                                 Invoker.CreateControl()
-                                 Ready.Set()
-                                 Application.Run()
-                             End Sub)
-        UI.IsBackground = True
-        UI.SetApartmentState(ApartmentState.STA)
-        UI.Start()
-        Ready.WaitOne()
-        ' Two seconds of a 16-bit stereo 440 Hz tone at 44100 Hz.
-        Wav = Path.Combine(Path.GetTempPath(), "eam edit tone.wav")
-        Using W As New BinaryWriter(File.Create(Wav))
-            Dim Samples As Integer = 44100 * 2
-            W.Write("RIFF".ToCharArray()) : W.Write(36 + Samples * 4) : W.Write("WAVEfmt ".ToCharArray())
-            W.Write(16) : W.Write(CShort(1)) : W.Write(CShort(2)) : W.Write(44100) : W.Write(44100 * 4) : W.Write(CShort(4)) : W.Write(CShort(16))
-            W.Write("data".ToCharArray()) : W.Write(Samples * 4)
-            For i As Integer = 0 To Samples - 1
-                Dim S As Short = CShort(8000 * Math.Sin(2 * Math.PI * 440 * i / 44100))
-                W.Write(S) : W.Write(S)
-            Next
-        End Using
-        Run(Sub()
-                If Not AudioEngine.AE.Global_Initialized Then Assert.True(AudioEngine.AE.Global_Init(0), AudioEngine.AE.Global_Init_ERRORMSG)
-                Closer = New System.Windows.Forms.Timer With {.Interval = 200, .Enabled = True}
-                ' The input the user chose once, so a new project does not ask for it.
-                If GlobalSettings.Engine.DefaultInput = "" Then GlobalSettings.Engine.DefaultInput = AudioEngine.AE.ASIOInputs(0).Name
-                Frm = New frmMain()
-                ' What the window's Load does: frmMainObj and the DPI scale.
-                GetType(Form).GetMethod("OnLoad", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Frm, New Object() {EventArgs.Empty})
-                Frm.TrackEditor = New frmTrackEditor()
-                Dim Folder As String = Path.Combine(Path.GetTempPath(), "eam edit " & Guid.NewGuid().ToString("N"))
-                Assert.True(Frm.CreateNewProject(Folder & "\edit.eamixer", True))
-            End Sub)
-    End Sub
-
-    Private Sub Closer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Closer.Tick
-        For Each F As Form In Application.OpenForms.Cast(Of Form)().ToList()
-            If F.Visible AndAlso F.GetType().Name = "MessageBoxForm" Then
-                Messages.Add(String.Join(" ", F.Controls.Cast(Of Control)().Select(Function(c) c.Text)))
-                F.Close()
-            End If
-        Next
-    End Sub
-
-    ''' <summary>Runs Work on the window thread; no message may have come up meanwhile.</summary>
-    Public Sub Run(ByVal Work As Action)
-        Dim Failure As Exception = Nothing
-        Invoker.Invoke(CType(Sub()
-                                 Try
-                                     Work()
-                                 Catch ex As Exception
-                                     Failure = ex
-                                 End Try
-                             End Sub, MethodInvoker))
-        If Failure IsNot Nothing Then Throw New Exception(Failure.Message, Failure)
-        Assert.Empty(Messages)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Run(Sub()
-                Closer.Stop()
-                ' Closed as the program closes a project, which stops its engine thread.
-                Frm.Project.Close()
-                Frm.Dispose()
-            End Sub)
-        Invoker.BeginInvoke(CType(Sub() Application.ExitThread(), MethodInvoker))
-    End Sub
-End Class
 
 ''' <summary>
 ''' Jobs 7, 8 and 10 from the main window: editing events, channels and automation, each undone and
 ''' redone through the toolbar.
 ''' </summary>
+<Collection(MainWindowFixture.Name)>
 Public Class EditJobsTests
-    Implements IClassFixture(Of EditJobsFixture)
 
-    Private ReadOnly Fx As EditJobsFixture
+    Private ReadOnly Fx As MainWindowFixture
+    Private ReadOnly P As ProjectClass
 
-    Public Sub New(ByVal Fx As EditJobsFixture)
+    ''' <summary>Each test gets a new project, as the start menu's Create leaves it.</summary>
+    Public Sub New(ByVal Fx As MainWindowFixture)
         Me.Fx = Fx
+        Fx.Reset()
+        P = Fx.NewProject("edit")
     End Sub
 
-    Private ReadOnly Property P As ProjectClass
-        Get
-            Return Fx.Frm.Project
-        End Get
-    End Property
+    ''' <summary>Runs Work on the window thread; no message may have come up meanwhile.</summary>
+    Private Sub Run(ByVal Work As Action)
+        Fx.Run(Work)
+        Assert.Empty(Fx.Messages)
+    End Sub
 
     ''' <summary>Clicks a toolbar button or menu item of the main window, found by its name.</summary>
     Private Sub Click(ByVal Name As String)
@@ -138,7 +54,7 @@ Public Class EditJobsTests
         Dim Chn As AudioChannel = P.AudioChannels.First(Function(c) c.ShowRecordButton)
         Chn.AudioEngineEvents.LockEventList()
         Chn.AudioEngineEvents.EventsList.Clear()
-        Dim Ev As AudioEngine.WaveEventClass = P.Edit.Events.AddAudioEvent(Chn.ID, 4, New AudioEngine.AudioFileInfo(Fx.Wav), True)
+        Dim Ev As AudioEngine.WaveEventClass = P.Edit.Events.AddAudioEvent(Chn.ID, 4, New AudioEngine.AudioFileInfo(Fx.Tone), True)
         Chn.AudioEngineEvents.UnLockEventList()
         Ev.Selected = True
         Return Chn
@@ -148,23 +64,9 @@ Public Class EditJobsTests
         Return Chn.AudioEngineEvents.EventsList.Cast(Of AudioEngine.WaveEventClass)().OrderBy(Function(e) e.BeatPos).ToList()
     End Function
 
-    ''' <summary>Answers the next modal window of the given type with the named button.</summary>
-    Private Sub AnswerNext(ByVal FormType As String, ByVal ButtonName As String)
-        Dim T As New System.Windows.Forms.Timer With {.Interval = 50}
-        AddHandler T.Tick, Sub()
-                               For Each F As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                                   If F.Visible AndAlso F.GetType().Name = FormType Then
-                                       T.Stop()
-                                       CType(F.Controls.Find(ButtonName, True)(0), Button).PerformClick()
-                                   End If
-                               Next
-                           End Sub
-        T.Start()
-    End Sub
-
     <Fact>
     Public Sub EditEvents_FromToolbarAndMenus_EachUndoneAndRedone()
-        Fx.Run(Sub()
+        Run(Sub()
                    Dim Chn As AudioChannel = ChannelWithEvent()
                    Dim Len As Double = Events(Chn)(0).LengthMS
                    ' Split at the cursor, one beat into the event.
@@ -201,7 +103,7 @@ Public Class EditJobsTests
                    Assert.Equal(2, Events(Chn).Count)
                    ' Paste at: the dialog's Paste.
                    P.Seek(30)
-                   AnswerNext("frmPasteAt", "btnPaste")
+                   Fx.Answer = Sub(F) If TypeOf F Is frmPasteAt Then MainWindowFixture.Find(Of Button)(F, "btnPaste").PerformClick()
                    Click("mnuPasteAt")
                    Assert.Equal(New Double() {4, 5, 30, 31}, Events(Chn).Select(Function(e) e.BeatPos).ToArray())
                    Click("btnUndo")
@@ -225,7 +127,7 @@ Public Class EditJobsTests
                    Dim Locked As AudioChannel = P.AudioChannel(P.Edit.Track.AddNewAudioTrack())
                    Locked.EditMode = GUIControls.GFTrackEditSettingsCtrl.EditModeENUM.Locked
                    Locked.AudioEngineEvents.LockEventList()
-                   P.Edit.Events.AddAudioEvent(Locked.ID, 4, New AudioEngine.AudioFileInfo(Fx.Wav), True).Selected = True
+                   P.Edit.Events.AddAudioEvent(Locked.ID, 4, New AudioEngine.AudioFileInfo(Fx.Tone), True).Selected = True
                    Locked.AudioEngineEvents.UnLockEventList()
                    Fx.Frm.TrackEditor.UpdateChannelsControls()
                    Click("btnDelete")
@@ -237,7 +139,7 @@ Public Class EditJobsTests
 
     <Fact>
     Public Sub Channels_AddEachKindFromChannelMenu_ThenChannelTab()
-        Fx.Run(Sub()
+        Run(Sub()
                    ' A MIDI channel, undone, redone, and undone again (the project file keeps no MIDI channel).
                    Dim Before As List(Of Long) = P.ChannelsOrder.ToList()
                    Click("mnuAddMidiChannel")
@@ -266,7 +168,7 @@ Public Class EditJobsTests
                    ' The channel tab acts on the selected channel.
                    Dim Aux As AudioChannel = P.AudioChannel(Added(2))
                    Aux.Selected = True
-                   ' The window is not shown here, so the button's click is raised directly.
+                   ' The button's click is raised directly, whichever of the window's tabs is in front.
                    GetType(Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Fx.Frm.Controls.Find("btnMute", True)(0), New Object() {EventArgs.Empty})
                    Assert.True(Aux.Mute)
                    Dim Pan As TrackBar = CType(Fx.Frm.Controls.Find("TrkBarPan", True)(0), TrackBar)
@@ -303,12 +205,12 @@ Public Class EditJobsTests
 
     <Fact>
     Public Sub FadesAndCrossfade_FollowTheCursorAndTheOverlap_MoveStopsAtZero()
-        Fx.Run(Sub()
+        Run(Sub()
                    Dim Chn As AudioChannel = ChannelWithEvent()
                    Dim A As AudioEngine.WaveEventClass = Events(Chn)(0)
                    Dim Len As Double = A.GetEndBeatN(P.AudioEngine.MidiClock) - A.BeatPos
                    Chn.AudioEngineEvents.LockEventList()
-                   Dim B As AudioEngine.WaveEventClass = P.Edit.Events.AddAudioEvent(Chn.ID, 4 + Len - 1, New AudioEngine.AudioFileInfo(Fx.Wav), True)
+                   Dim B As AudioEngine.WaveEventClass = P.Edit.Events.AddAudioEvent(Chn.ID, 4 + Len - 1, New AudioEngine.AudioFileInfo(Fx.Tone), True)
                    Chn.AudioEngineEvents.UnLockEventList()
                    B.Selected = True
                    ' The one beat where the two overlap becomes A's fade-out and B's fade-in.
@@ -348,19 +250,11 @@ Public Class EditJobsTests
 
     <Fact>
     Public Sub Automation_SetupAddsAVolumeLane_PointsDriveTheChannel()
-        Fx.Run(Sub()
+        Run(Sub()
                    Dim Chn As AudioChannel = ChannelWithEvent()
                    Dim Lanes As Integer = Chn.Automation.Count
                    ' The setup window: add the first lane offered (Volume), then close.
-                   Dim T As New System.Windows.Forms.Timer With {.Interval = 50}
-                   AddHandler T.Tick, Sub()
-                                          Dim F As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(o) TypeOf o Is frmChnAutomationSetup AndAlso o.Visible)
-                                          If F Is Nothing Then Exit Sub
-                                          T.Stop()
-                                          CType(F.Controls.Find("btnAdd", True)(0), Button).PerformClick()
-                                          F.Close()
-                                      End Sub
-                   T.Start()
+                   Fx.Answer = Sub(F) If TypeOf F Is frmChnAutomationSetup Then MainWindowFixture.Find(Of Button)(F, "btnAdd").PerformClick() : F.Close()
                    ClickAutomationButton(Chn.ID)
                    Assert.Equal(Lanes + 1, Chn.Automation.Count)
                    Dim Auto As AudioEngine.AutomationClass = Chn.Automation.Last()

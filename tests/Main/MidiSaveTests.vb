@@ -4,13 +4,14 @@ Imports Main
 ''' Job 2 with a MIDI channel: Channel > Add > Midi Channel, then the undo backup (each 11th undo
 ''' step) and Project > Save write it, and Open reads it back in its place among the channels.
 ''' </summary>
+<Collection(MainWindowFixture.Name)>
 Public Class MidiSaveTests
-    Implements IClassFixture(Of ProjectJobsFixture)
 
-    Private ReadOnly Fx As ProjectJobsFixture
+    Private ReadOnly Fx As MainWindowFixture
 
-    Public Sub New(ByVal Fx As ProjectJobsFixture)
+    Public Sub New(ByVal Fx As MainWindowFixture)
         Me.Fx = Fx
+        Fx.Reset()
     End Sub
 
     <Fact>

@@ -4,145 +4,17 @@ Imports AudioEngine
 Imports Main
 
 ''' <summary>
-''' The main window on its own window thread, as its start leaves it for the start menu: the audio
-''' engine started (once per process, so only when nothing started it), frmMainObj set by its Load,
-''' the effects list scanned and its track editor made. frmMain is not shown, so its start does not
-''' run again. Each newly shown window is answered once: by Answer when a test sets one, message
-''' boxes with the button named Reply (their text is kept in Messages), the input list with its
-''' first input.
-''' </summary>
-Public Class ProjectJobsFixture
-    Implements IDisposable
-
-    Public Frm As frmMain
-    Public Folder As String
-    Public Tone As String
-    Public Answer As Action(Of Form)
-    Public Reply As String = "No"
-    Public ReadOnly Messages As New List(Of String)
-    Private Invoker As Control
-    Private ReadOnly Answered As New HashSet(Of Form)
-    Private AnswerFailure As Exception
-    Private WithEvents Answering As System.Windows.Forms.Timer
-
-    Public Sub New()
-        Folder = Path.Combine(Path.GetTempPath(), "eam project jobs " & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(Folder)
-        Tone = Path.Combine(Folder, "tone.wav")
-        WriteTone(Tone)
-        Dim Ready As New ManualResetEvent(False)
-        Dim UI As New Thread(Sub()
-                                 Invoker = New Control()
-                                 Invoker.CreateControl()
-                                 Ready.Set()
-                                 Application.Run()
-                             End Sub)
-        UI.IsBackground = True
-        UI.SetApartmentState(ApartmentState.STA)
-        UI.Start()
-        Ready.WaitOne()
-        Run(Sub()
-                Answering = New System.Windows.Forms.Timer With {.Interval = 100, .Enabled = True}
-                If Not AE.Global_Initialized Then Assert.True(AE.Global_Init(0), AE.Global_Init_ERRORMSG)
-                Frm = New frmMain()
-                GetType(Form).GetMethod("OnLoad", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Frm, New Object() {EventArgs.Empty})
-                VSTManager.ScanVSTs()
-                Frm.TrackEditor = New frmTrackEditor()
-            End Sub)
-    End Sub
-
-    ''' <summary>One second of a 440 Hz tone, 16-bit stereo at 44100 Hz.</summary>
-    Public Shared Sub WriteTone(ByVal FileName As String)
-        Using W As New BinaryWriter(File.Create(FileName))
-            W.Write("RIFF".ToCharArray()) : W.Write(36 + 44100 * 4) : W.Write("WAVEfmt ".ToCharArray())
-            W.Write(16) : W.Write(CShort(1)) : W.Write(CShort(2)) : W.Write(44100) : W.Write(44100 * 4) : W.Write(CShort(4)) : W.Write(CShort(16))
-            W.Write("data".ToCharArray()) : W.Write(44100 * 4)
-            For i As Integer = 0 To 44099
-                Dim S As Short = CShort(8000 * Math.Sin(2 * Math.PI * 440 * i / 44100))
-                W.Write(S) : W.Write(S)
-            Next
-        End Using
-    End Sub
-
-    ''' <summary>Runs Work on the window thread, where the modal windows it opens are answered.</summary>
-    Public Sub Run(ByVal Work As Action)
-        Dim Failure As Exception = Nothing
-        Dim Done As IAsyncResult = Invoker.BeginInvoke(CType(Sub()
-                                                             Try
-                                                                 Work()
-                                                             Catch ex As Exception
-                                                                 Failure = ex
-                                                             End Try
-                                                         End Sub, MethodInvoker))
-        ' A window that its answer left open fails the test instead of holding the run.
-        Assert.True(Done.AsyncWaitHandle.WaitOne(60000), "The window thread is still inside a window.")
-        If Failure Is Nothing Then Failure = AnswerFailure
-        AnswerFailure = Nothing
-        If Failure IsNot Nothing Then Throw New Exception(Failure.ToString(), Failure)
-    End Sub
-
-    ''' <summary>Calls one of the main window's handlers, as its menu item or button does.</summary>
-    Public Sub Handler(ByVal Name As String)
-        Run(Sub() GetType(frmMain).GetMethod(Name, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).Invoke(Frm, New Object() {Frm, EventArgs.Empty}))
-    End Sub
-
-    Public Shared Function Find(Of T As Control)(ByVal F As Form, ByVal Name As String) As T
-        Return CType(F.Controls.Find(Name, True)(0), T)
-    End Function
-
-    Private Sub Answering_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Answering.Tick
-        ' Once this fixture is done, the windows of the next test classes are not this timer's.
-        If Frm.IsDisposed Then Answering.Enabled = False : Return
-        For Each F As Form In Application.OpenForms.Cast(Of Form)().ToList()
-            If Not F.Visible OrElse Not Answered.Add(F) Then Continue For
-            Try
-                AnswerForm(F)
-            Catch ex As Exception
-                ' The test fails on it, instead of waiting on a window left open.
-                AnswerFailure = ex
-                F.Close()
-            End Try
-        Next
-    End Sub
-
-    Private Sub AnswerForm(ByVal F As Form)
-        Select Case F.GetType().Name
-            Case "MessageBoxForm"
-                Messages.Add(CStr(F.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F)))
-                Dim Buttons = F.Controls.OfType(Of Button)()
-                Dim B = If(Buttons.FirstOrDefault(Function(x) x.Text.Replace("&", "") = Reply), Buttons.FirstOrDefault())
-                If B IsNot Nothing Then B.PerformClick() Else F.Close()
-            Case "frmChooseInput"
-                Find(Of ListBox)(F, "ListBox1").SelectedIndex = 0
-                Find(Of Button)(F, "OK_Button").PerformClick()
-            Case Else
-                If Answer IsNot Nothing Then Answer(F)
-        End Select
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Run(Sub()
-                If Frm.Project IsNot Nothing Then Frm.Project.Deactivate()
-                Frm.Dispose()
-            End Sub)
-        Invoker.BeginInvoke(CType(Sub() Application.ExitThread(), MethodInvoker))
-    End Sub
-End Class
-
-''' <summary>
 ''' Jobs 1, 2, 3 and 14 from the main window: new project from the start menu, open and save,
 ''' an older project converted, and the Project tools, Options and Help menus.
 ''' </summary>
+<Collection(MainWindowFixture.Name)>
 Public Class ProjectJobsTests
-    Implements IClassFixture(Of ProjectJobsFixture)
 
-    Private ReadOnly Fx As ProjectJobsFixture
+    Private ReadOnly Fx As MainWindowFixture
 
-    Public Sub New(ByVal Fx As ProjectJobsFixture)
+    Public Sub New(ByVal Fx As MainWindowFixture)
         Me.Fx = Fx
-        Fx.Answer = Nothing
-        Fx.Reply = "No"
-        Fx.Messages.Clear()
+        Fx.Reset()
     End Sub
 
     ''' <summary>Each channel in order: name, type, mix, events, effects and automation.</summary>
@@ -161,11 +33,11 @@ Public Class ProjectJobsTests
         Fx.Answer = Sub(Menu)
                         If TypeOf Menu IsNot frmEAMStartMenu Then Exit Sub
                         If Check IsNot Nothing Then Check(Menu)
-                        Dim Templates = ProjectJobsFixture.Find(Of ListBox)(Menu, "ListBox1")
+                        Dim Templates = MainWindowFixture.Find(Of ListBox)(Menu, "ListBox1")
                         Templates.SelectedIndex = Templates.Items.IndexOf(Template)
-                        ProjectJobsFixture.Find(Of TextBox)(Menu, "TextBox1").Text = Name
-                        ProjectJobsFixture.Find(Of TextBox)(Menu, "TextBox2").Text = Path.Combine(Fx.Folder, Name)
-                        ProjectJobsFixture.Find(Of Button)(Menu, "btnCreateNew").PerformClick()
+                        MainWindowFixture.Find(Of TextBox)(Menu, "TextBox1").Text = Name
+                        MainWindowFixture.Find(Of TextBox)(Menu, "TextBox2").Text = Path.Combine(Fx.Folder, Name)
+                        MainWindowFixture.Find(Of Button)(Menu, "btnCreateNew").PerformClick()
                     End Sub
         Fx.Handler("NewToolStripMenuItem_Click")
     End Sub
@@ -188,7 +60,7 @@ Public Class ProjectJobsTests
                             Sub(Menu)
                                 ' The proposed folder is under My Documents, named after the project.
                                 Assert.Equal(Environment.GetFolderPath(Environment.SpecialFolder.Personal) & "\Easy audio mixer 2\Project 1",
-                                             ProjectJobsFixture.Find(Of TextBox)(Menu, "TextBox2").Text)
+                                             MainWindowFixture.Find(Of TextBox)(Menu, "TextBox2").Text)
                             End Sub)
         Dim Song As String = Path.Combine(Fx.Folder, "Song")
         Assert.True(File.Exists(Path.Combine(Song, "Song.eamixer")))
@@ -259,7 +131,7 @@ Public Class ProjectJobsTests
         Fx.Run(Sub()
                    Dim Menu As New frmEAMStartMenu
                    Menu.Show()
-                   Dim Recent = ProjectJobsFixture.Find(Of ListBox)(Menu, "ListBox2")
+                   Dim Recent = MainWindowFixture.Find(Of ListBox)(Menu, "ListBox2")
                    Recent.SelectedItem = Recent.Items.Cast(Of Object)().First(Function(i) i.ToString().StartsWith("Mix   ("))
                    GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Recent, New Object() {EventArgs.Empty})
                End Sub)
@@ -287,9 +159,9 @@ Public Class ProjectJobsTests
         ' Project > Save as: a copy of the project folder under the new name, saved there.
         Fx.Answer = Sub(F)
                         If TypeOf F IsNot frmSaveAs Then Exit Sub
-                        ProjectJobsFixture.Find(Of TextBox)(F, "TextBox1").Text = "Mix copy"
-                        ProjectJobsFixture.Find(Of TextBox)(F, "TextBox2").Text = Fx.Folder
-                        ProjectJobsFixture.Find(Of Button)(F, "OK_Button").PerformClick()
+                        MainWindowFixture.Find(Of TextBox)(F, "TextBox1").Text = "Mix copy"
+                        MainWindowFixture.Find(Of TextBox)(F, "TextBox2").Text = Fx.Folder
+                        MainWindowFixture.Find(Of Button)(F, "OK_Button").PerformClick()
                     End Sub
         Fx.Handler("mnuSaveAs_Click")
         Dim Copy As String = Path.Combine(Fx.Folder, "Mix copy")
@@ -386,13 +258,13 @@ Public Class ProjectJobsTests
         Try
             Fx.Answer = Sub(F)
                             If TypeOf F IsNot frmEAMConfig Then Exit Sub
-                            Dim Inputs = ProjectJobsFixture.Find(Of ListBox)(F, "ListBox1")
+                            Dim Inputs = MainWindowFixture.Find(Of ListBox)(F, "ListBox1")
                             Inputs.SelectedIndex = Inputs.Items.Count - 1
                             Input = Inputs.SelectedItem.ToString()
-                            Dim Outputs = ProjectJobsFixture.Find(Of ListBox)(F, "ListBox2")
+                            Dim Outputs = MainWindowFixture.Find(Of ListBox)(F, "ListBox2")
                             Outputs.SelectedIndex = 0
                             Output = Outputs.SelectedItem.ToString()
-                            ProjectJobsFixture.Find(Of Button)(F, "btnOK").PerformClick()
+                            MainWindowFixture.Find(Of Button)(F, "btnOK").PerformClick()
                         End Sub
             Fx.Handler("ConfigurationToolStripMenuItem_Click")
             Assert.NotNull(Output)
@@ -425,7 +297,7 @@ Public Class ProjectJobsTests
         Dim Earlier = Running()
         ' Here the program running is the test runner, so the setting names the folder that
         ' "{AppEXE}\HelpViewer.exe" names when Main.exe runs.
-        Dim Settings As Object = GetType(frmMain).Assembly.GetType("Main.My.MySettings").GetProperty("Default", BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic).GetValue(Nothing)
+        Dim Settings As Object = MainWindowFixture.Settings
         Dim Setting As String = Settings("HelpApp")
         Assert.Equal("{AppEXE}\HelpViewer.exe", Setting)
         Settings("HelpApp") = Path.GetDirectoryName(Viewer) & "\HelpViewer.exe"
@@ -454,15 +326,16 @@ Public Class ProjectJobsTests
         Dim Listed As New List(Of String)
         Fx.Answer = Sub(F)
                         If TypeOf F IsNot frmShortCuts Then Exit Sub
-                        For Each Item As ListViewItem In ProjectJobsFixture.Find(Of ListView)(F, "ListView1").Items
+                        For Each Item As ListViewItem In MainWindowFixture.Find(Of ListView)(F, "ListView1").Items
                             Listed.Add(Item.Text)
                         Next
-                        ProjectJobsFixture.Find(Of Button)(F, "OK_Button").PerformClick()
+                        MainWindowFixture.Find(Of Button)(F, "OK_Button").PerformClick()
                     End Sub
         Fx.Handler("mnuShortCuts_Click")
         Dim MenuKeys As New List(Of String)
+        ' The program's own items: not the system menu that Windows Forms merges in for the maximized track editor.
         Dim Walk As Action(Of ToolStripItemCollection) = Sub(Items)
-                                                              For Each Mi As ToolStripMenuItem In Items.OfType(Of ToolStripMenuItem)()
+                                                              For Each Mi As ToolStripMenuItem In Items.OfType(Of ToolStripMenuItem)().Where(Function(m) m.GetType() Is GetType(ToolStripMenuItem))
                                                                   If Mi.ShortcutKeys <> Keys.None Then MenuKeys.Add(If((Mi.ShortcutKeys And Keys.Control) = Keys.Control, "Ctrl+", "") & (Mi.ShortcutKeys And Keys.KeyCode).ToString())
                                                                   Walk(Mi.DropDownItems)
                                                               Next
@@ -494,8 +367,8 @@ Public Class ProjectJobsTests
         Dim Shown As String = Nothing
         Fx.Answer = Sub(F)
                         If TypeOf F IsNot frmEAMAbout Then Exit Sub
-                        Shown = ProjectJobsFixture.Find(Of Label)(F, "LabelUserName").Text
-                        ProjectJobsFixture.Find(Of Button)(F, "OKButton").PerformClick()
+                        Shown = MainWindowFixture.Find(Of Label)(F, "LabelUserName").Text
+                        MainWindowFixture.Find(Of Button)(F, "OKButton").PerformClick()
                     End Sub
         Fx.Handler("mnuAbout_Click")
         Assert.False(CheckRegistrationClass.IsFullVersion)

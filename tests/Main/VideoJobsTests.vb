@@ -1,74 +1,24 @@
 Imports System.Reflection
-Imports AudioEngine
 Imports Main
 
 ''' <summary>
 ''' Video menu of the main window through frmMain's own handlers, on a project made as the start
-''' menu makes it (the window is loaded, not shown), with VideoTools built beside Main.exe.
+''' menu makes it, with VideoTools built beside Main.exe.
 ''' </summary>
+<Collection(MainWindowFixture.Name)>
 Public Class VideoJobsTests
-    Implements IDisposable
 
-    Private Frm As frmMain
-    Private Folder As String
-    Private WithEvents Answering As System.Windows.Forms.Timer
-    Private ReadOnly Handled As New HashSet(Of Form)
-    Private ReadOnly Messages As New List(Of String)
-    Private DropFile As String
+    Private ReadOnly Fx As MainWindowFixture
+    Private ReadOnly Frm As frmMain
+    Private ReadOnly Folder As String
 
-    ''' <summary>
-    ''' Under the test runner {AppEXE} is the runner's folder: the VideoTools setting is pointed from
-    ''' there at the VideoTools.exe built beside Main.exe.
-    ''' </summary>
-    Shared Sub New()
-        Dim Settings As Type = GetType(frmMain).Assembly.GetType("Main.My.MySettings")
-        Dim Current As Object = Settings.GetProperty("Default").GetValue(Nothing)
-        Dim Setting As String = CStr(Settings.GetProperty("VideoTools").GetValue(Current))
-        If Setting.Contains("{AppEXE}\..") Then Return
-        Dim AppExe As String = Util.GetAbsolutePath("{AppEXE}", False)
-        Dim Built As String = Path.GetDirectoryName(GetType(frmMain).Assembly.Location)
-        Dim Up As String = String.Concat(Enumerable.Repeat("\..", AppExe.Trim("/"c).Split("/"c).Length))
-        Settings.GetProperty("VideoTools").SetValue(Current, Replace(Setting, "{AppEXE}", "{AppEXE}" & Up & Built))
-    End Sub
-
-    Public Sub New()
-        If Not AE.Global_Initialized Then Assert.True(AE.Global_Init(0), AE.Global_Init_ERRORMSG)
-        Frm = New frmMain()
-        GetType(Form).GetMethod("OnLoad", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Frm, New Object() {EventArgs.Empty})
-        Frm.TrackEditor = New frmTrackEditor()
-        Folder = Path.Combine(Path.GetTempPath(), "eam video " & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(Folder)
-        Answering = New System.Windows.Forms.Timer With {.Interval = 100, .Enabled = True}
-        Assert.True(Frm.CreateNewProject(Folder & "\video.eamixer", True))
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Answering.Enabled = False
-        For Each F As Form In Application.OpenForms.Cast(Of Form)().Where(Function(o) o.Visible AndAlso o IsNot Frm).ToList()
-            F.Close()
-        Next
-        If Frm.Project IsNot Nothing Then Frm.Project.Deactivate()
-        Frm.Dispose()
-    End Sub
-
-    ''' <summary>
-    ''' The Add video window gets DropFile dropped on it, then OK; message boxes get their first button.
-    ''' </summary>
-    Private Sub Answering_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Answering.Tick
-        For Each F As Form In Application.OpenForms.Cast(Of Form)().ToList()
-            If F Is Frm OrElse TypeOf F Is frmVideoPreview OrElse Not F.Visible OrElse Handled.Contains(F) Then Continue For
-            Handled.Add(F)
-            If TypeOf F Is frmAddVideoFile Then
-                Dim Data As New DataObject(DataFormats.FileDrop, New String() {DropFile})
-                GetType(frmAddVideoFile).GetMethod("frmAddVideoFile_DragDrop", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(F, New Object() {F, New DragEventArgs(Data, 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
-                GetType(frmAddVideoFile).GetMethod("OK_Button_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(F, New Object() {Nothing, EventArgs.Empty})
-            Else
-                If F.GetType().Name.Contains("MessageBox") Then Messages.Add(String.Join(" | ", F.Controls.Cast(Of Control)().Select(Function(c) c.Text)))
-                Dim Buttons = F.Controls.OfType(Of Button)().Concat(F.Controls.Cast(Of Control)().SelectMany(Function(c) c.Controls.OfType(Of Button)())).ToList()
-                Dim Yes As Button = Buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = "Yes")
-                If Yes IsNot Nothing Then Yes.PerformClick() Else If Buttons.Count > 0 Then Buttons(0).PerformClick() Else F.Close()
-            End If
-        Next
+    ''' <summary>Each test gets a new project.</summary>
+    Public Sub New(ByVal Fx As MainWindowFixture)
+        Me.Fx = Fx
+        Fx.Reset()
+        Fx.NewProject("video")
+        Frm = Fx.Frm
+        Folder = Fx.Folder
     End Sub
 
     ''' <summary>
@@ -104,14 +54,20 @@ Public Class VideoJobsTests
 
     <Fact>
     Public Sub AddVideo_ExtractsSnapshotsAndSound_PutsTheVideoTrackOnTop_RemoveVideoClearsIt()
-        DropFile = Path.Combine(Folder, "clip.avi")
-        WriteAvi(DropFile, 25)
+        Dim Clip As String = Path.Combine(Folder, "clip.avi")
+        WriteAvi(Clip, 25)
         Dim Before As Integer = Frm.Project.AudioChannels.Count
+        Fx.Answer = Sub(F)
+                        If TypeOf F IsNot frmAddVideoFile Then Exit Sub
+                        Dim Data As New DataObject(DataFormats.FileDrop, New String() {Clip})
+                        GetType(frmAddVideoFile).GetMethod("frmAddVideoFile_DragDrop", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(F, New Object() {F, New DragEventArgs(Data, 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
+                        GetType(frmAddVideoFile).GetMethod("OK_Button_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(F, New Object() {Nothing, EventArgs.Empty})
+                    End Sub
 
-        Frm.mnuAddVideo_Click(Nothing, EventArgs.Empty)
+        Fx.Handler("mnuAddVideo_Click", Nothing, EventArgs.Empty)
 
-        Assert.Empty(Messages)
-        Assert.Equal(DropFile, Frm.Project.Video.VideoFile)
+        Assert.Empty(Fx.Messages)
+        Assert.Equal(Clip, Frm.Project.Video.VideoFile)
         Assert.True(Frm.Project.Video.TotalSnapshots >= 2, "snapshots: " & Frm.Project.Video.TotalSnapshots)
         Assert.NotEmpty(Directory.GetFiles(Frm.Project.Paths.VideoSnapshotsPath.Replace("\", "/"), "*.jpg"))
         Assert.NotNull(Frm.Project.Video.SnapshotImage(0))
@@ -125,7 +81,8 @@ Public Class VideoJobsTests
         Assert.True(File.Exists(Path.Combine(Folder, "Audio", "clip.wav")))
 
         ' Video > Remove video, answering Yes: the video and its sound channel go, one undo step.
-        GetType(frmMain).GetMethod("mnuRemoveVideo_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Frm, New Object() {Nothing, EventArgs.Empty})
+        Fx.Reply = "Yes"
+        Fx.Handler("mnuRemoveVideo_Click", Nothing, EventArgs.Empty)
         Assert.Equal("", Frm.Project.Video.VideoFile)
         Assert.Equal(Before, Frm.Project.AudioChannels.Count)
     End Sub
