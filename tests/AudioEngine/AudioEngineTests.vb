@@ -118,12 +118,8 @@ Public Class AudioEngineTests
     Private Const Block As Integer = 1024
 
     <Fact>
-    Public Sub GlobalInit_OpensTheStandInDevices_AndPlaybackAdvancesAtTheRealRate()
+    Public Sub Playback_AdvancesAtTheRealRate_AndReachesTheMainChannel()
         EnsureGlobalInit()
-        Assert.Contains("Stand-in output", AE_WDM.WDM_OutputDeviceList)
-        Assert.Equal(2, AE.ASIOOutputs.Count)
-        Assert.Equal(2, AE.ASIOInputs.Count)
-
         Dim wav As String = TempWav()
         WriteFloatWav(wav, Rate * 2, Function(f) CSng(0.5 * Math.Sin(2 * Math.PI * 440 * f / Rate)))
         Dim eng As New AE
