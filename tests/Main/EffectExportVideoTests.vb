@@ -283,9 +283,18 @@ Public Class EffectExportVideoTests
                    Dim C = Chn(0)
                    PickFromInsertMenu(C, "Delay")
                    Dim Effect As VSTFx = C.AudioEngineChannel.FXList.Single()
-                   ' The editor's two mix knobs at their top.
-                   Effect.Program_SetParameter(2, 1)
-                   Effect.Program_SetParameter(5, 1)
+                   ' The editor's two mix knobs turned to their top, each dragged upwards as a user does.
+                   Dim Knobs As Control = MainWindowFixture.Find(Of Control)(Effect.EditorForm, "GfControlContainer1")
+                   For Each Mix As GUIControls.GFControlClass In CType(Knobs, GUIControls.GFControlContainer).ChildControls.OfType(Of GUIControls.GFPotParameter)().Where(Function(k) k.Title = "Mix").ToList()
+                       Dim X As Integer = Mix.Rect.X + Mix.Rect.Width \ 2, Y As Integer = Mix.Rect.Y + Mix.Rect.Height \ 2
+                       Dim Raise = Sub(E As String, B As MouseButtons, At As Integer) GetType(Control).GetMethod("On" & E, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Knobs, New Object() {New MouseEventArgs(B, 1, X, At, 0)})
+                       Raise("MouseMove", MouseButtons.None, Y)
+                       Raise("MouseDown", MouseButtons.Left, Y)
+                       Raise("MouseMove", MouseButtons.Left, Y - 200)
+                       Raise("MouseUp", MouseButtons.Left, Y - 200)
+                   Next
+                   Assert.Equal(1.0, Effect.Program_GetParamValue(2), 3)
+                   Assert.Equal(1.0, Effect.Program_GetParamValue(5), 3)
                    ExportFromMenu(Folder & "\wet.wav", 1)
                    Dim Dry() As Single = ReadWav(Folder & "\dry.wav"), Wet() As Single = ReadWav(Folder & "\wet.wav")
                    Assert.True(Math.Abs(Peak(Dry, 0.5, 1.5) - Peak(Wet, 0.5, 1.5)) > 0.01, "dry " & Peak(Dry, 0.5, 1.5) & " wet " & Peak(Wet, 0.5, 1.5))
