@@ -140,7 +140,7 @@ Public Class EditJobsTests
     <Fact>
     Public Sub Channels_AddEachKindFromChannelMenu_ThenChannelTab()
         Run(Sub()
-                   ' A MIDI channel, undone, redone, and undone again (the project file keeps no MIDI channel).
+                   ' A MIDI channel, undone, redone, and undone again, so that it is not among the channels added next.
                    Dim Before As List(Of Long) = P.ChannelsOrder.ToList()
                    Click("mnuAddMidiChannel")
                    Dim MidiID As Long = P.ChannelsOrder.Except(Before).Single()
