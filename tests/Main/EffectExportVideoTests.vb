@@ -67,24 +67,28 @@ Public Class EffectExportVideoTests
     End Function
 
     ''' <summary>
-    ''' The channel's insert menu as the program shows it; a click on Folder > Item comes through
-    ''' the window's message queue while the menu is open.
+    ''' A context menu as the program shows it (Show opens it over the owner form); a click on
+    ''' Folder > Item comes through the window's message queue while the menu is open.
     ''' </summary>
-    Private Sub PickFromInsertMenu(ByVal C As Main.AudioChannel, ByVal Item As String)
+    Private Sub PickFromMenu(ByVal Shown As ContextMenu, ByVal Item As String, ByVal Show As Action(Of Form))
         Dim Owner As New Form
         Owner.Show()
         Dim Clicker As New Threading.Thread(Sub()
                                                  Threading.Thread.Sleep(500)
                                                  Owner.BeginInvoke(CType(Sub()
-                                                                             Dim Found As MenuItem = VSTManager.VstFXContextMenu.MenuItems.Cast(Of MenuItem)().SelectMany(Function(m) m.MenuItems.Cast(Of MenuItem)()).First(Function(m) m.Text = Item)
+                                                                             Dim Found As MenuItem = Shown.MenuItems.Cast(Of MenuItem)().SelectMany(Function(m) m.MenuItems.Cast(Of MenuItem)()).First(Function(m) m.Text = Item)
                                                                              Found.PerformClick()
-                                                                             Dim Tracker As Object = GetType(Menu).GetProperty("Tracker", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(VSTManager.VstFXContextMenu)
+                                                                             Dim Tracker As Object = GetType(Menu).GetProperty("Tracker", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Shown)
                                                                              Tracker.GetType().GetMethod("Deactivate", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(Tracker, Nothing)
                                                                          End Sub, MethodInvoker))
                                              End Sub)
         Clicker.Start()
-        C.ShowInsertWorkAreaContextMenu(Owner, 10, 10)
+        Show(Owner)
         Owner.Close()
+    End Sub
+
+    Private Sub PickFromInsertMenu(ByVal C As Main.AudioChannel, ByVal Item As String)
+        PickFromMenu(VSTManager.VstFXContextMenu, Item, Sub(Owner) C.ShowInsertWorkAreaContextMenu(Owner, 10, 10))
     End Sub
 
     ''' <summary>Seconds of a 440 Hz tone at half scale, 16-bit stereo at 44100 Hz, on the first channel at beat 0.</summary>
@@ -298,6 +302,23 @@ Public Class EffectExportVideoTests
                    ExportFromMenu(Folder & "\wet.wav", 1)
                    Dim Dry() As Single = ReadWav(Folder & "\dry.wav"), Wet() As Single = ReadWav(Folder & "\wet.wav")
                    Assert.True(Math.Abs(Peak(Dry, 0.5, 1.5) - Peak(Wet, 0.5, 1.5)) > 0.01, "dry " & Peak(Dry, 0.5, 1.5) & " wet " & Peak(Wet, 0.5, 1.5))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AuxMenu_InsertsASendThatFeedsTheAux()
+        Fx.Run(Sub()
+                   AddTone(2)
+                   ExportFromMenu(Folder & "\dry.wav", 1)
+                   Ctl(Of ToolStripMenuItem)("mnuAddAuxiliar").PerformClick()
+                   Dim Aux = Frm.Project.AudioChannels.Single(Function(a) a.Type = Main.AudioChannel.AudioChannelType.Aux)
+                   Dim C = Chn(0)
+                   PickFromMenu(MainWindowFixture.Field(Of ContextMenu)(Frm.Project.Audio, "AuxWorkAreaContextMenu"), Aux.ChannelName, Sub(Owner) C.ShowAuxWorkAreaContextMenu(Owner, 10, 10))
+                   Assert.Equal(Aux.ID, C.Sends.Single().AuxID)
+                   ExportFromMenu(Folder & "\sent.wav", 1)
+                   ' The aux mixes the channel in a second time, at the send's 0 dB.
+                   Dim Dry() As Single = ReadWav(Folder & "\dry.wav"), Sent() As Single = ReadWav(Folder & "\sent.wav")
+                   Assert.InRange(Peak(Sent, 0.5, 1.5) / Peak(Dry, 0.5, 1.5), 1.9, 2.1)
                End Sub)
     End Sub
 

@@ -176,6 +176,21 @@ Public Class ProjectJobsTests
         Assert.Equal(Saved, Describe(Fx.Frm.Project))
     End Sub
 
+    <Fact>
+    Public Sub ProjectWithASubgroup_OpensAgain_OnlyTheInputChannelTakesTheDefaultInput()
+        Dim Saved As ProjectClass = Fx.NewProject("Groups")
+        Fx.Handler("mnuAddSubGroup_Click")
+        Fx.Handler("btnSave_Click")
+        ' The recording input that the program asked for at its start.
+        Assert.NotEqual(-1L, Saved.Audio.GetInputDeviceID_by_Name(GlobalSettings.Engine.DefaultInput))
+        Fx.Run(Sub() Fx.Frm.LoadProject(Path.Combine(Fx.Folder, "Groups.eamixer")))
+        Dim P As ProjectClass = Fx.Frm.Project
+        Assert.NotSame(Saved, P)
+        Dim DeviceInputs = Function(Type As Main.AudioChannel.AudioChannelType) P.AudioChannels.Where(Function(C) C.Type = Type AndAlso Not C.IsMusicChannel).SelectMany(Function(C) C.AudioEngineChannel.Inputs.OfType(Of DeviceInput)()).Count()
+        Assert.Equal(1, DeviceInputs(Main.AudioChannel.AudioChannelType.Input))
+        Assert.Equal(0, DeviceInputs(Main.AudioChannel.AudioChannelType.SubGroup))
+    End Sub
+
     ''' <summary>
     ''' A project of the first version: its file, in the XML its reader reads ("type: value"
     ''' elements, no empty elements), and the audio folder beside it.
