@@ -205,7 +205,7 @@ Public Class AudioChannel
                 ' both the old and the new input are VST instruments. Switching between two
                 ' instruments leaves it running.
                 If (Me.wInputID And 4503599627370496) = 0 OrElse (Value And 4503599627370496) = 0 Then
-                    Project.StallEngine(StallResult)
+                    If Not Project.StallEngine(StallResult) Then Throw New Exception("Set InputDeviceID - Error suspending engine")
                 End If
                 wInputID = Value
                 Project.Audio.ClearChannelInput(Me.ID)
@@ -308,7 +308,7 @@ Public Class AudioChannel
             wMute = Value
             ' Mute state is recomputed for all channels, because solo and recording mode also
             ' affect which channels sound.
-            Project.Util.UpdateChannelsMute(Project.IsPlaying, Project.IsRecording, Project.Settings.RecordMode)
+            Project.Util.UpdateChannelsMute(Project.IsRecording, Project.IsPlaying, Project.Settings.RecordMode)
 
             RaiseEvent UpdateProperties(Me)
             RaiseEvent MsgToProject(Me, MsgToProjectENUM.ChannelMuteChanged, Nothing, Nothing)
@@ -592,6 +592,7 @@ Public Class AudioChannel
             End If
 
         End If
+        Return auxCh IsNot Nothing
     End Function
 
 #Region "GUI requested functions"
