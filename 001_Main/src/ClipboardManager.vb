@@ -194,7 +194,7 @@ Public Class ClipboardManager
                 FirstChannelID = Project.ChannelsOrder(BasePos)
             Else
                 Try
-                    FirstChannelID = Project.ChannelOrder(0)
+                    FirstChannelID = Project.ChannelsOrder(0)
                 Catch ex As Exception
                     MsgBox("No channels available", vbOKOnly, "Paste")
                     Return True
