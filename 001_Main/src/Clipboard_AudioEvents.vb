@@ -85,7 +85,7 @@ Public Class Clipboard_AudioEvents
 
                         ' Each event is split at most once at the start edge and once at the end
                         ' edge. The two lists record which events have been split.
-                        If Not eventstobesplit.Contains(e2) Then
+                        If e2.BeatPos < BrushPosition.StartBeatN AndAlso Not eventstobesplit.Contains(e2) Then
                             Dim newevent As WaveEventClass = Nothing
                             If Project.Edit.Events.SplitEventManual(BrushPosition.StartBeatN, e2, newevent, 0.0001) Then
                                 eventstobecopied.Remove(e2)
@@ -223,6 +223,7 @@ Public Class Clipboard_AudioEvents
 
         ChannelObj.AudioEngineEvents.UnLockEventList()
 
+        Return True
     End Function
 
 End Class
