@@ -131,9 +131,9 @@ Public Class Clipboard_AutomationEvents
                 pointend.Value = auto.GetValueAtPosition(BrushPosition.EndBeatN)
                 pointend.ID = -101
 
-                ' No start point is added when the brush starts at beat 0. The edge points are
-                ' appended after the copied points, so the list is not sorted by beat.
-                If BrushPosition.StartBeatN <> 0 Then Points.Add(pointstart)
+                ' No start point is added when the brush starts at beat 0. The start point goes
+                ' before the copied points and the end point after them.
+                If BrushPosition.StartBeatN <> 0 Then Points.Insert(0, pointstart)
                 Points.Add(pointend)
 
                 Exit For
@@ -205,9 +205,9 @@ Public Class Clipboard_AutomationEvents
             Dim RemoveStart As Integer = 0
             Dim RemoveEnd As Integer = 0
             Dim i As Integer
-            ' The scan starts at index 2, so the target's first two points are never removed.
+            ' The scan starts at index 1, so the target's first point is never removed.
             ' RemoveStart 0 means nothing was found.
-            For i = 2 To .Points.Count - 1
+            For i = 1 To .Points.Count - 1
                 If RemoveStart = 0 _
                     AndAlso .Points(i).BeatN >= BeatN And .Points(i).BeatN < LastEventBeatN Then
                     RemoveStart = i
@@ -241,6 +241,7 @@ Public Class Clipboard_AutomationEvents
         End With
 
         AudioEngineData.UnLockEventList()
+        Return True
     End Function
 
 End Class
