@@ -100,6 +100,8 @@ Public Class Clipboard_MidiEvents
         Next
 
         ChannelObj.AudioEngineEvents.UnLockEventList()
+
+        Return True
     End Function
 
 End Class
