@@ -95,6 +95,7 @@ Public Class ControlVolume
         Path.AddLine(LeftBottom, LeftTop)
         Path.AddCurve(New PointF() {LeftTop, TopLeft})
 
+        If BorderPath IsNot Nothing Then BorderPath.Dispose()
         BorderPath = Path
     End Sub
 
@@ -212,6 +213,11 @@ Public Class ControlVolume
         Dim BarHeight As Integer = ((Me.ClientRectangle.Height - 80 - 8) / 20)
         BarRect.Height = BarHeight
         ' Drops the existing brushes so Paint rebuilds them at the new bar positions.
+        If Gradients IsNot Nothing Then
+            For Each Brush As LinearGradientBrush In Gradients
+                If Brush IsNot Nothing Then Brush.Dispose()
+            Next
+        End If
         ReDim Gradients(TotalDisplayBars)
 
     End Sub
