@@ -63,7 +63,7 @@ Public Class CursorCreator
     Dim PixelData(CInt(im.Width * im.Height)) As Integer
     Dim ptr As IntPtr
     ptr = im.Scan0
-    Marshal.Copy(ptr, PixelData, 0, PixelData.Count)
+    Marshal.Copy(ptr, PixelData, 0, im.Width * im.Height)
     Dim result(PixelData.Count) As Integer
     Dim OutStream As Stream
     Dim y As Integer = im.Height
@@ -120,7 +120,7 @@ Private Shared Function LoadCursorFromFile(ByVal lpFileName As String) As IntPtr
     Dim bitCounter, cnt, byteCounter, bitmask As Integer
     Dim andBits() As Byte
     Dim TempBits(PixelData.Count) As Integer
-    ReDim andBits(CInt((Width * Height / 8)))
+    ReDim andBits(((Width + 31) \ 32) * 4 * Height)
     byteCounter = 0
     bitCounter = 0
     cnt = 7
@@ -131,9 +131,9 @@ Private Shared Function LoadCursorFromFile(ByVal lpFileName As String) As IntPtr
       If PixelData(z) <> 0 Then
         TempBits(z) = PixelData(z) And &HFFFFFF
       Else
-        ' Mask bits are filled most significant bit first. Pixel z sets bit 7 - (z Mod 8) of byte
-        ' z \ 8, so a transparent pixel 0 gives &H80. Mask rows are packed back to back; at 32 px
-        ' each row is 4 bytes.
+        ' Mask bits are filled most significant bit first. Pixel x of a row sets bit 7 - (x Mod 8)
+        ' of byte x \ 8 of that row, so a transparent pixel 0 gives &H80. Each mask row is padded
+        ' to a multiple of 4 bytes; at 32 px each row is 4 bytes.
         bitCounter = CInt(bitCounter Or (2 ^ cnt))
       End If
       cnt -= 1
@@ -142,6 +142,10 @@ Private Shared Function LoadCursorFromFile(ByVal lpFileName As String) As IntPtr
         cnt = 7
         bitCounter = 0
         byteCounter += 1
+      End If
+      If (z + 1) Mod Width = 0 Then
+        If cnt <> 7 Then andBits(byteCounter) = CByte(bitCounter) : byteCounter += 1 : cnt = 7 : bitCounter = 0
+        If (byteCounter Mod 4) <> 0 Then byteCounter = (byteCounter And &HFFFFFFC) + 4
       End If
     Next
     Dim W32CursorHeader As CURSORFILEHEADER
@@ -153,7 +157,7 @@ Private Shared Function LoadCursorFromFile(ByVal lpFileName As String) As IntPtr
     W32CursorHeader.HotSpotX = CShort(HotSpotX)
     W32CursorHeader.HotSpotY = CShort(HotSpotY)
     ' For 32x32: 4096 pixel bytes + 128 mask bytes + 40 header bytes = 4264.
-    W32CursorHeader.dwBytesInRes = (Width * Height * 4) + ((Width * Height) \ 8) + 40
+    W32CursorHeader.dwBytesInRes = (Width * Height * 4) + (((Width + 31) \ 32) * 4 * Height) + 40
     W32CursorHeader.dwImageOffset = 22 'Image data follow's header immediately
     W32CursorHeader.biSize = 40
     W32CursorHeader.biWidth = Width
@@ -163,7 +167,7 @@ Private Shared Function LoadCursorFromFile(ByVal lpFileName As String) As IntPtr
     W32CursorHeader.biPlanes = 1
     W32CursorHeader.biBitCount = 32
     SizeBmp = Width * Height * 4
-    SizeAndBits = (Width * Height) \ 8
+    SizeAndBits = ((Width + 31) \ 32) * 4 * Height
     Dim BufferPtr As IntPtr
     BufferPtr = Marshal.AllocHGlobal((100 + SizeBmp + SizeAndBits)) 'Allocate some large-sized memory area which will be likely to last.
     Marshal.StructureToPtr(W32CursorHeader, BufferPtr, True) 'Transfer 'header' to buffer
@@ -193,7 +197,7 @@ Private Shared Function LoadCursorFromFile(ByVal lpFileName As String) As IntPtr
     Dim tempcolor As Integer
     Dim x As Integer
     Dim TempBits(CInt((PixelData.Count * 4))) As Byte
-    Dim andBits(CInt(((Width * Height) / 8))) As Byte
+    Dim andBits(((Width + 31) \ 32) * 4 * Height) As Byte
     bitCounter = 0
     byteCounter = 0
     andByte = 0
@@ -229,6 +233,8 @@ Private Shared Function LoadCursorFromFile(ByVal lpFileName As String) As IntPtr
           byteCounter += 1
         End If
       Next
+      If cnt <> 7 Then andBits(byteCounter) = CByte(andByte) : byteCounter += 1 : cnt = 7 : andByte = 0
+      If (byteCounter Mod 4) <> 0 Then byteCounter = (byteCounter And &HFFFFFFC) + 4
     Next
     PaddedRowLength = 3 * Width 'Padded row length
     If (PaddedRowLength Mod 4) <> 0 Then PaddedRowLength = (PaddedRowLength And &HFFFFFFC) + 4
@@ -241,7 +247,7 @@ Private Shared Function LoadCursorFromFile(ByVal lpFileName As String) As IntPtr
     W24CursorHeader.HotSpotX = CShort(HotSpotX)
     W24CursorHeader.HotSpotY = CShort(HotSpotY)
     ' For 32x32: 96*32 = 3072 pixel bytes + 128 mask bytes + 40 = 3240.
-    W24CursorHeader.dwBytesInRes = (PaddedRowLength * Height) + ((Width * Height) \ 8) + 40
+    W24CursorHeader.dwBytesInRes = (PaddedRowLength * Height) + (((Width + 31) \ 32) * 4 * Height) + 40
     W24CursorHeader.dwImageOffset = 22 'Image data follow's header immediately
     W24CursorHeader.biSize = 40
     W24CursorHeader.biWidth = Width
@@ -249,7 +255,7 @@ Private Shared Function LoadCursorFromFile(ByVal lpFileName As String) As IntPtr
     W24CursorHeader.biPlanes = 1
     W24CursorHeader.biBitCount = 24
     SizeBmp = (PaddedRowLength * Height)
-    SizeAndBits = (Width * Height) \ 8
+    SizeAndBits = ((Width + 31) \ 32) * 4 * Height
     Dim BufferPtr As IntPtr
     BufferPtr = Marshal.AllocHGlobal((100 + SizeBmp + SizeAndBits)) 'Allocate some large-sized memory area which will be likely to last.
     Marshal.StructureToPtr(W24CursorHeader, BufferPtr, True) 'Transfer 'header' to buffer
