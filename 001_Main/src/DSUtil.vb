@@ -21,7 +21,7 @@ Public Class DSUtil
     devEnum.CreateClassEnumerator(compType, enumm, 0)
     ' Next returns 0 while it fetches a moniker and stops at S_FALSE when the list is done. Only
     ' monikers(0) is used.
-    Do While (enumm.Next(1, monikers, fetched) = 0)
+    Do While (enumm IsNot Nothing AndAlso enumm.Next(1, monikers, fetched) = 0)
       Dim wrapper = New DSUtil.CompressorContainer(monikers(0), compType)
       filters.Add(wrapper)
     Loop
@@ -71,6 +71,7 @@ Public Class DSUtil
     DirectShowLib.DsError.ThrowExceptionForHR(hr)
     Do While hr = 0
       gFilters(0).QueryFilterInfo(wFilterInfo)
+      If wFilterInfo.pGraph IsNot Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(wFilterInfo.pGraph)
       hr = gEnum.Next(1, gFilters, ulFetched)
     Loop
   End Sub
@@ -104,6 +105,7 @@ Public Class DSUtil
       hr = Pins(0).EnumMediaTypes(mtEnu)
       Dim mt(10) As DirectShowLib.AMMediaType
       Do While 0 = mtEnu.Next(1, mt, 0)
+        DirectShowLib.DsUtils.FreeAMMediaType(mt(0))
         If mt(0).majorType = DirectShowLib.MediaType.Video OrElse mt(0).majorType = DirectShowLib.MediaType.Stream Then
           PinName = wPinInfo.name
           Return Pins(0)
@@ -125,6 +127,7 @@ Public Class DSUtil
     hr = pPin.EnumMediaTypes(mtEnu)
     Dim mt(10) As DirectShowLib.AMMediaType
     Do While 0 = mtEnu.Next(1, mt, 0)
+      DirectShowLib.DsUtils.FreeAMMediaType(mt(0))
       If mt(0).majorType = CompareType Then Return True
     Loop
     Return False
@@ -147,6 +150,7 @@ Public Class DSUtil
       hr = Pins(0).EnumMediaTypes(mtEnu)
       Dim mt(10) As DirectShowLib.AMMediaType
       Do While 0 = mtEnu.Next(1, mt, 0)
+        DirectShowLib.DsUtils.FreeAMMediaType(mt(0))
         If mt(0).majorType = DirectShowLib.MediaType.Audio OrElse _
           (mt(0).majorType = DirectShowLib.MediaType.Stream And AudioOnlyType = False) Then
           PinName = wPinInfo.name
@@ -191,6 +195,7 @@ Public Class DSUtil
     Dim PinInfo As DirectShowLib.PinInfo
     Do While 0 = fEnum.Next(1, Pins, 0)
       hr = Pins(0).QueryPinInfo(PinInfo)
+      DirectShowLib.DsUtils.FreePinInfo(PinInfo)
       If PinInfo.name = OutPinName Then
         ipinOut = Pins(0) : Exit Do
       End If
@@ -202,6 +207,7 @@ Public Class DSUtil
     DirectShowLib.DsError.ThrowExceptionForHR(hr)
     Do While 0 = fEnum.Next(1, Pins, 0)
       hr = Pins(0).QueryPinInfo(PinInfo)
+      DirectShowLib.DsUtils.FreePinInfo(PinInfo)
       If PinInfo.name = DestPinName Then
         ipinDest = Pins(0) : Exit Do
       End If
@@ -221,6 +227,7 @@ Public Class DSUtil
     Dim pMediaDet1 As DirectShowLib.DES.IMediaDet
     Dim pMediaDet As New DirectShowLib.DES.MediaDet
     pMediaDet1 = CType(pMediaDet, DirectShowLib.DES.IMediaDet)
+    Try
     hr = pMediaDet1.put_Filename(wFile)
     ' Failure codes throw here, so the Else branch below only returns non-zero success codes.
     DirectShowLib.DsError.ThrowExceptionForHR(hr)
@@ -256,6 +263,9 @@ Public Class DSUtil
     Else
       Return hr
     End If
+    Finally
+      If System.Runtime.InteropServices.Marshal.IsComObject(pMediaDet) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pMediaDet)
+    End Try
   End Function
 
   ''' <summary>

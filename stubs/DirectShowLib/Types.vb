@@ -96,6 +96,7 @@ Namespace DirectShowLib
 
     Public Structure FilterInfo
         Public achName As String
+        Public pGraph As IGraphBuilder
     End Structure
 
     ''' <summary>
@@ -281,6 +282,16 @@ Namespace DirectShowLib
         ''' QueryPinInfo adds no reference here, so there is nothing to release.
         ''' </summary>
         Public Shared Sub FreePinInfo(ByVal pinInfo As PinInfo)
+        End Sub
+
+        ''' <summary>
+        ''' Frees the media type's format block and clears it.
+        ''' </summary>
+        Public Shared Sub FreeAMMediaType(ByVal mediaType As AMMediaType)
+            If mediaType Is Nothing Then Return
+            If mediaType.formatPtr <> IntPtr.Zero Then Marshal.FreeCoTaskMem(mediaType.formatPtr)
+            mediaType.formatPtr = IntPtr.Zero
+            mediaType.formatSize = 0
         End Sub
     End Class
 
