@@ -201,9 +201,9 @@ Class ImportProject
         If GFFx.LoadVST(VstName) = False Then Exit Sub
         GFFx.Program_SetDeNormalizedParameter(0, fFrecuency)
         GFFx.Program_SetDeNormalizedParameter(1, fDelay)
-        ' The mix is doubled before FixBound with bounds 0 and 1, so the default 50 becomes 100 at
-        ' this step.
-        GFFx.Program_SetDeNormalizedParameter(2, FixBound(fWetDryMix * 2, 0, 1))
+        ' The mix percentage becomes a fraction before FixBound with bounds 0 and 1, so the default
+        ' 50 gives 0.5.
+        GFFx.Program_SetDeNormalizedParameter(2, FixBound(fWetDryMix / 100, 0, 1))
         outChn.AddVstToChannel(GFFx, VstName, False)
     End Sub
     Private Shared Sub FX_Convert_Compressor(ByVal outProject As ProjectClass, ByVal outChn As AudioChannel, ByVal xml As UTIL_XMLRead)
