@@ -137,10 +137,10 @@ Class MarkList_Class
                     Dim fTimePos As Boolean
                     fTimePos = tXML.ReadElement("TimePos", MarkList(J).TimePos, 10)
 
-                    ' Only items with both ID and TimePos are kept, renumbered from 0. An
-                    ' incomplete item's slot is reused by the next item.
+                    ' Only items with both ID and TimePos are kept, renumbered from 0 when
+                    ' AssignNewIDs is set. An incomplete item's slot is reused by the next item.
                     If fID And fTimePos Then
-                        MarkList(J).ID = J
+                        If AssignNewIDs = True Then MarkList(J).ID = J
                         J += 1
                     End If
                 End If
@@ -148,9 +148,9 @@ Class MarkList_Class
             MarkList_MaxI = J - 1
             LoadXMLData = True
         End If
-        ' This also runs when the master tag does not match. With three marks loaded, the IDs are
+        ' This runs only when marks were loaded with new IDs. With three marks loaded, the IDs are
         ' 0 to 2 and the next new one is 3.
-        IDCounter = MarkList_MaxI + 1
+        If LoadXMLData And AssignNewIDs Then IDCounter = MarkList_MaxI + 1
     End Function
 End Class
 
