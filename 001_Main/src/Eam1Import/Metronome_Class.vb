@@ -83,7 +83,7 @@ Class Metronome_Class
                 XMLRead.ReadElement("wMetronome_Enabled", wMetronome_Enabled, False, False)
                 XMLRead.ReadElement("wMetronome_PlayerEnabled", wMetronome_PlayerEnabled, False, False)
                 XMLRead.ReadElement("wMetronome_RecorderEnabled", wMetronome_RecorderEnabled, True, False)
-                XMLRead.ReadElement("wMetronome_FilePath", wMetronome_FilePath, "", False)
+                XMLRead.ReadElement("wMetronome_FilePath", wMetronome_FilePath, My.Application.Info.DirectoryPath & "\sounds\hihat.wav", False)
                 XMLRead.ReadElement("wMetronome_Volume", wMetronome_Volume, 100, False)
             End If
 
