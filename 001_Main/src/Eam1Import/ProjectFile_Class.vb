@@ -144,7 +144,7 @@ On Error Resume Next
             Chn_GetChannelObj_by_Index = Chn_GetMusicChannelObj_by_Index(i)
         Else
             i = i - Chn_GetMusicChannel_TotalN()
-            If i <= Chn_GetVoiceChannel_TotalN() Then
+            If i < Chn_GetVoiceChannel_TotalN() Then
                 Chn_GetChannelObj_by_Index = Chn_GetVoiceChannelObj_by_Index(i)
             End If
 
