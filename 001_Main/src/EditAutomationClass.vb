@@ -47,7 +47,7 @@ Public Class EditAutomationClass
             End If
         End If
         If Auto.AutomationType = AudioEngine.AutomationClass.AutomationType_ENUM.Velocity Then
-            Return Format(MIDI_AutomationToValue(Auto.AutomationType, Value), "#0.0%")
+            Return Format(MIDI_AutomationToValue(Auto.AutomationType, Value), "#0.0") & "%"
         End If
         Return CStr(Value)
     End Function
@@ -84,10 +84,12 @@ Public Class EditAutomationClass
                 ' This is the inverse of the volume default in AddAutomationToChannel: stored
                 ' 0.7079 gives log10*40+6 = 0.0 dB.
                 Return Math.Round(Math.Log10(AutomationValue) * 40 + 6, 1)
-            Case AudioEngine.AutomationClass.AutomationType_ENUM.Pan
+            Case AudioEngine.AutomationClass.AutomationType_ENUM.Pan, AudioEngine.AutomationClass.AutomationType_ENUM.SendPan
                 Return AutomationValue * 2 - 1
             Case AudioEngine.AutomationClass.AutomationType_ENUM.Trim
                 Return Math.Round(AutomationValue * 40 - 20, 1)
+            Case AudioEngine.AutomationClass.AutomationType_ENUM.Send
+                Return Math.Round(AutomationValue * 48 - 42, 1)
         End Select
     End Function
     Public Function MIDI_AutomationToValue(AutomationType As AudioEngine.AutomationClass.AutomationType_ENUM, ByVal AutomationValue As Double) As Double
@@ -156,7 +158,7 @@ Public Class EditAutomationClass
                 Case AudioEngine.AutomationClass.AutomationType_ENUM.Volume
                     DefaultValue = (Channel.Volume / 127)
                 Case AudioEngine.AutomationClass.AutomationType_ENUM.Pan
-                    DefaultValue = (Channel.Pan / 127) * 2 - 1
+                    DefaultValue = (Channel.Pan / 127)
                 Case AudioEngine.AutomationClass.AutomationType_ENUM.Velocity
                     DefaultValue = Channel.Velocity
             End Select
@@ -289,7 +291,7 @@ Public Class EditAutomationClass
             End If
         End With
 
-        Return True
+        Return Found
     End Function
     Public Function MoveSelectedPointsAudioClip(ByVal auto As AudioEngine.AutomationClass, ByVal AddBeats As Double, CopyMode As Boolean, MovePointsZones As List(Of GFAutomationEditor.MovePointZone)) As Boolean
         ' Without zones this is a plain time move with no value change.
