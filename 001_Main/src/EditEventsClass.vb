@@ -656,14 +656,15 @@ again:
         Dim maxM As Integer = MidiChannels.Count - 1
 
         'Audio
-        For V As Integer = 0 To maxV
+        For i As Integer = 0 To maxV
+            Dim V As Integer = If(DifTrackI > 0, maxV - i, i)
             ' Indexes count only audio channels, in ChannelsOrder order. Dragging past the first
             ' or last track puts the copies into that edge track.
             Dim DestV As Integer = Util.FixBound(V + DifTrackI, 0, maxV)
             CopySelectedAudioEvents(AudioChannels(V), AudioChannels(DestV), DifBeats)
         Next
 
-        If maxM > 0 Then
+        If maxM >= 0 Then
             Throw New Exception("TODO: DragCopySelectedEvents, implement MIDI")
         End If
     End Sub
@@ -741,12 +742,13 @@ again:
             AddAudioEvent(MoveEvent_PrevChannelID, wEvent)
         Else
             'midi
-            Dim wEvent As AudioEngine.MidiEvent = ev
+            Dim wEvent As AudioEngine.MidiEvent = ev.Clone
             wEvent.BeatN += DifBeats
             If wEvent.BeatN < 0 Then
                 wEvent.BeatN = 0
                 Throw New Exception("MoveEventCopy: Midi not supported")
             End If
+            AddMidiEvent(MoveEvent_PrevChannelID, wEvent)
         End If
     End Sub
 
