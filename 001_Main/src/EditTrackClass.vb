@@ -75,6 +75,7 @@ Partial Public Class EditTrackClass : Inherits EditParentClass
         engChannel.UnlockChannel()
 
         wChannel.RaiseEvent_UpdateAllInserts()
+        Return True
 
     End Function
 
@@ -89,10 +90,12 @@ Partial Public Class EditTrackClass : Inherits EditParentClass
         Dim engChannel As AudioEngine.AudioChannel = wChannel.AudioEngineChannel
         engChannel.LockChannel()
 
+        Dim Removed As Boolean = False
         For Each Fx As AudioEngine.VSTFx In engChannel.FXList
             If Fx.ObjectID = FxID Then
                 engChannel.FXList.Remove(Fx)
                 Fx.Free(False)
+                Removed = True
                 ' Leaving right after Remove stops enumeration of the list that was just changed.
                 Exit For
             End If
@@ -100,6 +103,7 @@ Partial Public Class EditTrackClass : Inherits EditParentClass
         engChannel.UnlockChannel()
 
         wChannel.RaiseEvent_UpdateAllInserts()
+        Return Removed
 
     End Function
 
