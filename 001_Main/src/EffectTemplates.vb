@@ -135,7 +135,7 @@ retry:
                 Dim vstc As VSTFx = VSTManager.GetVSTObj(ccPath, AE.SampleRate, Project.AudioEngine.MidiClock)
                 ' A plug-in that fails to load is skipped, and settings file tmp2 still pairs with
                 ' EffectsPath(tmp2).
-                If vstc.LoadVST(ccPath) Then
+                If vstc IsNot Nothing AndAlso vstc.LoadVST(ccPath) Then
                     oChn.AddVstToChannel(vstc, ccPath, False)
 
                     vstc.Program_LoadFromFile(Path & "\" & Name & "." & tmp2)
