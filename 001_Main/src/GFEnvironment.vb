@@ -46,6 +46,7 @@ Public Class GFEnvironment
     Catch ex As Exception
     End Try
     If k Is Nothing Then Return Nothing
+    Using k
     Dim ValueReg = k.GetValue("TrackFoldersDirectories")
     If Not ValueReg Is Nothing AndAlso TypeOf ValueReg Is Integer Then
       Dim total As Integer = CInt(ValueReg)
@@ -60,5 +61,6 @@ Public Class GFEnvironment
     Else
       Return Nothing
     End If
+    End Using
   End Function
 End Class
