@@ -81,6 +81,7 @@ Public Class GlobalSettings
                     .Add(Environment.GetFolderPath(Environment.SpecialFolder.MyMusic))
                 End With
             End If
+            str = GlobalModule.MusicLibrary.GetScanDirsString
         End Try
         GlobalModule.MusicLibrary.SetScanDirs(str)
         GlobalModule.MusicLibrary.LoadFromFile(SettingsPath & PathAudioLibraryFile, True, AudioLibraryStartCounter)
@@ -121,6 +122,8 @@ Public Class GlobalSettings
         Try
             IO.File.WriteAllText(pth, GlobalModule.MusicLibrary.GetScanDirsString())
         Catch ex As Exception
+            ErrorString = ex.Message
+            Success = False
         End Try
 
         GlobalModule.MusicLibrary.SaveToFile(SettingsPath & PathAudioLibraryFile, AudioLibraryStartCounter)
