@@ -29,7 +29,7 @@ lbl_SearchFileListAgain:
             End If
         Next wCounter
         Files.Insert(0, FilePath)
-        If Files.Count >= MaxFiles Then
+        If Files.Count > MaxFiles Then
             Files.RemoveAt(Files.Count - 1)
         End If
     End Sub
