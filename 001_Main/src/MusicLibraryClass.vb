@@ -198,9 +198,10 @@ Public Class MusicLibraryClass
         With AudioFilesList
             Try
                 Dim FF As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
-                Dim FS As New IO.FileStream(FilePath, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.None)
-                FF.Serialize(FS, AudioFilesList)
-                FS.Close()
+                Using FS As New IO.FileStream(FilePath, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.None)
+                    FF.Serialize(FS, AudioFilesList)
+                    FS.Close()
+                End Using
             Catch ex As Exception
             End Try
         End With
