@@ -725,6 +725,7 @@ Public Class ProjectClass
             Me.AudioEngine.RecorderOBJ.StartRecording()
             StartRecording_SaveNewEventData()
             RaiseEvent evStartRecording(Cursor)
+            Return True
 
         Else
 
@@ -1018,7 +1019,7 @@ StartEngine:
                         Continue For
                     End If
                 End If
-                Dim Exists As Boolean = False
+                Dim Exists As Boolean = IO.File.Exists(audioPath & "\" & FN & DN & FE)
                 For Each FW As FileWriter In fileWriters
                     If StrComp(FW.FilePath, audioPath & "\" & FN & DN & FE, CompareMethod.Text) = 0 Then
                         Exists = True
@@ -1053,6 +1054,7 @@ StartEngine:
         Dim AC As AudioChannel
         Dim EndSample As Long
         Dim s As UndoState.EventsCopy
+        Dim LockedIDs As New List(Of Long)
 
         Dim Rec As RecordedEventData
         For Each Rec In RecordedEvents
@@ -1084,7 +1086,10 @@ StartEngine:
                 ''''''''''''ADD UNDO
 
 
-                AC.AudioEngineEvents.LockEventList()
+                If Not LockedIDs.Contains(AC.ID) Then
+                    LockedIDs.Add(AC.ID)
+                    AC.AudioEngineEvents.LockEventList()
+                End If
 
                 ' The file length in samples is added to the take's start sample. For example,
                 ' a 2.5 s file at a 44100 rate that starts at sample 88200 ends at 198450. The
@@ -1102,12 +1107,12 @@ StartEngine:
             End If
         Next
 
-        ' Unlock runs once per armed input channel after all takes are added, and only those
-        ' channels are redrawn.
+        ' Unlock runs once per channel that was locked for a take, after all takes are added,
+        ' and only those channels are redrawn.
         For Each AC In Me.AudioChannels
             If AC.Type = Main.AudioChannel.AudioChannelType.Input Then
 
-                If AC.Record And AC.InputDeviceID > 0 Then
+                If LockedIDs.Contains(AC.ID) Then
                     AC.AudioEngineEvents.UnLockEventList()
                     RaiseEvent_UpdateEventsView(Me, AC.ID)
                 End If
