@@ -189,7 +189,7 @@ Start:
             Dim UppercaseName As String
             ' Stereo pairs are built from devices (0,1), (2,3) and so on; the pair's ID is the
             ' left device ID plus StereoFlag.
-            For i As Integer = 0 To AE.ASIOInputs.Count - 1 Step 2
+            For i As Integer = 0 To AE.ASIOInputs.Count - 2 Step 2
                 d2 = AE.ASIOInputs(i)
 
                 UppercaseName = LCase(JoinInputNames(d2.Name, AE.ASIOInputs(i + 1).Name))
@@ -220,7 +220,7 @@ Start:
             Next
 
             Dim StereoMenu As New MenuItem("Stereo")
-            For i As Integer = 0 To AE.ASIOInputs.Count - 1 Step 2
+            For i As Integer = 0 To AE.ASIOInputs.Count - 2 Step 2
                 d2 = AE.ASIOInputs(i)
                 Dim ChannelName As String = JoinInputNames(d2.Name, AE.ASIOInputs(i + 1).Name)
                 Dim Item As New MenuItem(ChannelName, AddressOf InputMenu_Click)
@@ -291,6 +291,7 @@ Start:
             ' The click handler sets ClickedItemSTR only once its message is processed, so
             ' DoEvents runs before the field is read.
             Application.DoEvents()
+            ParentMenu.Dispose()
 
             If ClickedItemSTR <> "" Then
                 ' A semicolon marks a multi-out instrument entry. Only then is CurOutputChannel
@@ -330,7 +331,7 @@ Start:
             Next
 
             Dim Dev2 As DeviceID
-            For i As Integer = 0 To AE.ASIOInputs.Count - 1 Step 2
+            For i As Integer = 0 To AE.ASIOInputs.Count - 2 Step 2
                 Dev2 = AE.ASIOInputs(i)
 
                 ComboItem = New StringWithTag(JoinInputNames(Dev2.Name, AE.ASIOInputs(i + 1).Name))
@@ -371,7 +372,7 @@ Start:
 
             Dim d2 As DeviceID
             Dim Stereomenu As New MenuItem("Stereo")
-            For i As Integer = 0 To AE.ASIOOutputs.Count - 1 Step 2
+            For i As Integer = 0 To AE.ASIOOutputs.Count - 2 Step 2
                 d2 = AE.ASIOOutputs(i)
                 Dim ChannelName As String = pvJoinOutputNames(d2.Name, AE.ASIOOutputs(i + 1).Name)
                 Item = New MenuItem(ChannelName, AddressOf OutputMenu_Click)
@@ -417,6 +418,7 @@ Start:
             ' DoEvents lets the click handler set ClickedItem before it is returned; -1 means the
             ' menu was dismissed.
             Application.DoEvents()
+            Menu.Dispose()
 
             Return ClickedItem
         Else
@@ -583,7 +585,7 @@ Start:
             Dim Dev As DeviceID = AE.ASIOOutputs(i)
             ' An odd list index is the right device of a pair.
             If Dev.ID = GroupID And (i Mod 2) = 1 Then
-                OutputID = GroupID + Project.Audio.StereoFlag
+                OutputID = AE.ASIOOutputs(i - 1).ID + Project.Audio.StereoFlag
                 Exit For
             End If
         Next
@@ -693,7 +695,7 @@ Start:
             If Chn.Type <> AudioChannel.AudioChannelType.Main Then 'Prevent route to itself
                 ' Channels on either device of the main fader's pair are moved, whatever their
                 ' stereo flag.
-                If (Chn.OutputDeviceID And IDMask) = LeftCh Or (Chn.OutputDeviceID And IDMask) = RightCh Then
+                If (Chn.OutputDeviceID And SubgroupFlag) = 0 AndAlso ((Chn.OutputDeviceID And IDMask) = LeftCh Or (Chn.OutputDeviceID And IDMask) = RightCh) Then
 
                     RemoveChannelFromOutput(Chn)
                     mainChn.AudioEngineChannel.PlugChannel(Chn.AudioEngineChannel)
