@@ -650,6 +650,7 @@ Public Class Project_Util
       MsgBox(ex.Message, vbCritical, "VideoTools app")
       VTApp = False
     End Try
+    Proces.Dispose()
     If VTApp Then
       If Util.DeSerializeOBJ_FromFile(TempPath, vtParameters) Then
         With vtParameters.Result
@@ -700,6 +701,7 @@ Public Class Project_Util
             Project.Undo.AddUndo(UndoData)
 
             Project.RaiseEvent_ProjectLengthChanged(Me)
+            AddVideoFile = True
           End If
         End With
       Else
