@@ -238,7 +238,7 @@ Public Class Project_VideoInfo
         End With
 
         LoadSnapshots()
-
+        Return True
     End Function
 #End Region ''''End Methods
 
