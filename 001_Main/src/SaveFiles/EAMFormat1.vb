@@ -125,7 +125,7 @@ Public Class EAMFormat1
             'escribir data general del proyecto
             writer.WriteStartDocument()
             writer.WriteStartElement("DalneZo_Project")
-            writer.WriteElementString("Format", Format)
+            writer.WriteElementString("Format", If(TypeOf Me Is EAMFormat2, EAMFormat2.Format, Format))
             'crear el objecto para serializar el objecto del proyecto
             Dim s As New Serialization.XmlSerializer(Me.GetType)
             'escribir todo el objecto
@@ -144,10 +144,11 @@ Public Class EAMFormat1
         'FilePath: path del file desde donde hay q leer el proyecto
         'retorna la data del proyecto
         Dim DestObj As EAMFormat1 = Nothing
+        Dim reader As XmlTextReader = Nothing
 
         Try
             'crear el lector del file
-            Dim reader As New XmlTextReader(FilePath)
+            reader = New XmlTextReader(FilePath)
             reader.XmlResolver = Nothing
 
             Do Until reader.IsStartElement("DalneZo_Project") Or reader.EOF
@@ -187,6 +188,8 @@ Public Class EAMFormat1
         Catch ex As Exception
             MsgBox(ex.Message)
             Return Nothing
+        Finally
+            If reader IsNot Nothing Then reader.Close()
         End Try
     End Function
 
@@ -634,9 +637,7 @@ End Class
 
 Public Class EAMFormat2 : Inherits EAMFormat1
 
-    Shared Sub New()
-        Format = "EAMFormat02"
-    End Sub
+    Public Shared Shadows Format As String = "EAMFormat02"
 
     Protected Overrides Sub CreateFileData_CopySettings(ByVal Project As ProjectClass)
     End Sub
@@ -645,10 +646,11 @@ Public Class EAMFormat2 : Inherits EAMFormat1
         'FilePath: path del file desde donde hay q leer el proyecto
         'retorna la data del proyecto
         Dim DestObj As EAMFormat2 = Nothing
+        Dim reader As XmlTextReader = Nothing
 
         Try
             'crear el lector del file
-            Dim reader As New XmlTextReader(FilePath)
+            reader = New XmlTextReader(FilePath)
             reader.XmlResolver = Nothing
 
             Do Until reader.IsStartElement("DalneZo_Project") Or reader.EOF
@@ -666,7 +668,7 @@ Public Class EAMFormat2 : Inherits EAMFormat1
             End If
             If reader.NodeType = Xml.XmlNodeType.Element Then
                 Dim Format As String = reader.ReadString
-                If Format <> EAMFormat1.Format Then
+                If Format <> EAMFormat2.Format Then
                     MsgBox("Invalid format: " & Format, MsgBoxStyle.Critical, "Error")
                     Return Nothing
                 End If
@@ -688,6 +690,8 @@ Public Class EAMFormat2 : Inherits EAMFormat1
         Catch ex As Exception
             MsgBox(ex.Message)
             Return Nothing
+        Finally
+            If reader IsNot Nothing Then reader.Close()
         End Try
     End Function
 
