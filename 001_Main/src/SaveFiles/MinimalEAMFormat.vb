@@ -91,9 +91,10 @@ Public Class MinimalEAMFormat
     Public Shared Function LoadFromFile(ByVal FilePath As String) As MinimalEAMFormat
 
         Dim Project As MinimalEAMFormat = Nothing
+        Dim reader As XmlTextReader = Nothing
 
         Try
-            Dim reader As New XmlTextReader(FilePath)
+            reader = New XmlTextReader(FilePath)
             ' Stops the reader from fetching external DTDs or entities named in the file.
             reader.XmlResolver = Nothing
 
@@ -139,6 +140,8 @@ Public Class MinimalEAMFormat
         Catch ex As Exception
             MsgBox(ex.Message)
             Return Nothing
+        Finally
+            If reader IsNot Nothing Then reader.Close()
         End Try
 
     End Function
