@@ -759,6 +759,9 @@ Public Class ChannelRemoved
             achn.TitleColorIndex = wTitleColorIndex
             achn.IsVideoAudio = IsVideoAudio
             achn.IsMusicChannel = IsMusicChannel
+            achn.InputDeviceVSTChannel = wInputVSTChannel
+            achn.InputDeviceID = wInputID
+            achn.SetHeight(wHeightPixels)
 
             Project.RaiseEvent_UpdateTracksView(Me)
 
