@@ -181,8 +181,8 @@ Public Shared Function GetMinutesSecsCaption(ByVal TimeSecs As Double, ByVal Alw
     Dim wSecs As Double
     Dim wMillisecs As Double
 
-    wHour = CLng(TimeSecs) \ 3600
-    wMinutes = CLng(TimeSecs - wHour * 3600) \ 60
+    wHour = CLng(Fix(TimeSecs)) \ 3600
+    wMinutes = CLng(Fix(TimeSecs - wHour * 3600)) \ 60
     wSecs = TimeSecs - (wMinutes * 60 + wHour * 3600)
 
     wMillisecs = wSecs - Int(wSecs)
@@ -196,9 +196,9 @@ Public Shared Function GetMinutesSecsCaption(ByVal TimeSecs As Double, ByVal Alw
     End If
 
     If HighPrecision Then
-        wCaption &= Format(Int(wMinutes), "00") & Format(Int(wSecs), ":00") & Format(wMillisecs, ".000")
+        wCaption &= Format(Int(wMinutes), "00") & Format(Int(wSecs), ":00") & Format(Math.Min(wMillisecs, 0.999), ".000")
     Else
-        wCaption &= Format(Int(wMinutes), "00") & Format(Int(wSecs), ":00") & Format(wMillisecs, ".00")
+        wCaption &= Format(Int(wMinutes), "00") & Format(Int(wSecs), ":00") & Format(Math.Min(wMillisecs, 0.99), ".00")
     End If
 
     'to avoid different regional settings
@@ -471,12 +471,13 @@ Public Shared Function SerializeOBJ_ToFile(ByVal FilePath As String, ByVal Obj A
     Try
         Dim xmlWriterSettings As New Xml.XmlWriterSettings()
         xmlWriterSettings.Indent = True
-        Dim xmlW As Xml.XmlWriter = Xml.XmlWriter.Create(FilePath, xmlWriterSettings)
+        Using xmlW As Xml.XmlWriter = Xml.XmlWriter.Create(FilePath, xmlWriterSettings)
         ' The serializer is built from Obj's runtime type, so Obj must not be Nothing. Any failure
         ' returns False instead of throwing.
         Dim wSerializer As New Xml.Serialization.XmlSerializer(Obj.GetType())
         wSerializer.Serialize(xmlW, Obj)
         xmlW.Close()
+        End Using
 
         Return True
     Catch ex As Exception
@@ -493,10 +494,11 @@ Public Shared Function DeSerializeOBJ_FromFile(ByVal FilePath As String, ByRef O
 
     If IO.File.Exists(FilePath) = True Then
         Try
-            Dim xmlR As Xml.XmlReader = Xml.XmlReader.Create(FilePath)
+            Using xmlR As Xml.XmlReader = Xml.XmlReader.Create(FilePath)
             Dim serializerDes As New Xml.Serialization.XmlSerializer(Obj.GetType())
             Obj = DirectCast(serializerDes.Deserialize(xmlR), Object)
             xmlR.Close()
+            End Using
 
             Return True
         Catch ex As Exception
