@@ -69,6 +69,8 @@ Public Class frmAddVideoFile
         Dim hr As Integer = 0
         Dim hasVideo As Boolean = False
 
+        VideoDuration = 0
+
         initFilterGraph()
 
         'Have the graph construct the appropriate filters
@@ -114,8 +116,13 @@ Public Class frmAddVideoFile
         dev = New MediaDet
         md = CType(dev, IMediaDet)
 
-        hr = md.put_Filename(wFile)
-        DsError.ThrowExceptionForHR(hr)
+        Try
+            hr = md.put_Filename(wFile)
+            DsError.ThrowExceptionForHR(hr)
+        Catch ex As Exception
+            If Marshal.IsComObject(dev) Then Marshal.ReleaseComObject(dev)
+            Return False
+        End Try
 
         ' ThrowExceptionForHR lets positive success codes through, so the stream scan runs only on
         ' an exact S_OK.
@@ -143,10 +150,12 @@ Public Class frmAddVideoFile
                         ' The first stream with a VideoInfo format marks the file as having video.
                         If amt.formatType = FormatType.VideoInfo Then
                             hasVideo = True
+                            DsUtils.FreeAMMediaType(amt)
                             Exit For
                         ElseIf amt.formatType = FormatType.WaveEx Then
                         End If
                     End If
+                    DsUtils.FreeAMMediaType(amt)
                 Next
             End If
         End If
