@@ -174,7 +174,7 @@ Public Class frmChnProperties
         ' the same count and order as Project.ChannelsOrder.
         For I As Integer = 0 To ListBox1.Items.Count - 1
             wOrder.Add(Project.ChannelsOrder(I))
-            If ListBox1.SelectedIndices.Contains(I) AndAlso I > 0 Then
+            If ListBox1.SelectedIndices.Contains(I) AndAlso I > 0 AndAlso Not SelectedIDs.Contains(wOrder(I - 1)) Then
                 'can be moved forward
                 Dim wMem As Long = wOrder(I)
                 wOrder(I) = wOrder(I - 1)
@@ -212,7 +212,7 @@ Public Class frmChnProperties
         ' selected: B swaps with C, then A swaps with C, giving C,A,B,D. The last item never moves
         ' down.
         For I As Integer = ListBox1.Items.Count - 2 To 0 Step -1
-            If ListBox1.SelectedIndices.Contains(I) Then
+            If ListBox1.SelectedIndices.Contains(I) AndAlso Not SelectedIDs.Contains(wOrder(I + 1)) Then
                 Dim wmem As Long = wOrder(I)
                 wOrder(I) = wOrder(I + 1)
                 wOrder(I + 1) = wmem
@@ -253,7 +253,9 @@ Public Class frmChnProperties
         End If
         ' The Or sets the alpha byte to FF, so a colour stored without alpha still draws opaque.
         ' For example, &H00FF0000 becomes &HFFFF0000.
-        e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(wChn.EventsColorRGB Or &HFF000000)), New Rectangle(2, e.Bounds.Top + 1, 16, e.Bounds.Height - 2))
+        Using wBrush As New SolidBrush(Color.FromArgb(wChn.EventsColorRGB Or &HFF000000))
+            e.Graphics.FillRectangle(wBrush, New Rectangle(2, e.Bounds.Top + 1, 16, e.Bounds.Height - 2))
+        End Using
         wChn = Nothing
     End Sub
     'Selected Index Changed
