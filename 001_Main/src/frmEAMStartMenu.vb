@@ -85,7 +85,9 @@ Public Class frmEAMStartMenu
         End If
         If Me.ListBox1.Items.Count > 0 Then
             Try
-                Me.ListBox1.SelectedItem = "2 Voices + 2 Music"
+                Dim wIndex = Me.ListBox1.FindStringExact("2 Voices + 2 Music")
+                If wIndex = ListBox.NoMatches Then wIndex = 0
+                Me.ListBox1.SelectedIndex = wIndex
             Catch ex As Exception
                 Me.ListBox1.SelectedIndex = 0
             End Try
@@ -139,7 +141,7 @@ Public Class frmEAMStartMenu
             End If
         End If
 
-        Me.PrevText = Me.TextBox1.Text
+        Me.PrevText = strName
     End Sub
 
     Private Sub btnCreateNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCreateNew.Click
