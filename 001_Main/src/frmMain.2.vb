@@ -213,7 +213,7 @@ Partial Public Class frmMain
 
                 Next
             Catch ex As Exception
-
+                MsgBox("Error opening command line file:" & vbCrLf & ex.Message, MsgBoxStyle.Critical, "Error")
             End Try
         End If
         If GlobalSettings.MainWindow.FirstRun Then
