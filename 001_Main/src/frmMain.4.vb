@@ -228,6 +228,7 @@ Partial Public Class frmMain
 
 
             .DrawString(Caption, wFont, Brushes.Blue, x, y)
+            If wFont IsNot fxContextMenu.Font Then wFont.Dispose()
 
             ' The hit rectangle is measured on the first paint and then kept. Later paints do not
             ' update it, even if the item's size changes.
@@ -560,11 +561,13 @@ Partial Public Class frmMain
                             frmAddAudioFile.CurPosition = NewPosition
 
                             If frmAddAudioFile.ShowDialog(Me) = Windows.Forms.DialogResult.Cancel Then
-
+                                frmAddAudioFile.Dispose()
+                                wMusicAddform.Dispose()
                                 Exit Sub
                             End If
 
                             pvAddAudioFile(info, wChn, frmAddAudioFile.CurPosition, frmAddAudioFile.CheckBox2.Checked)
+                            frmAddAudioFile.Dispose()
                         Else
                             MsgBox("Invalid file", , "Error")
                         End If
@@ -572,6 +575,7 @@ Partial Public Class frmMain
 
                     ' Leaves here for a music channel, including after cancel or an invalid file,
                     ' so the message below appears only when no music channel was selected.
+                    wMusicAddform.Dispose()
                     Exit Sub
                 End If
             End If
@@ -614,7 +618,7 @@ Partial Public Class frmMain
                 MoveDistance = MidiClock.GetBeatN_From_Sample(EndPosInSamples, 0) - wBeatPos
 
                 For Each ChannelID As Long In Project.ChannelsOrder
-                    Dim listAuto As List(Of AutomationClass) = Nothing
+                    Dim listAuto As New List(Of AutomationClass)
                     Dim doOBJ As Object = Project.Channel(ChannelID)
 
                     If TypeOf doOBJ Is AudioChannel Then
