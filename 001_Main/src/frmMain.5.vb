@@ -172,7 +172,7 @@ Partial Public Class frmMain
         Dim NewVal As String = InputBox("New time signature", , "4")
         ' InputBox returns "" on Cancel, so Cancel and empty input both leave the signature
         ' unchanged.
-        If NewVal = "" Then Exit Sub
+        If NewVal = "" OrElse Not IsNumeric(NewVal) Then Exit Sub
         ' Only the first time signature entry is changed.
         Project.TimeSignatureList.Item(0).Data(0) = NewVal
         Project.TimeSignatureList.Item(0).ID = CInt(Project.IDCounter)
@@ -181,7 +181,7 @@ Partial Public Class frmMain
     Private Sub SetTempoMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SetTempoMenuItem.Click
         Dim NewVal As String = InputBox("New tempo", , CStr(Project.AudioEngine.MidiClock.BPM))
         ' Cancel or empty input keeps the current tempo.
-        If NewVal = "" Then Exit Sub
+        If NewVal = "" OrElse Not IsNumeric(NewVal) Then Exit Sub
         Project.AudioEngine.MidiClock.BPM = NewVal
     End Sub
 
