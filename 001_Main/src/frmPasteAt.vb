@@ -38,6 +38,7 @@ Public Class frmPasteAt
 
         If ComboBox1.SelectedItem Is Nothing = False Then
             ProjectClass.Clipboard.PrepareToPaste(CType(ComboBox1.SelectedItem, ComboBoxItem).ID)
+            SettingsChanged = False
             UpdateView()
         End If
     End Sub
@@ -282,12 +283,14 @@ Public Class frmPasteAt
         If TypeOf o Is AudioChannel OrElse TypeOf o Is MidiChannel Then
             'User selected destination channel
             ChangeGroupDestChannel(CType(TreeView1.SelectedNode.Tag, ClipboardManager.ClipGroup), o)
+            SettingsChanged = True
             UpdateView()
 
         ElseIf TypeOf o Is AudioEngine.AutomationClass Then
             'User selected destination automation
             ChangeAutomationDest(CType(TreeView1.SelectedNode.Tag, Clipboard_AutomationEvents), _
                                  CType(o, AudioEngine.AutomationClass))
+            SettingsChanged = True
             UpdateView()
         End If
 
