@@ -451,7 +451,7 @@ Partial Public Class frmTrackEditor
                 Itm.TrackEventsCtrl.Redraw()
             End If
 
-            CurY += Itm.TrackEventsCtrl.Rect.Height
+            CurY += Itm.TrackEventsCtrl.Rect.Height + 1
         Next
 
         PanelVZoomButtons.Left = PanelContainer.Width - PanelVZoomButtons.Width
@@ -511,6 +511,7 @@ Partial Public Class frmTrackEditor
         F.ChannelID = Sender.ChannelID
 
         F.ShowDialog(Me)
+        F.Dispose()
 
     End Sub
 
