@@ -360,7 +360,7 @@ Partial Public Class frmTrackEditor
         dlg.Title = "Add audio file"
         dlg.AddExtension = True
         dlg.DefaultExt = "*.m4a;*.mp4;*.mp3;*.wma;*.wav;*.ogg;*.flac"
-        dlg.Filter = "Music files|.m4a;*.mp4;*.mp3;*.wma;*.wav;*.ogg;*.flac|All files|*.*"
+        dlg.Filter = "Music files|*.m4a;*.mp4;*.mp3;*.wma;*.wav;*.ogg;*.flac|All files|*.*"
         dlg.RestoreDirectory = True
         dlg.CheckFileExists = True
         dlg.CheckPathExists = True
