@@ -534,11 +534,11 @@ HovChFound2:
 
     ''' <summary>
     ''' Positive when the second channel is lower in display order. Both channels are counted among
-    ''' all audio channels, not only inputs.
+    ''' input audio channels only.
     ''' </summary>
     Private Function pvGetTrackDistances(ByVal channelID1 As Long, ByVal channelID2 As Long) As Integer
-        Dim TrackN1 As Integer = pvGetAudioTrackNumber(channelID1, False)
-        Dim TrackN2 As Integer = pvGetAudioTrackNumber(channelID2, False)
+        Dim TrackN1 As Integer = pvGetAudioTrackNumber(channelID1, True)
+        Dim TrackN2 As Integer = pvGetAudioTrackNumber(channelID2, True)
 
         Return TrackN2 - TrackN1
     End Function
