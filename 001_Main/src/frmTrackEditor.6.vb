@@ -546,7 +546,6 @@ Finder:
                             Dim wUndoState As New UndoState.AutomationEvents
                             wUndoState.AutomationID = cAuto.ID
                             wUndoState.SaveState(wProject, chn.ID)
-                            wUndo.States.Add(wUndoState)
 
                             cAuto.LockEventList()
                             Dim AutoWasUpdated As Boolean = wProject.Edit.Automation.Brush_RemoveEvents(cAuto, chn.TrackEventsCtrl.BrushArea.StartBeatN, chn.TrackEventsCtrl.BrushArea.EndBeatN)
