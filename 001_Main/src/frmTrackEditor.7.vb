@@ -7,6 +7,8 @@ Partial Public Class frmTrackEditor
 
     Private Shared ArrowCopyCursor As Cursor
 
+    Private VU_PrevLevels As New Dictionary(Of Long, Double())
+
     Dim WithEvents wfrmVideo As frmVideoPreview
 
     Public Sub ChangeEventsGain(NewGain As Double)
@@ -197,11 +199,10 @@ Partial Public Class frmTrackEditor
                     Dim Ctrl As GFAudioTrackEventsCtrl = CType(ch.TrackEventsCtrl, GFAudioTrackEventsCtrl)
                     With AudioCh.AudioEngineChannel
                         .RecordingSnapshot.Enabled = True
-                        If .RecordingSnapshot.TotalData > 0 Then
+                        If .RecordingSnapshot.TotalData > 0 AndAlso Ctrl.recordingEvents.Count > 0 Then
                             ' The live snapshot is about to be reset for the new take. The
-                            ' previous take gets a clone so it keeps its data. This needs at least
-                            ' one recording event already in recordingEvents whenever TotalData >
-                            ' 0.
+                            ' previous take gets a clone so it keeps its data. This is skipped
+                            ' when recordingEvents holds no event.
                             Dim Snapshot As AudioEngine.AudioChannel.WaveSnapshot = CType(AudioCh.AudioEngineChannel.RecordingSnapshot.Clone(), AudioEngine.AudioChannel.WaveSnapshot)
                             With Ctrl.recordingEvents(Ctrl.recordingEvents.Count - 1)
                                 .EngineSnapshot = Snapshot
@@ -272,20 +273,26 @@ Partial Public Class frmTrackEditor
 
             For Each ch As ChannelData In Channels
                 If ch.IsAudioChannel Then
+                    ' Each channel keeps its own previous readings: L, R, record L, record R.
+                    Dim PrevLevels As Double() = Nothing
+                    If Not VU_PrevLevels.TryGetValue(ch.ID, PrevLevels) Then
+                        PrevLevels = New Double() {-100.0#, -100.0#, -100.0#, -100.0#}
+                        VU_PrevLevels(ch.ID) = PrevLevels
+                    End If
                     With wProject.AudioChannel(ch.ID).AudioEngineChannel
                         dBL = AudioEngine.dB_Functions.Get_dB_from_Value(.AverageLevel_Left)
                         dBR = AudioEngine.dB_Functions.Get_dB_from_Value(.AverageLevel_Right)
                         ' Meters rise at once but fall gradually. A lower reading is averaged with
                         ' the previous one, so the gap halves each tick. For example, -6 then -30
                         ' shows -18.
-                        If dBL < prev_dBL Then
-                            dBL = (prev_dBL + dBL) / 2
+                        If dBL < PrevLevels(0) Then
+                            dBL = (PrevLevels(0) + dBL) / 2
                         End If
-                        If dBR < prev_dBR Then
-                            dBR = (prev_dBR + dBR) / 2
+                        If dBR < PrevLevels(1) Then
+                            dBR = (PrevLevels(1) + dBR) / 2
                         End If
-                        prev_dBL = dBL
-                        prev_dBR = dBR
+                        PrevLevels(0) = dBL
+                        PrevLevels(1) = dBR
                         ' The engine average is cleared after each read, so every tick measures
                         ' only the interval since the last one.
                         .Clear_AverageLevel()
@@ -301,14 +308,14 @@ Partial Public Class frmTrackEditor
                         With wProject.AudioChannel(ch.ID).AudioEngineChannel
                             RECdBL = AudioEngine.dB_Functions.Get_dB_from_Value(.REC_AverageLevel_Left)
                             RECdBR = AudioEngine.dB_Functions.Get_dB_from_Value(.REC_AverageLevel_Right)
-                            If RECdBL < prev_RECdBL Then
-                                RECdBL = (prev_RECdBL + RECdBL) / 2
+                            If RECdBL < PrevLevels(2) Then
+                                RECdBL = (PrevLevels(2) + RECdBL) / 2
                             End If
-                            If RECdBR < prev_RECdBR Then
-                                RECdBR = (prev_RECdBR + RECdBR) / 2
+                            If RECdBR < PrevLevels(3) Then
+                                RECdBR = (PrevLevels(3) + RECdBR) / 2
                             End If
-                            prev_RECdBL = RECdBL
-                            prev_RECdBR = RECdBR
+                            PrevLevels(2) = RECdBL
+                            PrevLevels(3) = RECdBR
                             .Clear_RecAverageLevel()
                         End With
                     End If
