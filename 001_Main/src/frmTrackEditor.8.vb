@@ -322,6 +322,7 @@ Partial Public Class frmTrackEditor
                     xpos = xpos + Width : xBeatN = xBeatN + BeatsPerSnapshot
                 Loop
 
+                g.Dispose()
                 'image has been made/remade on cache
             End With
             VideoBar_PrevBeatPos = ViewBeatPos
