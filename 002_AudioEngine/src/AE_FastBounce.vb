@@ -102,15 +102,16 @@ Public Class AE_FastBounce
 
                 If Not dev.isInput Then
 
-                    dev.WDM_GCHandle = GCHandle.Alloc(dev.WDM_BufferArrayINT16, GCHandleType.Pinned)
+                    If dev.WDM_GCHandle.IsAllocated Then dev.WDM_GCHandle.Free()
 
                     If dev.WDM_BufferArrayINT16 Is Nothing Then dev.WDM_BufferArrayINT16 = New Short(AE.ASIO_BufferSize * 2) {}
+                    dev.WDM_GCHandle = GCHandle.Alloc(dev.WDM_BufferArrayINT16, GCHandleType.Pinned)
 
                     dev.ASIO_Buffer(0) = Marshal.UnsafeAddrOfPinnedArrayElement(dev.WDM_BufferArrayINT16, 0)
                     dev.ASIO_Buffer(1) = Marshal.UnsafeAddrOfPinnedArrayElement(dev.WDM_BufferArrayINT16, AE.ASIO_BufferSize)
                 Else
 
-                    dev.WDM_GCHandle = GCHandle.Alloc(dev.WDM_BufferArrayFLOAT, GCHandleType.Pinned)
+                    If dev.WDM_GCHandle.IsAllocated Then dev.WDM_GCHandle.Free()
                     If dev.WDM_BufferArrayFLOAT Is Nothing Then
                         dev.WDM_BufferArrayFLOAT = New Single(AE.ASIO_BufferSize * 2) {}
                     Else
@@ -118,6 +119,7 @@ Public Class AE_FastBounce
                         ' feed the render.
                         Array.Clear(dev.WDM_BufferArrayFLOAT, 0, dev.WDM_BufferArrayFLOAT.Count)
                     End If
+                    dev.WDM_GCHandle = GCHandle.Alloc(dev.WDM_BufferArrayFLOAT, GCHandleType.Pinned)
 
                     dev.ASIO_Buffer(0) = Marshal.UnsafeAddrOfPinnedArrayElement(dev.WDM_BufferArrayFLOAT, 0)
                     dev.ASIO_Buffer(1) = Marshal.UnsafeAddrOfPinnedArrayElement(dev.WDM_BufferArrayFLOAT, AE.ASIO_BufferSize)
