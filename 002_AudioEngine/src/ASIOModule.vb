@@ -29,8 +29,10 @@ Module ASIOModule
                 ' An empty description falls back to the subkey's own name, the last part of its
                 ' registry path.
                 If r(c).Description = "" Then r(c).Description = System.IO.Path.GetFileName(b.Name)
+                b.Close()
                 c += 1
             Next
+            dr.Close()
             Return r
         Else
             Return Nothing
