@@ -587,6 +587,7 @@ Public Class AudioChannel
 
         ' Start returns False until Init runs again.
         Initialized = False
+        Return True
     End Function
 
     ''' <summary>
@@ -749,7 +750,7 @@ Public Class AudioChannel
                             Array.Copy(.Buffer, Buffer, RequestedSamples * TotalChannels)
                             wFirstCopy = False
                         Else
-                            For count As Integer = 0 To wMaxCount
+                            For count As Integer = 0 To wMaxCount - 1
                                 Buffer(count) += .Buffer(count)
                             Next
                         End If
