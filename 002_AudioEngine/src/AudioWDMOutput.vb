@@ -47,6 +47,7 @@ Public Class AudioWDMOutput
             If streamHandle = 0 Then
                 BASS_Free()
                 ErrorString = "Error creating Push stream"
+                Return False
             End If
 
             InitializedDevice = DeviceID
