@@ -286,7 +286,7 @@ Public Class AutomationClass
         If ModeN > Runtime_AddValues.Count Then ReDim Runtime_AddValues(ModeN)
 
         'initialize the path
-        For cnt As Integer = 0 To BufferSize - 1
+        For cnt As Integer = 0 To ModeN - 1
             Runtime_AddValues(cnt) = 0
         Next
 
@@ -296,10 +296,11 @@ Public Class AutomationClass
         BeatN2 = AE.PlaybackMidiClock.GetBeatN_From_Sample(SamplePosition + BufferSize, PrevTempoMapI)
 
         'point 2
+        SyncLock SyncLockObj
         Dim PointI2 As Integer = playbackGetPointIndexAtPosition(BeatN1)
 
         ' -- case automation before the beginning 
-        If PointI2 = 0 Then
+        If PointI2 = 0 OrElse PointI2 = PlaybackPoints.Count - 1 Then
 
             ' --------------
             ' First Section AUTOMATION OUTSIDE START/END SECTION
@@ -334,7 +335,7 @@ Public Class AutomationClass
             Dim wPoint2 As AutomationPointClass
 
             If PointI2 = 1 Then
-                wPoint2 = PlaybackPoints(0)
+                wPoint2 = PlaybackPoints(2)
             Else
                 wPoint2 = PlaybackPoints(PointI2 + 1)
             End If
@@ -354,7 +355,7 @@ Public Class AutomationClass
                 Case AutomationType_ENUM.Trim
                     LeftValue1 = utilGetTrimFactor(wPoint.Value)
                     LeftValue2 = utilGetTrimFactor(wPoint2.Value)
-                Case AutomationType_ENUM.Pan
+                Case AutomationType_ENUM.Pan, AutomationType_ENUM.SendPan
                     ' Here LeftValue holds the pan position, not a gain; the pan branch below
                     ' turns it into gains.
                     LeftValue1 = (1 - wPoint.Value) * 2 - 1
@@ -425,6 +426,7 @@ Public Class AutomationClass
 
             End If
         End If
+        End SyncLock
 
     End Sub
 
