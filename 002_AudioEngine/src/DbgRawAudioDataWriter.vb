@@ -39,7 +39,7 @@ Public Class DbgRawAudioDataWriter
     Public Shared Sub Write(ByVal Caller As Object, ByVal Data() As Single)
         Dim FileInfo As File
 
-        SyncLock Caller
+        SyncLock FileList
             FileInfo = GetFile(Caller.GetHashCode)
             If FileInfo Is Nothing Then FileInfo = OpenFile(Caller.GetHashCode)
 
@@ -52,24 +52,27 @@ Public Class DbgRawAudioDataWriter
     End Sub
 
     Public Shared Sub Close(ByVal Caller As Object)
-        Dim FileInfo As File = GetFile(Caller.GetHashCode)
+        SyncLock FileList
+            Dim FileInfo As File = GetFile(Caller.GetHashCode)
 
-        If FileInfo IsNot Nothing Then
-            FileInfo.fileStream.Close()
-            FileList.Remove(FileInfo)
-        End If
+            If FileInfo IsNot Nothing Then
+                FileInfo.fileStream.Close()
+                FileList.Remove(FileInfo)
+            End If
+        End SyncLock
     End Sub
 
     ''' <summary>
     ''' After this, a Write for any caller opens a new file.
     ''' </summary>
     Public Shared Sub CloseAllFiles()
+        SyncLock FileList
+            For Each A In FileList
+                A.fileStream.Close()
+            Next
 
-        For Each A In FileList
-            A.fileStream.Close()
-        Next
-
-        FileList.Clear()
+            FileList.Clear()
+        End SyncLock
     End Sub
 
 End Class
