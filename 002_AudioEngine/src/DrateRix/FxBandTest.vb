@@ -314,6 +314,7 @@ Public Class FxBandTest
 
     End If
 
+    Return True
   End Function
 #End Region
 
