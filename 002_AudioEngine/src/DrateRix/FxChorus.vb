@@ -221,6 +221,7 @@ Public Class FxChorus
         ' The count of RequestedSamples * 2 assumes two interleaved channels.
         FxUtil.Functions.SumBuffers(Me.InputObj.Buffer, Me.Buffer, RequestedSamples * 2, CSng(dry), CSng(wet))
 
+        retval = RequestDataResult.Valid
         Return retval
 
     End Function
@@ -287,6 +288,7 @@ Public Class FxChorus
                 frmChorusOBJ = Nothing
             End If
         End If
+        Return True
     End Function
 
 #End Region
