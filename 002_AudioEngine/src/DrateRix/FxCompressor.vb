@@ -225,7 +225,7 @@ Namespace DrateRix
                 Next
             End With
 
-            AvgSource = AvgSource / (RequestedSamples + 1)
+            AvgSource = AvgSource / Math.Max(RequestedSamples, 1)
             ' avgLinear holds only the most recent block's detector average; Avg_dB reads it.
             avgLinear = AvgSource
 
@@ -311,6 +311,7 @@ Namespace DrateRix
             If TemporaryRelease = False AndAlso Not Me.frmCompressorOBJ Is Nothing Then
                 Me.frmCompressorOBJ.Close() : Me.frmCompressorOBJ = Nothing
             End If
+            Return True
         End Function
 
 
