@@ -248,6 +248,7 @@ Public Class FxDelay
             Next
         End With
 
+        Return DataFlow_ParentClass.RequestDataResult.Valid
     End Function
 
     Public Overrides Function LoadVST(ByVal dllPath As String) As Boolean
@@ -305,6 +306,7 @@ Public Class FxDelay
                 Me.frmDelayOBJ = Nothing
             End If
         End If
+        Return True
     End Function
 
     Public Event evUpdateControls()
