@@ -254,6 +254,7 @@ Public Class FxFlanger
                 frmFlangerOBJ = Nothing
             End If
         End If
+        Return True
     End Function
 
 #Region "Program management"
@@ -333,7 +334,8 @@ Public Class FxFlanger
     End Function
 
     Public Overrides Sub Program_EndSetProgram()
-        ParamValues(1) = Util.FixBound(ParamValues(1), 1, 4)
+        ParamValues(1) = Math.Min(Math.Max(ParamValues(1), 0.0F), 1.0F)
+        UpdateParamsToEffectFormat()
         UpdateControls()
     End Sub
 
