@@ -481,6 +481,7 @@ Public Class FxGraphicEq
                 Rymem1(bn) = Y1B
                 Rymem2(bn) = Y2B
             Next
+            Return RequestDataResult.Valid
         Else
             Return RequestDataResult.Valid
         End If
@@ -494,6 +495,7 @@ Public Class FxGraphicEq
 
     Public Overrides Function Init(ByVal StartSampleN As Long, ByVal BufferSize_Samples As Integer, ByVal EngineSampleRate As Integer, ByVal InitNextChildObj As Boolean) As Boolean
         wBufferSize = BufferSize_Samples
+        If wSampleRate <> EngineSampleRate Then Array.Clear(PrevGain, 0, PrevGain.Length)
         wSampleRate = EngineSampleRate
         Dim OutputBufferSize As Integer = (BufferSize_Samples * Info.numOutputs)
         ' The buffer always has room for two planar channels, even with a single output.
@@ -509,7 +511,7 @@ Public Class FxGraphicEq
             Return False
         End If
         ' Run after the new sample rate is stored. The gain and the cuts are recomputed for the
-        ' new rate, but peaking bands are rebuilt only if their gain differs from PrevGain.
+        ' new rate; PrevGain is cleared when the rate changes, so active peaking bands are rebuilt.
         UpdateParamsToEffectFormat()
         Return True
     End Function
@@ -544,6 +546,7 @@ Public Class FxGraphicEq
             frmGraphicEqOBJ.Close()
             frmGraphicEqOBJ = Nothing
         End If
+        Return True
     End Function
 
     ''' <summary>
