@@ -170,7 +170,7 @@ Public Class FxNoiseGate : Inherits VSTFx
             Next
         End With
 
-        avg /= RequestedSamples + 1
+        If RequestedSamples > 0 Then avg /= RequestedSamples
         Me.avgLinear = avg
 
         ' Debug aid: overwrites the right half with dry input, so only the left channel is gated.
@@ -255,6 +255,7 @@ Public Class FxNoiseGate : Inherits VSTFx
                 Me.frmNoiseGateOBJ = Nothing
             End If
         End If
+        Return True
     End Function
 
     Public Overrides Function [Stop]() As Boolean
