@@ -27,7 +27,7 @@ Public Class FxParamEq
     Private Rymem1 As Double, Rymem2 As Double
 
     Private ParamNames() As String = {"Frequency", "Q", "Gain"}
-    Private ParamLabels() As String = {"", "Hz", "dB"}
+    Private ParamLabels() As String = {"Hz", "", "dB"}
     Private ParamValues(ParamNames.Count) As Single
     Private ProgramNames() As String = {"Default"}
 
@@ -319,6 +319,7 @@ Public Class FxParamEq
                 frmParamEqOBJ = Nothing
             End If
         End If
+        Return True
     End Function
 
     Public Event evUpdateControls()
