@@ -364,12 +364,12 @@ Namespace DrateRix
                 Else
                     CurBufferSize = ReverbBufferL.GetUpperBound(0)
                 End If
+                ' Assigning to Integer rounds, so iPow is at least floor(log2 N) + 1 and
+                ' 2^iPow - 1 is never below NewBufferSize. For 145439, log2 is about 17.15,
+                ' giving iPow 18 and upper bound 262143.
+                iPow = Math.Log(NewBufferSize, 2) + 1
+                NewBufferSize = (2 ^ iPow) - 1
                 If NewBufferSize <> CurBufferSize Then
-                    ' Assigning to Integer rounds, so iPow is at least floor(log2 N) + 1 and
-                    ' 2^iPow - 1 is never below NewBufferSize. For 145439, log2 is about 17.15,
-                    ' giving iPow 18 and upper bound 262143.
-                    iPow = Math.Log(NewBufferSize, 2) + 1
-                    NewBufferSize = (2 ^ iPow) - 1
                     ' ReDim without Preserve zeroes all six buffers, dropping any tail still
                     ' ringing.
                     ReDim ReverbBufferL(NewBufferSize)
@@ -390,6 +390,11 @@ Namespace DrateRix
                 ' head equal to its delay.
                 If ResetReadIndexes Then
                     ReverbBufferWriteI = 0
+                Else
+                    ' The buffers and write index are kept, so the tap offsets count from the write index.
+                    For i = 0 To MaxDelays
+                        DelayPosition(i) = (DelayPosition(i) + ReverbBufferWriteI) And IndexMask
+                    Next
                 End If
             End SyncLock
         End Sub
@@ -692,6 +697,7 @@ Namespace DrateRix
                 frmReverbOBJ.Close()
                 frmReverbOBJ = Nothing
             End If
+            Return True
         End Function
     End Class
 End Namespace
