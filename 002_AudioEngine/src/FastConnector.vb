@@ -161,5 +161,6 @@ Public Class FastConnector
     Public Sub New(ByVal SampleRate As Integer, ByVal InputObj As DataFlow_ParentClass)
         Me.New(SampleRate)
         InputObjs.Add(InputObj)
+        InputChannels.Add(0)
     End Sub
 End Class
