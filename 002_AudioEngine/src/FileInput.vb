@@ -94,10 +94,10 @@ Public Class FileInput
             ReDim Buffer(CInt(Math.Round(BufferSize_Samples * SampleRateFactor) * info.chans - 1))
             Bass.BassModule.BASS_ChannelSetAttribute(wHandle, Bass.global_Attributes_ENUM.BASS_ATTRIB_VOL, 1.0F)
 
-            ' Byte length / (channels × 4) gives the frame count, which is then scaled by
+            ' Byte length / (channels × 4) gives the frame count, which is then divided by
             ' SampleRateFactor. For example, 4,000,000 bytes of stereo at a factor of 1 gives
             ' 500000.
-            wfilelength = CLng(Bass.BassModule.BASS_ChannelGetLength(wHandle, 0) / (info.chans * 4) * SampleRateFactor)
+            wfilelength = CLng(Bass.BassModule.BASS_ChannelGetLength(wHandle, 0) / (info.chans * 4) / SampleRateFactor)
             Me.Seek(StartSampleN)
             wInitialized = True
             Return True
