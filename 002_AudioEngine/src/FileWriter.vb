@@ -151,6 +151,7 @@ Public Class FileWriter
         End Try
 
         WriteFileHeader()
+        Return True
 
     End Function
 
@@ -168,6 +169,7 @@ Public Class FileWriter
 
 
         wInitialized = True
+        Return True
     End Function
 #End Region
 
