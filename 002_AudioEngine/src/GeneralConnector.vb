@@ -38,13 +38,13 @@ Public Class GeneralConnector
         'ADJUST SAMPLE RATE
         '********************************************************************************************************
         'ADJUSTED TEMP BUFFER SIZE
-        ReDim TempBuffer((Int(RequestedSamples * SampleRateFactor) * Me.TotalChannels) - 1)
+        ReDim TempBuffer((Int(RequestedSamples * SampleRateFactor) * InputObj.TotalChannels) - 1)
 
         '*************************************
         'REQUEST AUDIO DATA
         '*************************************
         Dim retV As RequestDataResult
-        ' TempBuffer holds Int(N * SampleRateFactor) samples per output channel. Example: a
+        ' TempBuffer holds Int(N * SampleRateFactor) samples per input channel. Example: a
         ' 44100 Hz input in a 48000 Hz engine gives 0.91875, so N = 512 yields 470 per
         ' channel, 940 for stereo.
         With InputObj
@@ -66,9 +66,8 @@ Public Class GeneralConnector
                                     "Input Channel should handle bit conversion")
             Else
                 ' Position and count are scaled to the input's rate, e.g. 512 samples become
-                ' Math.Round(470.4) = 470. CInt throws OverflowException once the scaled
-                ' position passes Integer.MaxValue.
-                retV = InputObj.RequestData(CInt(SampleNumber * SampleRateFactor), CInt(Math.Round(RequestedSamples * SampleRateFactor)))
+                ' Math.Round(470.4) = 470. The scaled position is kept as a Long.
+                retV = InputObj.RequestData(CLng(SampleNumber * SampleRateFactor), CInt(Math.Round(RequestedSamples * SampleRateFactor)))
                 If retV = RequestDataResult.Valid Then
                     DeInterleave_Audio(InputObj.Buffer, TempBuffer)
                     'Update Callback count
@@ -78,11 +77,13 @@ Public Class GeneralConnector
                 End If
                 'If necessary ReSample AudioData
                 ReSample(TempBuffer, Buffer, RequestedSamples)
-                ' ReSample wrote into Buffer; the result is copied back into TempBuffer,
+                ' ReSample wrote into Buffer; the result is copied into a new TempBuffer array,
                 ' enlarged if needed, so the channel step below reads TempBuffer in every
                 ' branch.
                 If TempBuffer.Count < Buffer.Count Then
                     ReDim TempBuffer(Buffer.Count - 1)
+                Else
+                    ReDim TempBuffer(TempBuffer.Count - 1)
                 End If
                 Array.Copy(Buffer, TempBuffer, Buffer.Count)
             End If
@@ -109,13 +110,13 @@ Public Class GeneralConnector
 
     ''' <summary>
     ''' Always sets the TempBuffer field. Interleaved multichannel input is split into
-    ''' OutputBuffer, with frames = OutputBuffer.Count \ TotalChannels; separate or mono input
+    ''' OutputBuffer, with frames = OutputBuffer.Count \ InputObj.TotalChannels; separate or mono input
     ''' is used as is, so TempBuffer then refers to the input's array rather than a copy.
     ''' </summary>
     Private Sub DeInterleave_Audio(ByRef InputBuffer() As Single, ByRef OutputBuffer() As Single)
         If InputObj.DataInfo.DataMode = DataInfo_Struct.DataMode_Enum.Interleave Then
-            If TotalChannels > 1 Then
-                AudioDataConversion.DeInterleave_Buffer(InputBuffer, OutputBuffer, TotalChannels, OutputBuffer.Count \ TotalChannels)
+            If InputObj.TotalChannels > 1 Then
+                AudioDataConversion.DeInterleave_Buffer(InputBuffer, OutputBuffer, InputObj.TotalChannels, OutputBuffer.Count \ InputObj.TotalChannels)
                 TempBuffer = OutputBuffer
             Else
                 TempBuffer = InputBuffer
