@@ -107,7 +107,9 @@ Public Class MidiChannel
         ' After Start, pan (CC 10), volume (CC 7) and patch are all sent on the first block. After
         ' that, pan and volume are sent only once their update flags are set.
         If Me.InitChannelSettings Or updatePan Then RawEvents.Add(New RawMidiEvent(0, 176 + Me.OutputChannel, 10, wPan, 0))
+        updatePan = False
         If Me.InitChannelSettings Or updateVolume Then RawEvents.Add(New RawMidiEvent(0, 176 + Me.OutputChannel, 7, wVolume, 0))
+        updateVolume = False
         If Me.InitChannelSettings Then
             ' Program change (0xC0 + channel) is sent only when a patch is set.
             If Patch.HasValue Then RawEvents.Add(New RawMidiEvent(0, 192 + Me.OutputChannel, Patch.Value, 0, 0))
