@@ -102,6 +102,10 @@ Public Class MidiClock
                 PrevUsedTempoMap = SetPosition(BeatN)
             End If
         End With
+        If PrevUsedTempoMap = -1 Then
+            PrevUsedTempoMap = 0
+            Throw New Exception("MidiClock::GetSample_From_BeatN - Position not found")
+        End If
         With wTempoMap(PrevUsedTempoMap)
             If .StartBeatN <= BeatN And .EndBeatN >= BeatN Then
                 Return .StartSampleN + SampleRate / (.BPM / 60) * (BeatN - .StartBeatN)
@@ -115,6 +119,8 @@ Public Class MidiClock
     Public Function GetTempo_At_SampleN(ByVal SampleN As Long, ByRef PrevUsedTempoMap As Integer) As Double
         If TempoEvents Is Nothing Or SingleBPM_Mode = True Then
             Return BPM
+        ElseIf PrevUsedTempoMap > TotalTempoMaps Then
+            PrevUsedTempoMap = 0
         End If
 
         If wTempoMap(PrevUsedTempoMap).StartSampleN <= SampleN And wTempoMap(PrevUsedTempoMap).EndSampleN >= SampleN Then
@@ -138,6 +144,8 @@ Public Class MidiClock
     Public Function GetTempo_At_BeatN(ByVal BeatN As Double, ByRef PrevUsedTempoMap As Integer) As Double
         If TempoEvents Is Nothing Or SingleBPM_Mode = True Then
             Return BPM
+        ElseIf PrevUsedTempoMap > TotalTempoMaps Then
+            PrevUsedTempoMap = 0
         End If
 
         If wTempoMap(PrevUsedTempoMap).StartBeatN <= BeatN And wTempoMap(PrevUsedTempoMap).EndBeatN >= BeatN Then
@@ -146,6 +154,10 @@ Public Class MidiClock
             PrevUsedTempoMap = SetPosition(BeatN, PrevUsedTempoMap + 1)
         Else
             PrevUsedTempoMap = SetPosition(BeatN)
+        End If
+        If PrevUsedTempoMap = -1 Then
+            PrevUsedTempoMap = 0
+            Throw New Exception("MidiClock::GetTempo_At_BeatN - Position not found")
         End If
 
         With wTempoMap(PrevUsedTempoMap)
@@ -165,6 +177,8 @@ Public Class MidiClock
     Public Function GetBeatN_From_Sample(ByVal SampleN As Long, Optional ByRef PrevUsedTempoMap As Integer = 0) As Double
         If TempoEvents Is Nothing Or SingleBPM_Mode = True Then 'single tempo
             Return SampleN / (SampleRate / (BPM / 60))
+        ElseIf PrevUsedTempoMap > TotalTempoMaps Then
+            PrevUsedTempoMap = 0
         End If
 
         If wTempoMap(PrevUsedTempoMap).StartSampleN <= SampleN And wTempoMap(PrevUsedTempoMap).EndSampleN >= SampleN Then
@@ -245,8 +259,9 @@ Public Class MidiClock
             Throw New Exception("MidiClock::UpdateTempoList - Empty tempo list")
         End If
 
-        ' T is indexed like TempoEvents, and slots for non-tempo events stay Nothing.
+        ' T holds only the tempo regions, in order, and is trimmed to their count after the loop.
         Dim T(TempoEvents.Count - 1) As TempoRegion
+        Dim N As Integer = 0
         For i As Integer = 0 To TempoEvents.Count - 1
             With TempoEvents(i)
                 If .EventType = MidiEvent.MidiEvent_Type.Tempo Then
@@ -271,10 +286,12 @@ Public Class MidiClock
                     NewTempo.StartBeatN = .BeatN
 
                     PrevTempo = NewTempo
-                    T(i) = NewTempo
+                    T(N) = NewTempo
+                    N += 1
                 End If
             End With
         Next i
+        ReDim Preserve T(N - 1)
 
         If PrevTempo IsNot Nothing Then
             ' The last region runs to beat 2147483648, so positions past the final tempo event
