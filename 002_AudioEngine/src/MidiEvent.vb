@@ -138,7 +138,7 @@ Public Class MidiEvent
         Bank_Select = 0
         Modulation_Wheel_COARSE = 1
         Breath_controller_COARSE = 2
-        Foot_Pedal_COARSE = 7
+        Foot_Pedal_COARSE = 4
         Portamento_Time_COARSE = 5
         Data_Entry_COARSE = 6
         Volume_COARSE = 7
