@@ -65,6 +65,14 @@ Public Class MidiFileImport
         ' the channel events in reading order.
         If GetEventID Is Nothing Then GetEventID = AddressOf GetID
 
+        Events.Clear()
+        Markers.Clear()
+        Tempo.Clear()
+        TimeSignature.Clear()
+        KeySignature.Clear()
+        Text = Nothing
+        Copyright = Nothing
+
         Dim Bytepos As Integer
 
         Dim Data() As Byte
