@@ -27,9 +27,9 @@ Public Class OutputChannel
         If InputObj.DataInfo.SameFormat(Me.DataInfo) = False Then Throw New System.Exception("OutputChannel::Init" & vbNewLine & "Format mismatch")
 
         wBufferSize = BufferSize_Samples
-        ' Sized for the input's channels. Example: 512 samples stereo gives 1024 floats, left
-        ' block first.
-        Buffer = New Single(BufferSize_Samples * InputObj.TotalChannels - 1) {}
+        ' Sized for the larger of the input's and this output's channels. Example: 512 samples
+        ' stereo gives 1024 floats, left block first.
+        Buffer = New Single(BufferSize_Samples * Math.Max(InputObj.TotalChannels, TotalChannels) - 1) {}
         If InitializeInputs Or InitNextChildObj Then
             If InputObj.Init(StartSampleN, BufferSize_Samples, EngineSampleRate, InitNextChildObj) Then
                 TotalChannels = InputObj.TotalChannels
@@ -60,7 +60,7 @@ Public Class OutputChannel
 
 
     Public Overrides Function Free(ByVal TemporaryRelease As Boolean) As Boolean
-        If AE.DriverMode = AE.DriverMode_Enum.ASIO Then
+        If AE.DriverMode = AE.DriverMode_Enum.ASIO OrElse AE.DriverMode = AE.DriverMode_Enum.WDM Then
             If DeviceIDs(0) IsNot Nothing Then DeviceIDs(0).AsioOutputOBJ.Release()
             If DeviceIDs(1) IsNot Nothing Then DeviceIDs(1).AsioOutputOBJ.Release()
         End If
@@ -77,6 +77,7 @@ Public Class OutputChannel
     End Function
 
     Protected Overrides Function RequestData_Internal(ByVal SampleNumber As Long, ByVal RequestedSamples As Integer) As RequestDataResult
+        Dim Result As RequestDataResult = InputObj.RequestData(SampleNumber, RequestedSamples)
         If InputObj.TotalChannels = Me.TotalChannels Then
             ' With equal channel counts, Buffer becomes the input's own array rather than a copy.
             Buffer = InputObj.Buffer
@@ -91,7 +92,7 @@ Public Class OutputChannel
         Else
             Throw New System.Exception("OutputChannel::Requestdata" & vbNewLine & "Number of channels not supported for output: " & InputObj.TotalChannels)
         End If
-        Return InputObj.RequestData(SampleNumber, RequestedSamples)
+        Return Result
     End Function
 
 End Class
