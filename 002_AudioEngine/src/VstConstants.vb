@@ -243,8 +243,8 @@ Public Class VstConstants
         Public numInputs As Integer
         Public numOutputs As Integer
         Public flags As Integer
-        Public resvd1 As Integer
-        Public resvd2 As Integer
+        Public resvd1 As IntPtr
+        Public resvd2 As IntPtr
         Public initialDelay As Integer
         Public DEPRECATED_realQualities As Integer
         Public DEPRECATED_offQualities As Integer
