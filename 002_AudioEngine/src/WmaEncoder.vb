@@ -46,6 +46,7 @@ Public Class WmaEncoder
         ' Only mono or stereo allowed
         If wavInfo.chans > 2 Then
             errorString = "Input file has more than 2 channels"
+            BASS_StreamFree(wavStream)
             Return False
         End If
 
@@ -91,6 +92,8 @@ Public Class WmaEncoder
         If count = -1 Then
             BASSWMA.BASS_WMA_EncodeClose(wmaStream)
             BASS_StreamFree(wavStream)
+            Marshal.FreeHGlobal(DataPtr)
+            DataPtr = Nothing
             CurPercentage = 1
             Return True
         End If
