@@ -21,12 +21,12 @@ Public Class dB_Functions
 
 
         If Pan <= -1 Then
-            LeftAttenuation_dB = LeftAttenuation_dB - 3
+            LeftAttenuation_dB = -3
             RightAttenuation_dB = MaxAttenuation_dB
             Exit Sub
         ElseIf Pan >= 1 Then
             LeftAttenuation_dB = MaxAttenuation_dB
-            RightAttenuation_dB = RightAttenuation_dB - 3
+            RightAttenuation_dB = -3
             Exit Sub
         End If
 
@@ -58,9 +58,9 @@ Public Class dB_Functions
 
     End Sub
     Public Overloads Shared Function Get_dB_from_Factor(ByVal Factor As Double) As Double
-        ' Factor 0 returns MaxAttenuation_dB instead of taking the logarithm of zero.
+        ' Factor 0 returns -MaxAttenuation_dB instead of taking the logarithm of zero.
         If Factor = 0 Then
-            Return MaxAttenuation_dB
+            Return -MaxAttenuation_dB
         Else
             Return Math.Log(Factor, 2) * 6
         End If
