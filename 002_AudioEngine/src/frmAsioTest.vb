@@ -15,6 +15,10 @@ Public Class frmAsioTest
         ' Get the first ASIO driver
         Dim asioDrivers() As ASIOModule.ASIODriver
         asioDrivers = ASIOModule.GetAsioDrivers
+        If asioDrivers Is Nothing OrElse asioDrivers.Length = 0 Then
+            Button1.Enabled = True
+            Exit Sub
+        End If
 
         Dim ASIO As New ASIO.AsioClass
         Dim ClassIdGUID As New Guid(asioDrivers(0).CLSID)
@@ -33,14 +37,14 @@ Public Class frmAsioTest
                     ' set Sample Rate to 44.1kHz
                     If sr <> 44100 Then
                         If ASIO.ASIOSetSampleRate(ASIO.This, 44100) <> 0 Then
-                            GoTo fin
+                            GoTo cleanup
                         End If
 
                         ' Reading the rate back confirms the driver really switched to 44100,
                         ' because a zero result from the set call alone is not taken as proof.
                         If ASIO.ASIOGetSampleRate(ASIO.This, sr) = 0 AndAlso sr <> 44100 Then
                             ' Something is wrong
-                            Exit Sub
+                            GoTo cleanup
                         End If
                     End If
 
@@ -58,6 +62,7 @@ Public Class frmAsioTest
                     ' One input and one output buffer are requested. The count 2 must match the
                     ' vInfo length, and the driver's current buffer size is reused.
                     If ASIO.ASIOCreateBuffers(ASIO.This, vInfo, 2, currentBufferSize) = 0 Then
+                        clock.Reset()
                         clock.Start()
                         If ASIO.start(ASIO.This) = 0 Then
                             ' DoEvents keeps the form responsive. With the 100 ms sleep, the loop
@@ -79,6 +84,7 @@ Public Class frmAsioTest
             End If
             ' This is reached whenever ASIOInit succeeded, including after a failed size or rate
             ' read.
+cleanup:
             ASIO.ASIOExit()
         End If
 
