@@ -92,6 +92,7 @@ Public Class frmVSTHolder
             VST.Program_LoadFromFile(VST.TmpFilePath)
             VST.Program_SetProgram(presetIndex)
             VST.Program_SaveToFile(VST.TmpFilePath)
+            If Not VST.Info.HasEditor Then UpdateAllParameters()
         ElseIf InStr(TSMI.Tag, ".preset", CompareMethod.Text) > 0 Then
             'el preset seleccionado es uno de usuario.
             Dim presetName As String = System.IO.Path.GetFileNameWithoutExtension(TSMI.Tag)
@@ -163,7 +164,7 @@ Public Class frmVSTHolder
             lblName.Top = Y
 
             Dim hsBar As New HScrollBar
-            hsBar.Maximum = 100
+            hsBar.Maximum = 100 + hsBar.LargeChange - 1
             hsBar.Left = DPI.ScaleX(4)
             hsBar.Top = Y + DPI.ScaleY(14)
             hsBar.Width = DPI.ScaleX(200)
