@@ -268,6 +268,8 @@ Partial Public Class AudioChannelController
         ' the first paint builds them. The background is the title colour minus 50 per
         ' channel, e.g. (200,120,80) gives (150,70,30).
         If AudioChannel.TitleColorIndex <> PrevColor Then
+            If Me.TitleColorBrush IsNot Nothing Then Me.TitleColorBrush.Dispose()
+            If Me.BackColorBrush IsNot Nothing Then Me.BackColorBrush.Dispose()
             Me.TitleColorBrush = New SolidBrush(GFColor.GetColorObj(AudioChannel.TitleColorIndex).Color2)
             Me.BackColorBrush = New SolidBrush(GUIControls.ColorsUtil.AddRGB(Me.TitleColorBrush.Color, -50, -50, -50))
             Me.PrevColor = AudioChannel.TitleColorIndex
@@ -506,6 +508,7 @@ Partial Public Class AudioChannelController
         Dim Area As Rectangle = Me.TitleBarRect
         ' Vertical white gradient from alpha 230 at the top to 180 at the bottom, spanning
         ' TitleBarRect. Any move or resize of TitleBarRect needs this call again.
+        If Me.SelectTitleBarBrush IsNot Nothing Then Me.SelectTitleBarBrush.Dispose()
         Me.SelectTitleBarBrush = New LinearGradientBrush(Area, _
         Color.FromArgb(230, Color.White), _
     Color.FromArgb(180, Color.White), _
@@ -595,7 +598,7 @@ Partial Public Class AudioChannelController
 
 
     Private Sub VFader_SelectionFinished() Handles VFader.SelectionFinished
-        Me.RemoveControl(Me.VFader)
+        FindContainer().RemoveControl(Me.VFader)
         Me.VFader.Visible = False
         Me.AudioChannel_UpdateProperties()
 
@@ -941,7 +944,9 @@ Jump:
             AuxRect.Offset(-5, 1)
             AuxRect.Width = 4
             AuxRect.Height -= 2
-            e.Graphics.FillRectangle(New SolidBrush(info.VolumeColor), AuxRect)
+            Using br As New SolidBrush(info.VolumeColor)
+                e.Graphics.FillRectangle(br, AuxRect)
+            End Using
             e.Graphics.DrawRectangle(Pens.DimGray, AuxRect)
         End If
 
@@ -950,7 +955,9 @@ Jump:
             AuxRect.Offset(-5, 1)
             AuxRect.Width = 4
             AuxRect.Height -= 2
-            e.Graphics.FillRectangle(New SolidBrush(info.PanColor), AuxRect)
+            Using br As New SolidBrush(info.PanColor)
+                e.Graphics.FillRectangle(br, AuxRect)
+            End Using
             e.Graphics.DrawRectangle(Pens.DimGray, AuxRect)
         End If
 
@@ -959,7 +966,9 @@ Jump:
             AuxRect.Offset(-5, 1)
             AuxRect.Width = 4
             AuxRect.Height -= 2
-            e.Graphics.FillRectangle(New SolidBrush(info.TrimColor), AuxRect)
+            Using br As New SolidBrush(info.TrimColor)
+                e.Graphics.FillRectangle(br, AuxRect)
+            End Using
             e.Graphics.DrawRectangle(Pens.DimGray, AuxRect)
         End If
     End Sub
