@@ -173,7 +173,9 @@ Public Class GFAuxPanel
         tmpBorderPath.AddCurve({pNWW, pNW})
         ' Built in a local path and assigned at the end, so BorderPath is only ever replaced by a
         ' complete path.
+        Dim oldBorderPath As Drawing2D.GraphicsPath = BorderPath
         BorderPath = tmpBorderPath
+        If oldBorderPath IsNot Nothing Then oldBorderPath.Dispose()
 
     End Sub
 
