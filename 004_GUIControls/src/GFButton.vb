@@ -66,6 +66,7 @@ Public Class GFButton
     ''' the new colours.
     ''' </summary>
     Public Sub SetColor(ByVal ColorIndex As GFButtonColor)
+        Dim oldBorderPen As Pen = wBorderPen
         Select Case ColorIndex
             Case GFButtonColor.LightGray
                 wBackColor1 = Color.FromArgb(100, Color.White)
@@ -92,6 +93,9 @@ Public Class GFButton
                 wBackColor2 = Color.FromArgb(180, Color.Crimson)
                 wBorderPen = New Pen(Color.DarkRed, DpiX(1))
         End Select
+        If oldBorderPen IsNot Nothing AndAlso oldBorderPen IsNot wBorderPen Then oldBorderPen.Dispose()
+        If wBrush IsNot Nothing Then wBrush.Dispose()
+        If wBrushHighLight IsNot Nothing Then wBrushHighLight.Dispose()
         wBrush = Nothing
     End Sub
 
@@ -318,6 +322,8 @@ Public Class GFButton
     ''' rebuilt.
     ''' </summary>
     Public Overrides Sub Handler_OffsetRectangle(ByVal addX As Integer, ByVal addY As Integer)
+        If wBrush IsNot Nothing Then wBrush.Dispose()
+        If wBrushHighLight IsNot Nothing Then wBrushHighLight.Dispose()
         wBrush = Nothing
     End Sub
 
