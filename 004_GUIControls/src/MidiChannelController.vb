@@ -158,6 +158,8 @@ Partial Public Class MidiChannelController
       ' Brushes are rebuilt only when the colour index changes. PrevColor starts at -1 so the
       ' first paint always creates them.
       If MidiChannel.TitleColorIndex <> PrevColor Then
+            If TitleColorBrush IsNot Nothing Then TitleColorBrush.Dispose()
+            If BackColorBrush IsNot Nothing Then BackColorBrush.Dispose()
             TitleColorBrush = New System.Drawing.SolidBrush(GFColor.GetColorObj(MidiChannel.TitleColorIndex).Color2)
             ' The body colour is the title colour shifted by -50 on each RGB channel.
             BackColorBrush = New System.Drawing.SolidBrush(ColorsUtil.AddRGB(TitleColorBrush.Color, -50, -50, -50))
@@ -357,7 +359,9 @@ Partial Public Class MidiChannelController
         Dim r As Rectangle = TitleBarRect
         ' LinearGradientBrush throws on a rectangle with zero width or height, so TitleBarRect
         ' must already be sized.
+        Dim oldBrush As Brush = SelectTitleBarBrush
         SelectTitleBarBrush = New LinearGradientBrush(r, Color.FromArgb(230, Color.White), Color.FromArgb(180, Color.White), LinearGradientMode.Vertical)
+        If oldBrush IsNot Nothing Then oldBrush.Dispose()
     End Sub
 
 
@@ -399,19 +403,25 @@ Partial Public Class MidiChannelController
             ' Markers are 4 px wide, 5 px left of the control, and inset 1 px at the top and
             ' bottom.
             r = VolumeBar.Rect : r.Offset(-5, 1) : r.Width = 4 : r.Height = r.Height - 2
-            e.Graphics.FillRectangle(New SolidBrush(.VolumeColor), r)
+            Using b As New SolidBrush(.VolumeColor)
+                e.Graphics.FillRectangle(b, r)
+            End Using
             e.Graphics.DrawRectangle(Pens.DimGray, r)
         End If
         If .HasPanAutomation Then
             r = PanControl.Rect : r.Offset(-5, 1) : r.Width = 4 : r.Height = r.Height - 2
-            e.Graphics.FillRectangle(New SolidBrush(.PanColor), r)
+            Using b As New SolidBrush(.PanColor)
+                e.Graphics.FillRectangle(b, r)
+            End Using
             e.Graphics.DrawRectangle(Pens.DimGray, r)
         End If
         If .HasTrimAutomation Then
             ' Uses the same spot as the volume marker and is drawn after it, so it covers it when
             ' both exist.
             r = VolumeBar.Rect : r.Offset(-5, 1) : r.Width = 4 : r.Height = r.Height - 2
-            e.Graphics.FillRectangle(New SolidBrush(.TrimColor), r)
+            Using b As New SolidBrush(.TrimColor)
+                e.Graphics.FillRectangle(b, r)
+            End Using
             e.Graphics.DrawRectangle(Pens.DimGray, r)
         End If
     End With
