@@ -274,9 +274,10 @@ Public Class GFCommonFader
         ' Without PaintEventArgs only the rectangle is returned, which mouse hit-testing relies
         ' on.
         If e IsNot Nothing Then
-            Dim FaderBrush As New System.Drawing.Drawing2D.LinearGradientBrush(wRect, Color.SlateGray, Color.White, Drawing2D.LinearGradientMode.ForwardDiagonal)
+            Using FaderBrush As New System.Drawing.Drawing2D.LinearGradientBrush(wRect, Color.SlateGray, Color.White, Drawing2D.LinearGradientMode.ForwardDiagonal)
+                e.Graphics.FillRectangle(FaderBrush, wRect)
+            End Using
             Dim mY As Integer = wRect.Y + wRect.Height \ 2
-            e.Graphics.FillRectangle(FaderBrush, wRect)
             e.Graphics.DrawLine(Pens.DarkSlateBlue, wRect.X + 2, mY, wRect.Right - 2, mY)
             e.Graphics.DrawRectangle(Pens.Gray, wRect)
         End If
