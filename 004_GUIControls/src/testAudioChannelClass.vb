@@ -14,7 +14,7 @@ Class testAudioChannelClass
         End Get
         Set(value As AutomationMode_Enum)
             wAutomationMode = value
-            RaiseEvent UpdateProperties(Nothing)
+            RaiseEvent UpdateProperties(Me)
         End Set
     End Property
     Private wAutomationMode As AutomationMode_Enum
@@ -158,6 +158,7 @@ Class testAudioChannelClass
 
         'process events
         Application.DoEvents()
+        Menu.Dispose()
 
         'return value
         If wInput <> oldInput Then Return True
@@ -200,6 +201,7 @@ Class testAudioChannelClass
 
         'process events
         Application.DoEvents()
+        Menu.Dispose()
 
         'return value
         If wOutput <> oldOutput Then Return True
