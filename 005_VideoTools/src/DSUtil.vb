@@ -66,6 +66,7 @@ Public Class DSUtil
             ' Next fetches one pin at a time, so only element 0 is used.
             Dim pPin(0 To 1) As IPin
 
+            If Filter Is Nothing Then Return False
             hr = Filter.EnumPins(pEnumPin)
 
             If Not hr = S_OK Then
@@ -198,7 +199,7 @@ Public Class DSUtil
         pDevEnum = New CreateDevEnum
         pDevEnum.CreateClassEnumerator(compType, pEnum, 0)
 
-        Do While pEnum.Next(1, pMoniker, followPtr) = S_OK
+        Do While pEnum IsNot Nothing AndAlso pEnum.Next(1, pMoniker, followPtr) = S_OK
             list.Add(New CompressorContainer(pMoniker(0), compType))
         Loop
         If Marshal.IsComObject(pDevEnum) Then Marshal.ReleaseComObject(pDevEnum)
@@ -251,6 +252,7 @@ Public Class DSUtil
         While hr = S_OK
             Dim fi As FilterInfo
             pFilter(0).QueryFilterInfo(fi)
+            If fi.pGraph IsNot Nothing Then Marshal.ReleaseComObject(fi.pGraph)
             hr = pEnum.Next(1, pFilter, Nothing)
         End While
 
@@ -294,6 +296,7 @@ Public Class DSUtil
             While 0 = pEnum2.Next(1, amt, Nothing)
                 If amt(0).majorType = MediaType.Video _
                     OrElse amt(0).majorType = MediaType.Stream Then
+                    DsUtils.FreeAMMediaType(amt(0))
 
                     PinName = pinfo.name
                     ' QueryPinInfo adds a reference to the owning filter, so the info is freed on
@@ -301,6 +304,7 @@ Public Class DSUtil
                     DsUtils.FreePinInfo(pinfo)
                     Return pPin(0)
                 End If
+                DsUtils.FreeAMMediaType(amt(0))
 
             End While
             DsUtils.FreePinInfo(pinfo)
@@ -322,9 +326,11 @@ Public Class DSUtil
 
         While 0 = pEnum.Next(1, amt, Nothing)
             If amt(0).majorType = CompareType Then
+                DsUtils.FreeAMMediaType(amt(0))
                 DsUtils.FreePinInfo(pinfo)
                 Return True
             End If
+            DsUtils.FreeAMMediaType(amt(0))
         End While
         DsUtils.FreePinInfo(pinfo)
         Return False
@@ -352,11 +358,13 @@ Public Class DSUtil
             While 0 = pEnum2.Next(1, amt, Nothing)
                 If amt(0).majorType = MediaType.Audio _
                     OrElse amt(0).majorType = MediaType.Stream Then
+                    DsUtils.FreeAMMediaType(amt(0))
 
                     PinName = pinfo.name
                     DsUtils.FreePinInfo(pinfo)
                     Return pPin(0)
                 End If
+                DsUtils.FreeAMMediaType(amt(0))
 
             End While
             DsUtils.FreePinInfo(pinfo)
@@ -409,6 +417,7 @@ Public Class DSUtil
         While 0 = pEnum.Next(1, pPin, Nothing)
             Dim pinfo As PinInfo
             hr = pPin(0).QueryPinInfo(pinfo)
+            DsUtils.FreePinInfo(pinfo)
 
             If pinfo.name = OutPinName Then
                 pSrcPin = pPin(0)
@@ -424,6 +433,7 @@ Public Class DSUtil
         While 0 = pEnum.Next(1, pPin, Nothing)
             Dim pinfo As PinInfo
             hr = pPin(0).QueryPinInfo(pinfo)
+            DsUtils.FreePinInfo(pinfo)
 
             If pinfo.name = DestPinName Then
                 pDestPin = pPin(0)
@@ -444,6 +454,7 @@ Public Class DSUtil
         Dim oDet As DES.IMediaDet
         Dim oMediaDet As New DirectShowLib.DES.MediaDet
         oDet = oMediaDet
+        Try
 
         hr = oDet.put_Filename(wFile)
         DsError.ThrowExceptionForHR(hr)
@@ -503,6 +514,9 @@ Public Class DSUtil
             Next i
             Return 0
         End If
+        Finally
+            If Marshal.IsComObject(oMediaDet) Then Marshal.ReleaseComObject(oMediaDet)
+        End Try
 
 
     End Function
@@ -525,6 +539,7 @@ Public Class DSUtil
 
         Catch ex As Exception
             ' A failed RenderFile throws above, so the negative HRESULT is returned here.
+            If Marshal.IsComObject(oFilterGraph) Then Marshal.ReleaseComObject(oFilterGraph)
             Return hr
         End Try
 
@@ -541,7 +556,7 @@ Public Class DSUtil
             mt = New AMMediaType
 
             hr = pin.ConnectionMediaType(mt)
-            If hr = 0 Then
+            If hr = 0 AndAlso mt.formatType = FormatType.VideoInfo Then
                 VideoFormat = mt
                 With VideoFormat
                     ' 88 is the size of VIDEOINFOHEADER: two RECTs (32), two DWORDs (8), a
@@ -556,9 +571,11 @@ Public Class DSUtil
 
                 With Vih.BmiHeader
                     ' Width and height are taken from the source rect's right and bottom, so a
-                    ' rect of 0,0,640,480 gives 640x480.
-                    .Width = Vih.SrcRect.right
-                    .Height = Vih.SrcRect.bottom
+                    ' rect of 0,0,640,480 gives 640x480. An empty rect keeps the header's values.
+                    If Vih.SrcRect.right > Vih.SrcRect.left AndAlso Vih.SrcRect.bottom > Vih.SrcRect.top Then
+                        .Width = Vih.SrcRect.right
+                        .Height = Vih.SrcRect.bottom
+                    End If
                     .ClrImportant = 0
                     .ClrUsed = 0
                     ' 40 is the byte size of BITMAPINFOHEADER.
@@ -569,6 +586,8 @@ Public Class DSUtil
                 ' The edited header is written back into the same format block that
                 ' ConnectionMediaType allocated.
                 Marshal.StructureToPtr(Vih, VideoFormat.formatPtr, True)
+            ElseIf hr = 0 Then
+                DsUtils.FreeAMMediaType(mt)
             End If
 
         End If
