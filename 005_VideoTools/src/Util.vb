@@ -54,13 +54,14 @@ Public Class Util
         Try
             Dim xmlsettings As New XmlWriterSettings
             xmlsettings.Indent = True
-            Dim topWriter As XmlWriter = XmlWriter.Create(FilePath, xmlsettings)
+            Using topWriter As XmlWriter = XmlWriter.Create(FilePath, xmlsettings)
 
             ' The serializer follows the object's runtime type. Any failure, including a Nothing
             ' object, returns False instead of throwing.
             Dim ser As New XmlSerializer(Obj.GetType)
             ser.Serialize(topWriter, Obj)
             topWriter.Close()
+            End Using
             Return True
         Catch ex As Exception
             Return False
@@ -76,11 +77,12 @@ Public Class Util
     Public Shared Function DeSerializeOBJ_FromFile(ByVal FilePath As String, ByRef Obj As Object) As Boolean
         If System.IO.File.Exists(FilePath) Then
             Try
-                Dim topReader As XmlReader = XmlReader.Create(FilePath)
+                Using topReader As XmlReader = XmlReader.Create(FilePath)
                 Dim ser As New XmlSerializer(Obj.GetType)
                 Dim newObj As Object = ser.Deserialize(topReader)
                 Obj = newObj
                 topReader.Close()
+                End Using
                 Return True
             Catch ex As Exception
                 Return False
