@@ -184,6 +184,17 @@ Public Class AudioJobsTests
     End Sub
 
     <Fact>
+    Public Sub Record_BesideFilesOfTheTakesName_OverwritesNone()
+        ' The take's name, and the same with "(2)", are already in the audio folder.
+        Dim T As DateTime = Date.Now
+        Dim Name As String = Path.Combine(P.Paths.MainPath, "Audio", "Channel 1 - Rec 1 " & T.Year & "-" & T.Month & "-" & T.Day & " " & T.ToString("HHmm")).Replace("\", "/")
+        File.WriteAllText(Name & ".wav", "kept")
+        File.WriteAllText(Name & "(2).wav", "kept")
+        Record(Project_Settings.RecordModeENUM.Overlap, 0, 1)
+        Assert.Equal("kept", File.ReadAllText(Name & "(2).wav"))
+    End Sub
+
+    <Fact>
     Public Sub PunchIn_ClearsWhatLiesUnderTheTake_OverlapKeepsIt()
         Dim Chn As Main.AudioChannel = P.AudioChannels(0)
         W.Run(Sub() W.Frm.pvAddAudioFile(New AudioFileInfo(W.Tone), Chn, 0.5, False))

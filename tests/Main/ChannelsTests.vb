@@ -121,4 +121,23 @@ Public Class ChannelsTests
         Assert.Contains(Back.AudioEngineChannel, P.AudioEngine.AuxiliarChannels)
     End Sub
 
+    <Fact>
+    Public Sub UndoOfRemovedChannel_GivesItBackItsInput()
+        Dim P As ProjectClass = NewProject()
+        Dim ID As Long = P.Edit.Track.AddNewAudioTrack()
+        Dim Input As Long = AudioEngine.AE.ASIOInputs(0).ID
+        P.AudioChannel(ID).InputDeviceID = Input
+
+        Dim Undo As New UndoClass("remove channel", ID, UndoState.UndoStateTypeENUM.ChannelCopy, 0)
+        Dim Removed As New UndoState.ChannelRemoved
+        Removed.SaveState(P, ID)
+        Undo.States.Add(Removed)
+        Assert.True(P.Edit.Track.RemoveChannel(ID))
+        P.Undo.AddUndo(Undo)
+
+        P.Undo.DoUndo()
+        Assert.Equal(Input, P.AudioChannel(ID).InputDeviceID)
+        Assert.Single(P.AudioChannel(ID).AudioEngineChannel.Inputs.OfType(Of AudioEngine.DeviceInput)())
+    End Sub
+
 End Class

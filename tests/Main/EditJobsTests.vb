@@ -138,6 +138,25 @@ Public Class EditJobsTests
     End Sub
 
     <Fact>
+    Public Sub BrushCopy_OfAnEventRunningPastTheBrush_PastesThePartInside()
+        Run(Sub()
+                   Dim Chn As AudioChannel = ChannelWithEvent()
+                   ' The brush, from beat 3 to 5, holds the event's first beat.
+                   Fx.Frm.TrackEditor.Mode = GFTrackEventsCtrlParentClass.TrackEditorModeENUM.Brush
+                   Dim Rows As IEnumerable = MainWindowFixture.Field(Of IEnumerable)(Fx.Frm.TrackEditor, "Channels")
+                   Dim Strip As GFTrackEventsCtrlParentClass = Rows.Cast(Of Object)().First(Function(r) CLng(r.ID) = Chn.ID).TrackEventsCtrl
+                   Strip.BrushArea.StartBeatN = 3 : Strip.BrushArea.EndBeatN = 5
+                   Click("btnCopy")
+                   Fx.Frm.TrackEditor.Mode = GFTrackEventsCtrlParentClass.TrackEditorModeENUM.Standard
+                   P.Seek(20)
+                   Chn.Selected = True
+                   Click("btnPaste")
+                   Assert.Equal(New Double() {4, 20}, Events(Chn).Select(Function(e) e.BeatPos).ToArray())
+                   Assert.Equal(21.0, Events(Chn)(1).GetEndBeatN(P.AudioEngine.MidiClock), 3)
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub Channels_AddEachKindFromChannelMenu_ThenChannelTab()
         Run(Sub()
                    ' A MIDI channel, undone, redone, and undone again, so that it is not among the channels added next.
