@@ -209,4 +209,18 @@ Public Class AudioJobsTests
         Assert.Contains(After, Function(t) t.StartsWith("tone@"))
     End Sub
 
+    <Fact>
+    Public Sub PunchIn_AMuteDuringPlayback_LeavesTheArmedChannelSounding()
+        Dim Chn As Main.AudioChannel = P.AudioChannels(0)
+        W.Run(Sub()
+                  P.Settings.RecordMode = Project_Settings.RecordModeENUM.PunchIn
+                  Chn.Record = True
+                  W.Frm.btnStart_Click(Nothing, Nothing)
+                  P.AudioChannels(1).Mute = True
+                  Assert.True(P.IsPlaying)
+                  Assert.False(Chn.AudioEngineChannel.Muted)
+              End Sub)
+        W.Handler("btnStop_Click")
+    End Sub
+
 End Class
