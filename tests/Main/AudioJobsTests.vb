@@ -60,6 +60,7 @@ Public Class AudioJobsTests
     <Fact>
     Public Sub MusicLibrary_AddsTheChosenFileToTheMusicChannel()
         Dim Music As Main.AudioChannel = P.AudioChannels.First(Function(c) c.IsMusicChannel)
+        Dim Proposed As String = Nothing
         W.Answer = Sub(F As Form)
                        Select Case F.GetType().Name
                            Case "frmAudioLibrary"
@@ -74,14 +75,20 @@ Public Class AudioJobsTests
                                List.Items.Cast(Of ListViewItem)().First(Function(x) CStr(x.Tag) = W.Tone).Selected = True
                                CType(F.Controls.Find("OK_Button", True)(0), Button).PerformClick()
                            Case "frmAddAudioFile"
+                               Proposed = F.Controls.Find("txtPosition", True)(0).Text
                                ' Not at the project's end, but at the time typed.
                                CType(F.Controls.Find("CheckBox1", True)(0), CheckBox).Checked = False
                                F.Controls.Find("txtPosition", True)(0).Text = "00:03"
                                CType(F.Controls.Find("OK_Button", True)(0), Button).PerformClick()
                        End Select
                    End Sub
-        W.Run(Sub() Music.Selected = True)
+        W.Run(Sub()
+                  Music.Selected = True
+                  P.Cursor.SetPosition(59.6)
+              End Sub)
         W.Handler("btnChnTAB_AddMusicFile_Click")
+        ' The dialog proposes the cursor's time, just short of a minute.
+        Assert.Equal("00:59.600", Proposed)
         ' At 60 beats a minute, 3 seconds is beat 3.
         Assert.Equal(New String() {"tone@3"}, Titles(Music))
         Assert.True(File.Exists(Path.Combine(P.Paths.MainPath, "Audio", "tone.wav")))

@@ -206,6 +206,8 @@ Public Class ProjectJobsTests
             "<Events><ChannelDataClass>" & Events & "</ChannelDataClass></Events></Channel_Class>"
         Dim Reverb As String = "<Fx item=""0""><Enabled>bool: true</Enabled><Data><Fx_Data_Class><FxType>str: Reverb</FxType>" &
             "<fReverbTime>float: 2000</fReverbTime></Fx_Data_Class></Data></Fx>"
+        Dim Flanger As String = "<Fx item=""0""><Enabled>bool: true</Enabled><Data><Fx_Data_Class><FxType>str: Flanger</FxType>" &
+            "<fFrecuency>float: 1</fFrecuency><fDelay>float: 2</fDelay><fWetDryMix>float: 30</fWetDryMix></Fx_Data_Class></Data></Fx>"
         Dim Take As String = "<EventsA_Size>int: 0</EventsA_Size><EventData item=""0""><EventType>int: 0</EventType><TimePos>float: 2000</TimePos>" &
             "<EventOBJData><Event_Wave_Class><FilePath>str: take.wav</FilePath><Title>str: Take 1</Title><StartMS>float: 0</StartMS>" &
             "<EndMS>float: 1000</EndMS></Event_Wave_Class></EventOBJData></EventData>"
@@ -213,7 +215,7 @@ Public Class ProjectJobsTests
             "<Marks><MarkList_Class><TotalN>int: -1</TotalN></MarkList_Class></Marks>" &
             "<Metronome><Metronome_Class><wMetronome_TimeMs>int: 500</wMetronome_TimeMs></Metronome_Class></Metronome>" &
             "<MusicChannelArray_C>int: 1</MusicChannelArray_C><MusicChannel item=""0"">" & Channel("Backing", 0, 50, 50, Reverb, Take) & "</MusicChannel>" &
-            "<VoiceChannelArray_C>int: 1</VoiceChannelArray_C><VoiceChannel item=""0"">" & Channel("Vocals", 1, 100, 0, "", "<EventsA_Size>int: -1</EventsA_Size>") & "</VoiceChannel>" &
+            "<VoiceChannelArray_C>int: 1</VoiceChannelArray_C><VoiceChannel item=""0"">" & Channel("Vocals", 1, 100, 0, Flanger, "<EventsA_Size>int: -1</EventsA_Size>") & "</VoiceChannel>" &
             "</ProjectFile_Class></Data></AudioProject>")
     End Sub
 
@@ -232,7 +234,9 @@ Public Class ProjectJobsTests
         Assert.Equal(3, Shown.Length)
         ' Music first; volume 50 % is -6 dB and pan 50 is half right; positions in ms become beats at 60 BPM.
         Assert.StartsWith("Backing | Input | True | -6 | 0.5 | False | Take 1@2 take.wav | Reverb=", Shown(0))
-        Assert.StartsWith("Vocals | Input | False | 0 | 0 | False |  | ", Shown(1))
+        Assert.StartsWith("Vocals | Input | False | 0 | 0 | False |  | Flanger=", Shown(1))
+        ' The flanger keeps its stored mix: 30 % is 0.3.
+        Assert.Equal(0.3, Fx.Frm.Project.AudioChannel(Fx.Frm.Project.ChannelsOrder(1)).AudioEngineChannel.FXList(0).Program_GetParamValue(2), 4)
         Assert.StartsWith("Main 1 | Main", Shown(2))
         ' The clip's file is copied into the new project.
         Assert.True(File.Exists(Path.Combine(Fx.Folder, "Old", "Audio", "take.wav")))
