@@ -230,4 +230,27 @@ Public Class AudioJobsTests
         W.Handler("btnStop_Click")
     End Sub
 
+    <Fact>
+    Public Sub SecondTakeWhilePlaying_AfterTheRowWasHiddenAndShown()
+        Dim Chn As Main.AudioChannel = P.AudioChannels(0)
+        W.Run(Sub() W.Frm.pvAddAudioFile(New AudioFileInfo(W.Tone), P.AudioChannels(1), 10, False))
+        W.Run(Sub()
+                  Chn.Record = True
+                  W.Frm.btnStart_Click(Nothing, Nothing)
+                  W.Frm.btnRecord_ButtonClick(Nothing, Nothing)
+              End Sub)
+        Thread.Sleep(500)
+        ' The take stops while playback goes on; the channel's row is made anew before the next take.
+        W.Run(Sub()
+                  P.StopRecording()
+                  Chn.Visible = False : P.RaiseEvent_UpdateTracksView(Me)
+                  Chn.Visible = True : P.RaiseEvent_UpdateTracksView(Me)
+                  W.Frm.btnRecord_ButtonClick(Nothing, Nothing)
+              End Sub)
+        Assert.True(P.IsRecording)
+        Thread.Sleep(500)
+        W.Handler("btnStop_Click")
+        Assert.Equal(2, Titles(Chn).Count(Function(t) t.StartsWith("Record ")))
+    End Sub
+
 End Class

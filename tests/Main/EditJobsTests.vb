@@ -211,6 +211,18 @@ Public Class EditJobsTests
                    CType(Master.Controls.Find("TrackBar1", True)(0), TrackBar).Value = 100
                    Master.Close()
 
+                   ' In the properties window, Up with the first two channels selected leaves them in their order.
+                   Dim Order As List(Of Long) = P.ChannelsOrder.ToList()
+                   Fx.Answer = Sub(F)
+                                   If TypeOf F IsNot frmChnProperties Then Exit Sub
+                                   MainWindowFixture.Find(Of ListBox)(F, "ListBox1").SetSelected(1, True)
+                                   MainWindowFixture.Find(Of Button)(F, "btnMoveUp").PerformClick()
+                                   Assert.Equal(Order, P.ChannelsOrder)
+                                   MainWindowFixture.Find(Of Button)(F, "Cancel_Button").PerformClick()
+                               End Sub
+                   Dim Props As New frmChnProperties With {.Project = P, .ChannelID = Order(0)}
+                   Props.ShowDialog(Fx.Frm)
+
                    ' Hidden in its properties, the channel's row leaves the editor; shown again, it comes back.
                    Aux.Visible = False
                    P.RaiseEvent_UpdateTracksView(Me)

@@ -61,6 +61,11 @@ Public Class ProjectJobsTests
                                 ' The proposed folder is under My Documents, named after the project.
                                 Assert.Equal(Environment.GetFolderPath(Environment.SpecialFolder.Personal) & "\Easy audio mixer 2\Project 1",
                                              MainWindowFixture.Find(Of TextBox)(Menu, "TextBox2").Text)
+                                ' Typing a name that starts with a space renames that last folder, key after key.
+                                MainWindowFixture.Find(Of TextBox)(Menu, "TextBox1").Text = " Mi"
+                                MainWindowFixture.Find(Of TextBox)(Menu, "TextBox1").Text = " Mix"
+                                Assert.Equal(Environment.GetFolderPath(Environment.SpecialFolder.Personal) & "/Easy audio mixer 2/Mix",
+                                             MainWindowFixture.Find(Of TextBox)(Menu, "TextBox2").Text.Replace("\", "/"))
                             End Sub)
         Dim Song As String = Path.Combine(Fx.Folder, "Song")
         Assert.True(File.Exists(Path.Combine(Song, "Song.eamixer")))
