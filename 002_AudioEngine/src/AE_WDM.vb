@@ -257,12 +257,14 @@ Public Class AE_WDM
 
                 If Not dev.isInput Then
 
+                    If dev.WDM_GCHandle.IsAllocated Then dev.WDM_GCHandle.Free()
                     dev.WDM_GCHandle = GCHandle.Alloc(dev.WDM_BufferArrayINT16, GCHandleType.Pinned)
 
                     dev.ASIO_Buffer(0) = Marshal.UnsafeAddrOfPinnedArrayElement(dev.WDM_BufferArrayINT16, 0)
                     dev.ASIO_Buffer(1) = Marshal.UnsafeAddrOfPinnedArrayElement(dev.WDM_BufferArrayINT16, AE.ASIO_BufferSize)
                 Else
 
+                    If dev.WDM_GCHandle.IsAllocated Then dev.WDM_GCHandle.Free()
                     dev.WDM_GCHandle = GCHandle.Alloc(dev.WDM_BufferArrayFLOAT, GCHandleType.Pinned)
 
                     dev.ASIO_Buffer(0) = Marshal.UnsafeAddrOfPinnedArrayElement(dev.WDM_BufferArrayFLOAT, 0)
