@@ -229,6 +229,20 @@ Public Class AudioEngineTests
     End Sub
 
     <Fact>
+    Public Sub AudioChannel_MixesTheSendsOfTwoChannels()
+        Dim aux As New AudioEngine.AudioChannel(Rate)
+        aux.Inputs.Add(New InternalConnector(Rate, New SignalSource(Function(f) 0.25F)))
+        aux.Inputs.Add(New InternalConnector(Rate, New SignalSource(Function(f) CSng(f / 10000.0))))
+        Assert.True(aux.Init(0, Block, Rate, True), aux.ErrorString)
+        Assert.True(aux.Start())
+        Assert.Equal(DataFlow_ParentClass.RequestDataResult.Valid, aux.RequestData(Block, Block))
+        For Each i As Integer In {0, 100, Block - 1}
+            Assert.Equal(0.25 + (Block + i) / 10000.0, aux.Buffer(i), 5)
+            Assert.Equal(0.25 + (Block + i) / 10000.0, aux.Buffer(Block + i), 5)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub FileWriter_WavReadsBack_AfterTheRecordingLatency()
         Dim eng As New AE
         Dim rec As New Recorder
@@ -316,6 +330,53 @@ Public Class AudioEngineTests
         Assert.Equal(1.0, auto.GetValueAtPosition(4), 6)
         Assert.Equal(0.25, auto.GetValueAtPosition(7), 6)
         Assert.Equal(0.0, auto.GetValueAtPosition(20), 6)
+    End Sub
+
+    <Fact>
+    Public Sub Automation_PanMovesTowardTheNextPoint_AndHoldsAfterTheLast_InTheBounce()
+        EnsureGlobalInit()
+        Dim wav As String = TempWav(), bounce As String = TempWav()
+        WriteFloatWav(wav, Rate, Function(f) 0.125F)
+        Dim eng As New AE
+        Dim input As New AudioEngine.AudioChannel(Rate)
+        input.PlugChannel(NewEvents(eng.MidiClock, NewClip(1, wav, 0, 0, 1000)))
+        ' From the centre at beat 0, the pan moves to value 0.25 (pan 0.5) at the point, which lies
+        ' where block 20 starts at the clock's 60 BPM.
+        Dim last As Integer = 20 * AE.ASIO_BufferSize
+        Dim pan As New AutomationClass(1, 2)
+        pan.AutomationType = AutomationClass.AutomationType_ENUM.Pan
+        pan.Points.Add(New AutomationClass.AutomationPointClass(last / Rate, 0.25, 3))
+        input.AutomationObjs.Add(pan)
+        eng.InputChannels.Add(input)
+        Dim main As New AudioEngine.AudioChannel(Rate)
+        main.PlugChannel(input)
+        eng.MainChannels.Add(main)
+        Dim output As New OutputChannel(Rate)
+        output.DeviceIDs(0) = AE.ASIOOutputs(0) : output.DeviceIDs(1) = AE.ASIOOutputs(1)
+        output.TotalChannels = 2 : output.InputObj = main
+        eng.Util_AddOutputChannel(output)
+        eng.FastBounceObj.FilePath = bounce
+        eng.FastBounceObj.TotalSamples = Rate
+        Try
+            Assert.True(eng.Init(AE.EngineRunMode_ENUM.FastBounce, 0), eng.ErrorString)
+            Assert.True(eng.Start(), eng.ErrorString)
+            eng.Stop()
+            eng.Free()
+            Dim channels As Integer
+            Dim samples As Short() = ReadPcm16Wav(bounce, channels)
+            ' Pan 0.5 gives gains 0.706 left and 1.224 right (the engine's pan law with its -3 dB
+            ' offset); halfway to the point each gain lies halfway from 1.
+            Dim full As Double = 0.125 * 32767
+            Dim half As Integer = last \ 2
+            Assert.InRange(samples(2 * half), full * 0.853 - 3, full * 0.853 + 3)
+            Assert.InRange(samples(2 * half + 1), full * 1.112 - 3, full * 1.112 + 3)
+            For Each f As Integer In {last, last + AE.ASIO_BufferSize - 1, 2 * last}
+                Assert.InRange(samples(2 * f), full * 0.706 - 3, full * 0.706 + 3)
+                Assert.InRange(samples(2 * f + 1), full * 1.224 - 3, full * 1.224 + 3)
+            Next
+        Finally
+            File.Delete(wav) : File.Delete(bounce)
+        End Try
     End Sub
 
 End Class
