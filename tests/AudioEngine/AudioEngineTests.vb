@@ -322,6 +322,19 @@ Public Class AudioEngineTests
     End Sub
 
     <Fact>
+    Public Sub AudioChannel_PanFullyLeft_GivesTheLeftSide3dB_AndSilencesTheRight()
+        Dim channel As New AudioEngine.AudioChannel(Rate)
+        channel.PlugChannel(New SignalSource(Function(f) 0.25F))
+        Assert.True(channel.Init(0, Block, Rate, True), channel.ErrorString)
+        Assert.True(channel.Start())
+        ' +3 dB on the left is a gain of 2 ^ 0.5, by the engine's 6 dB per doubling.
+        channel.Pan = -1
+        Assert.Equal(DataFlow_ParentClass.RequestDataResult.Valid, channel.RequestData(0, Block))
+        Assert.Equal(0.25 * Math.Sqrt(2), channel.Buffer(10), 4)
+        Assert.Equal(0.0, channel.Buffer(Block + 10), 4)
+    End Sub
+
+    <Fact>
     Public Sub Automation_ValueLiesOnTheLineBetweenPoints_AndHoldsAfterTheLast()
         Dim auto As New AutomationClass(1, 2)
         auto.Points.Add(New AutomationClass.AutomationPointClass(4, 1.0, 3))
