@@ -130,6 +130,7 @@ Public Class testMidiChannelClass
 
         'process events
         Application.DoEvents()
+        Menu.Dispose()
 
         'return value
         If wInput <> oldInput Then Return True
@@ -166,6 +167,7 @@ Public Class testMidiChannelClass
 
         'process events
         Application.DoEvents()
+        Menu.Dispose()
 
         'return value
         If wOutput <> oldOutput Then Return True
