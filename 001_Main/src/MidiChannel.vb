@@ -54,6 +54,7 @@ Partial Public Class MidiChannel
         Dim OldValue As String = CStr(wOutputInstID)
         menu.Show(Owner, New System.Drawing.Point(X, Y))
         Application.DoEvents()
+        menu.Dispose()
 
         If OldValue <> CStr(wOutputInstID) Then
             Return True
