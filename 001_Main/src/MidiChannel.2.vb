@@ -186,6 +186,7 @@ Partial Public Class MidiChannel
         Dim SaveInput As String = wInput
         Menu.Show(Owner, New Point(X, Y))
         Application.DoEvents()
+        Menu.Dispose()
 
         ' The menu blocks until it closes and DoEvents lets a pending click handler run, so wInput
         ' is already updated when it is compared here. This returns True only when a different
