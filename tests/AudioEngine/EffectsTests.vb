@@ -15,8 +15,11 @@ Public Class EffectsTests
         Return fx
     End Function
 
-    ''' <summary>The left output of a channel playing Signal through Fx (none when Nothing).</summary>
-    Private Shared Function Play(ByVal Fx As VSTFx, ByVal Signal As Func(Of Long, Single), ByVal Frames As Integer) As Single()
+    ''' <summary>
+    ''' The left output of a channel playing Signal through Fx (none when Nothing). BeforeBlock,
+    ''' when given, runs with each block's position before the block is pulled.
+    ''' </summary>
+    Private Shared Function Play(ByVal Fx As VSTFx, ByVal Signal As Func(Of Long, Single), ByVal Frames As Integer, Optional ByVal BeforeBlock As Action(Of Integer) = Nothing) As Single()
         Dim chn As New AudioEngine.AudioChannel(Rate)
         chn.PlugChannel(New SignalSource(Signal))
         If Fx IsNot Nothing Then chn.FXList.Add(Fx)
@@ -24,6 +27,7 @@ Public Class EffectsTests
         Assert.True(chn.Start(), chn.ErrorString)
         Dim output(Frames - 1) As Single
         For pos As Integer = 0 To Frames - Block Step Block
+            If BeforeBlock IsNot Nothing Then BeforeBlock(pos)
             chn.RequestData(pos, Block)
             Array.Copy(chn.Buffer, 0, output, pos, Block)
         Next
@@ -73,6 +77,38 @@ Public Class EffectsTests
         Assert.Equal(4410, echoAt)
         Assert.Equal(dry(0) * 0.5, wet(echoAt), 4)
         Assert.Equal(0.0F, wet(echoAt * 2))
+    End Sub
+
+    <Fact>
+    Public Sub Reverb_TailGoesOnAtTheNewMix_WhenTheMixMoves()
+        Dim impulse As Func(Of Long, Single) = Function(f) If(f = 0, 1.0F, 0.0F)
+        Dim steady As VSTFx = NewFx("Reverb")
+        steady.Program_SetParameter(2, 0.5)
+        Dim moved As VSTFx = NewFx("Reverb")
+        moved.Program_SetParameter(2, 0.5)
+        Dim wet As Single() = Play(steady, impulse, Block * 20)
+        Dim wet2 As Single() = Play(moved, impulse, Block * 20, Sub(pos) If pos = Block * 4 Then moved.Program_SetParameter(2, 0.25))
+        ' From the move on, the same tail comes out at half the level.
+        Assert.True(wet.Skip(Block * 4).Max() > 0.01)
+        For i As Integer = Block * 4 To wet.Length - 1
+            Assert.Equal(wet(i) / 2, wet2(i), 5)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Flanger_KeepsItsDelay_WhenItsSettingsAreLoadedBack()
+        Dim flanger As DrateRix.FxFlanger = CType(NewFx("Flanger"), DrateRix.FxFlanger)
+        flanger.Program_SetDeNormalizedParameter(1, 2.5) ' ms
+        Dim file As String = Path.GetTempFileName()
+        Try
+            Assert.True(flanger.Program_SaveToFile(file))
+            Dim loaded As DrateRix.FxFlanger = CType(NewFx("Flanger"), DrateRix.FxFlanger)
+            Assert.True(loaded.Program_LoadFromFile(file))
+            Assert.Equal(2.5, loaded.Program_GetDeNormalizedParamValue(1), 2)
+            Assert.Equal(2.5, loaded.DelayMS, 2)
+        Finally
+            IO.File.Delete(file)
+        End Try
     End Sub
 
     <Fact>
