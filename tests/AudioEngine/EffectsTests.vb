@@ -125,4 +125,14 @@ Public Class EffectsTests
         Assert.InRange(EndGain(eq2, Sine(0.05, 60)), 0.9, 1.2)
     End Sub
 
+    <Fact>
+    Public Sub GraphicEq_LiftsItsBand_AtTheRateItPlaysAt()
+        ' The band is set while the effect runs at twice the rate; the channel then plays at the
+        ' usual one.
+        Dim eq As DrateRix.FxGraphicEq = CType(NewFx("Graphic EQ"), DrateRix.FxGraphicEq)
+        Assert.True(eq.Init(0, Block, Rate * 2, False))
+        eq.Program_SetDeNormalizedParameter(7, 12) ' 1 kHz band, dB
+        Assert.InRange(EndGain(eq, Sine(0.05, 1000)), 3.5, 4.5)
+    End Sub
+
 End Class
