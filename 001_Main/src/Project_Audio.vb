@@ -186,14 +186,14 @@ Start:
                 End If
             Next
 
-            Dim UppercaseName As String
+            Dim LowercasePairName As String
             ' Stereo pairs are built from devices (0,1), (2,3) and so on; the pair's ID is the
             ' left device ID plus StereoFlag.
             For i As Integer = 0 To AE.ASIOInputs.Count - 2 Step 2
                 d2 = AE.ASIOInputs(i)
 
-                UppercaseName = LCase(JoinInputNames(d2.Name, AE.ASIOInputs(i + 1).Name))
-                If UppercaseName = LowercaseInputName Then
+                LowercasePairName = LCase(JoinInputNames(d2.Name, AE.ASIOInputs(i + 1).Name))
+                If LowercasePairName = LowercaseInputName Then
                     Return d2.ID + Project.Audio.StereoFlag
                 End If
             Next
