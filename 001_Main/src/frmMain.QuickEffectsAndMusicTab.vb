@@ -29,7 +29,7 @@ Partial Public Class frmMain
             Dim gEffectName As String
 
 
-            Dim NoMatch As Boolean = False
+            Dim MatchFound As Boolean = False
 
             For Each ctr As Control In GroupBox1.Controls
                 If TypeOf ctr Is RadioButton Then
@@ -43,9 +43,9 @@ Partial Public Class frmMain
 
                         If CompareResult = VSTFx.ComparePrograms_Result.Identical Then
                             CType(ctr, RadioButton).Checked = True
-                            ' NoMatch becomes True when a preset matched, so the fallback below is
+                            ' MatchFound becomes True when a preset matched, so the fallback below is
                             ' skipped.
-                            NoMatch = True
+                            MatchFound = True
                             Exit For
                         End If
                     End If
@@ -55,7 +55,7 @@ Partial Public Class frmMain
 
             ' The effect is present but matches no preset file, so NoiseGateButton5 is checked
             ' instead.
-            If NoMatch = False Then
+            If MatchFound = False Then
                 NoiseGateButton5.Checked = True
 
             End If
@@ -87,7 +87,7 @@ Partial Public Class frmMain
             If FoundEffect IsNot Nothing Then
                 Dim CompareResult As VSTFx.ComparePrograms_Result
                 Dim EffectName As String
-                Dim NoMatch As Boolean = False
+                Dim MatchFound As Boolean = False
                 ' Preset i is shown at button index i - 1, so a match on 2.preset selects index 1.
                 For i As Integer = 1 To 3
                     EffectName = PresetFolder
@@ -97,14 +97,14 @@ Partial Public Class frmMain
 
                     If CompareResult = VSTFx.ComparePrograms_Result.Identical Then
                         gfPanel.SelectedButtonIndex = i - 1
-                        NoMatch = True
+                        MatchFound = True
                         Exit For
                     End If
                 Next
 
-                ' NoMatch is True only after a match, so reaching here with False means none of
+                ' MatchFound is True only after a match, so reaching here with False means none of
                 ' the three presets fit.
-                If NoMatch = False Then
+                If MatchFound = False Then
                     gfPanel.SelectedButtonIndex = 3
                 End If
 
