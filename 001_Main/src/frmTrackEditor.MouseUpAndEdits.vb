@@ -521,16 +521,16 @@ Finder:
 
                 ' Tracks with an empty brush area are skipped entirely.
                 If chn.TrackEventsCtrl.BrushArea.Empty = False Then
-                    Dim NewEvents_Added As Boolean
+                    Dim EventsRemoved As Boolean
 
                     If chn.TrackEventsCtrl.EventsEditable = True Then
                         Dim wUndoState As New UndoState.EventsCopy
                         wUndoState.SaveState(wProject, chn.ID)
                         wChannelEvents.LockEventList()
-                        NewEvents_Added = wProject.Edit.Events.Brush_RemoveEvents(chn.ID, chn.TrackEventsCtrl.BrushArea.StartBeatN, chn.TrackEventsCtrl.BrushArea.EndBeatN)
+                        EventsRemoved = wProject.Edit.Events.Brush_RemoveEvents(chn.ID, chn.TrackEventsCtrl.BrushArea.StartBeatN, chn.TrackEventsCtrl.BrushArea.EndBeatN)
                         wChannelEvents.UnLockEventList()
 
-                        If NewEvents_Added Then
+                        If EventsRemoved Then
                             wUndo.States.Add(wUndoState)
                             wProject.Edit.UpdateEventsView(New Object, -1)
                         End If
