@@ -551,10 +551,10 @@ again:
                 Dim oldEnd As Double = ev1.EndSampleMS
 
                 'set samples
-                Dim startSamle As Long = .MidiClock.GetSample_From_BeatN(ev1.BeatPos, 0)
+                Dim StartSample As Long = .MidiClock.GetSample_From_BeatN(ev1.BeatPos, 0)
                 Dim EndSample As Long = .MidiClock.GetSample_From_BeatN(BeatN, 0)
 
-                ev1.EndSampleMS = ((EndSample - startSamle) / .MidiClock.SampleRate * 1000) + ev1.StartSampleMS
+                ev1.EndSampleMS = ((EndSample - StartSample) / .MidiClock.SampleRate * 1000) + ev1.StartSampleMS
                 ev1.FadeOUT_LengthMS = 0
 
                 ev2.ID = Project.IDCounter
