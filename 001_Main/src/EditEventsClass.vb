@@ -781,16 +781,16 @@ again:
             '`~end limit length
 
             'update length
-            Dim oldLengthSamples As Long
-            Dim newLengthSamples As Long
+            Dim EndSample As Long
+            Dim StartSample As Long
             Dim CursorValue As Integer = 0
 
-            ' newLengthSamples holds the start sample and oldLengthSamples the new end sample.
+            ' StartSample holds the start sample and EndSample the new end sample.
             ' Their difference is the new length.
-            newLengthSamples = Project.AudioEngine.MidiClock.GetSample_From_BeatN(wAudioEvent.BeatPos, CursorValue)
-            oldLengthSamples = Project.AudioEngine.MidiClock.GetSample_From_BeatN(EndB, CursorValue)
+            StartSample = Project.AudioEngine.MidiClock.GetSample_From_BeatN(wAudioEvent.BeatPos, CursorValue)
+            EndSample = Project.AudioEngine.MidiClock.GetSample_From_BeatN(EndB, CursorValue)
 
-            wAudioEvent.EndSampleMS = wAudioEvent.StartSampleMS + ((oldLengthSamples - newLengthSamples) / AudioEngine.AE.SampleRate * 1000)
+            wAudioEvent.EndSampleMS = wAudioEvent.StartSampleMS + ((EndSample - StartSample) / AudioEngine.AE.SampleRate * 1000)
         Else
             'midi
             Dim wEvent As AudioEngine.MidiEvent = ev
