@@ -817,7 +817,7 @@ again:
             Dim newStartSample As Long = clock.GetSample_From_BeatN(ev.BeatPos + DifBeats, 0)
             ' This is a time in seconds, not samples: the start shift divided by the sample rate.
             ' It is negative when the start moves later.
-            Dim diffSamples As Double = (startSample - newStartSample) / clock.SampleRate
+            Dim ShiftSecs As Double = (startSample - newStartSample) / clock.SampleRate
 
             ' The start is clamped to beat 0, and the shift is computed again for the smaller
             ' move.
@@ -826,7 +826,7 @@ again:
                 newStartB = 0
                 startSample = clock.GetSample_From_BeatN(ev.BeatPos, 0)
                 newStartSample = clock.GetSample_From_BeatN(ev.BeatPos + DifBeats, 0)
-                diffSamples = (startSample - newStartSample) / clock.SampleRate
+                ShiftSecs = (startSample - newStartSample) / clock.SampleRate
             End If
 
             'limit length
@@ -836,7 +836,7 @@ again:
                 newStartB = EndB - 0.03
                 startSample = clock.GetSample_From_BeatN(ev.BeatPos, 0)
                 newStartSample = clock.GetSample_From_BeatN(newStartB, 0)
-                diffSamples = (startSample - newStartSample) / clock.SampleRate
+                ShiftSecs = (startSample - newStartSample) / clock.SampleRate
             End If
 
             'apply
@@ -844,7 +844,7 @@ again:
 
             ' StartSampleMS moves by the same time as BeatPos, so the audio stays where it was on
             ' the timeline. For example, moving the start 1 s later raises StartSampleMS by 1000.
-            wAudioEvent.StartSampleMS -= diffSamples * 1000
+            wAudioEvent.StartSampleMS -= ShiftSecs * 1000
 
             'correct length
             Dim newtotalLength As Double = wAudioEvent.GetEndBeatN(Project.AudioEngine.MidiClock) - wAudioEvent.BeatPos
