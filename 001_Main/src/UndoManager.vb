@@ -327,21 +327,21 @@ Public Class AutomationObjCopy
 
             audioChn.AudioEngineChannel.Automation_UnLockChannel()
         ElseIf TypeOf chn Is MidiChannel Then
-            Dim audioChn As MidiChannel = chn
+            Dim midiChn As MidiChannel = chn
 
-            audioChn.AudioEngineChannel.Automation_LockChannel()
+            midiChn.AudioEngineChannel.Automation_LockChannel()
 
-            For a As Integer = 0 To audioChn.Automation.Count - 1
-                Dim obj As AudioEngine.AutomationClass = audioChn.Automation(a)
+            For a As Integer = 0 To midiChn.Automation.Count - 1
+                Dim obj As AudioEngine.AutomationClass = midiChn.Automation(a)
 
                 If obj.ID = AutomationID Then
-                    audioChn.Automation(a) = copyObj
+                    midiChn.Automation(a) = copyObj
 
                     Exit For
                 End If
             Next
 
-            audioChn.AudioEngineChannel.Automation_UnLockChannel()
+            midiChn.AudioEngineChannel.Automation_UnLockChannel()
         End If
 
         Project.RaiseEvent_RedrawEventsCtrl(Me, ChannelID)
