@@ -410,18 +410,18 @@ Public Class AuxList
             Next
 
             'Restore data
-            For Each saveSend As SendClass In audiochn.Sends
-                Dim savedSend As SendClass = pvContainsSend(saveSend.AuxID)
+            For Each chnSend As SendClass In audiochn.Sends
+                Dim savedSend As SendClass = pvContainsSend(chnSend.AuxID)
 
                 If savedSend IsNot Nothing Then
-                    Dim data As GUIControls.iAudioChannelDefinitions.AuxDataClass = audiochn.AuxData(saveSend.AuxID)
+                    Dim data As GUIControls.iAudioChannelDefinitions.AuxDataClass = audiochn.AuxData(chnSend.AuxID)
 
                     data.Level = savedSend.Level
                     data.Pan = savedSend.Pan
                     data.isPreFader = savedSend.IsPreFader
                     data.Muted = savedSend.Muted
 
-                    audiochn.ChangeAuxSettings(saveSend.AuxID, data)
+                    audiochn.ChangeAuxSettings(chnSend.AuxID, data)
                 End If
             Next
 
