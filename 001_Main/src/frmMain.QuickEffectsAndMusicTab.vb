@@ -704,9 +704,9 @@ Partial Public Class frmMain
 
             wChn.AudioEngineEvents.LockEventList()
 
-            For Each wWaveEvent As MidiEvent In wChn.AudioEngineEvents.MidiEvents
-                If wWaveEvent.BeatN >= StartBeatN Then
-                    Project.Edit.Events.MoveEvent(wWaveEvent.ID, Distance, ChannelID)
+            For Each wMidiEvent As MidiEvent In wChn.AudioEngineEvents.MidiEvents
+                If wMidiEvent.BeatN >= StartBeatN Then
+                    Project.Edit.Events.MoveEvent(wMidiEvent.ID, Distance, ChannelID)
                     util_MoveChannelEvents = True
                 End If
             Next
