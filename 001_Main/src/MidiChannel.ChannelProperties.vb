@@ -391,12 +391,12 @@ Partial Public Class MidiChannel
 
         ' The undo state is captured before ChannelName is assigned, so it records the old name.
         ' Reordering these steps would make undo restore the new name.
-        Dim Ev As New UndoClass("change track name", Me.ID, UndoState.UndoStateTypeENUM.ChannelSettings, 0)
+        Dim Undo As New UndoClass("change track name", Me.ID, UndoState.UndoStateTypeENUM.ChannelSettings, 0)
         Dim State1 As New UndoState.ChannelPropertiesChange
         State1.SaveState(Project, Me.ID)
-        Ev.States.Add(State1)
+        Undo.States.Add(State1)
 
-        Project.Undo.AddUndo(Ev)
+        Project.Undo.AddUndo(Undo)
 
         ' The setter raises UpdateTitleBar, and the controller is then redrawn through the
         ' project.
