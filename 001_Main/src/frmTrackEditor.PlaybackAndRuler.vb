@@ -263,7 +263,7 @@ Partial Public Class frmTrackEditor
         Next
     End Sub
 
-    Private Sub PlaybackTimer_Tick(sender As Object, e As EventArgs) Handles VUMeterTimer.Tick
+    Private Sub VUMeterTimer_Tick(sender As Object, e As EventArgs) Handles VUMeterTimer.Tick
         Dim Recording, UpdateAutomation As Boolean
         Dim dBL, dBR, RECdBL, RECdBR As Double
 
