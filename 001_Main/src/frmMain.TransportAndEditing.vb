@@ -503,7 +503,7 @@ Partial Public Class frmMain
             End If
             Dim FormOBJ = New frmGainSelect
             ' Each gain the window reports is applied to the track editor's events.
-            AddHandler FormOBJ.GainChanged, AddressOf frmGainSelectClose_Handler
+            AddHandler FormOBJ.GainChanged, AddressOf frmGainSelect_GainChanged
             FormOBJ.Show(Me)
             ' The window is placed at the mouse after Show.
             FormOBJ.Left = Cursor.Position.X
@@ -511,7 +511,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub frmGainSelectClose_Handler(ByVal newGain As Double)
+    Private Sub frmGainSelect_GainChanged(ByVal newGain As Double)
         If Me.TrackEditor IsNot Nothing Then
             TrackEditor.ChangeEventsGain(newGain)
         End If
