@@ -288,7 +288,7 @@ Partial Public Class frmMain
     ''' Loads the Graphic EQ preset named by the clicked button's Tag. The undo state is saved
     ''' before the effect list changes, so undoing restores the previous list.
     ''' </summary>
-    Private Sub EQButton_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EQButton7.Click, EQButton6.Click, EQButton5.Click, EQButton4.Click, EQButton3.Click, EQButton2.Click, EQButton1.Click
+    Private Sub EQButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EQButton7.Click, EQButton6.Click, EQButton5.Click, EQButton4.Click, EQButton3.Click, EQButton2.Click, EQButton1.Click
         If Project Is Nothing Then Exit Sub
 
         Dim doOBJ As Object = Project.Channel(SelectedChannelID)
@@ -337,7 +337,7 @@ Partial Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' Same flow as EQButton_CheckedChanged, but for the noise gate presets.
+    ''' Same flow as EQButton_Click, but for the noise gate presets.
     ''' </summary>
     Private Sub NoiseGateButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
     Handles NoiseGateButton1.Click, NoiseGateButton2.Click, NoiseGateButton3.Click, NoiseGateButton4.Click, NoiseGateButton5.Click
