@@ -11,7 +11,7 @@ Public Class frmEAMConfig
     Private ClearAudioLibrary As Boolean
 
 
-    Private Sub CheckBox1_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkAsio.CheckedChanged
+    Private Sub chkAsio_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkAsio.CheckedChanged
         ' Loading stops the warning when Load sets Checked. The warning appears once per dialog.
         If ShowASIOChangeWarning And Not Loading Then
             MsgBox("This will take effect the next time start the application", vbOKOnly, "Easy audio mixer")
