@@ -649,8 +649,8 @@ Partial Public Class frmMain
             Project.Undo.AddUndo(wUndo)
 
             Dim wAudioChn As AudioChannel = DirectCast(wChn, AudioChannel)
-            ' Button index 4 removes the effect and clears the panel's selection. Index 3 loads
-            ' its preset with the reset flag. Every other index loads preset file Index+1: for
+            ' Button index 4 removes the effect and clears the panel's selection. Index 3 only shows
+            ' the effect's window (ShowWindowOnly). Every other index loads preset file Index+1: for
             ' example, index 0 loads "g.f. <Tag>\1.preset".
             If Index = 4 Then
                 'remove effect
@@ -658,11 +658,11 @@ Partial Public Class frmMain
                 Sender.SelectedButtonIndex = -1
             Else
                 'set effect
-                Dim If_reset As Boolean = False
-                If Index = 3 Then If_reset = True
+                Dim ShowWindowOnly As Boolean = False
+                If Index = 3 Then ShowWindowOnly = True
                 Dim wPath As String = Util.GetAbsolutePath(GlobalSettings.EAM_QuickEffectPresetsPATH, False)
                 wPath += "\g.f. " + Sender.Tag + "\" + CStr(Index + 1) + ".preset"
-                If Not EffectTemplateClass.EAM_LoadSingleEffect(Project, SelectedChannelID, "gf\" + Sender.Tag, wPath, If_reset, Me) Then
+                If Not EffectTemplateClass.EAM_LoadSingleEffect(Project, SelectedChannelID, "gf\" + Sender.Tag, wPath, ShowWindowOnly, Me) Then
                     MsgBox("Error loading effect", MsgBoxStyle.OkOnly, "Easy audio mixer")
                 End If
             End If
