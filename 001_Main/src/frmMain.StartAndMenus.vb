@@ -316,8 +316,8 @@ Here:
                     If Project.Util.RecordReadyEnabled = False Then
                         ' This equals BPM / 60, so at 120 BPM it gives 2. Playback stops once the
                         ' cursor passes the project length by more than that amount.
-                        Dim BeatLen As Double = 1 / (60 / Project.AudioEngine.MidiClock.GetLastTempoBPM)
-                        If Project.Cursor.Position > Project.Util.GetProjectLength + BeatLen Then
+                        Dim BeatsPerSecond As Double = 1 / (60 / Project.AudioEngine.MidiClock.GetLastTempoBPM)
+                        If Project.Cursor.Position > Project.Util.GetProjectLength + BeatsPerSecond Then
                             Me.btnStop_Click(Nothing, Nothing)
                         End If
                     Else
