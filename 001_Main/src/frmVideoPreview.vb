@@ -33,7 +33,7 @@ Public Class frmVideoPreview
     ''' DirectShow positions are in 100 ns units, so 1 s = 10,000,000. For example, 2.5 s becomes
     ''' 25,000,000.
     ''' </summary>
-    Private Const Nanosecs As Integer = 10000000
+    Private Const HundredNsPerSecond As Integer = 10000000
 
     Public ReadOnly Property VideoFile() As String
         Get
@@ -265,7 +265,7 @@ Public Class frmVideoPreview
         If ValidFile = False Then Exit Sub
         Dim hr As Integer
         ' Only the start position changes. The stop position is left as it is.
-        hr = iSeek.SetPositions(CLng(NewPosSecs * Nanosecs), AMSeekingSeekingFlags.AbsolutePositioning, Nothing, AMSeekingSeekingFlags.NoPositioning)
+        hr = iSeek.SetPositions(CLng(NewPosSecs * HundredNsPerSecond), AMSeekingSeekingFlags.AbsolutePositioning, Nothing, AMSeekingSeekingFlags.NoPositioning)
         DsError.ThrowExceptionForHR(hr)
     End Sub
 
