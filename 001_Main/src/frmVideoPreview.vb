@@ -67,16 +67,16 @@ Public Class frmVideoPreview
         ' lookup fails and the graph is left as rendered.
         Dim hr As Integer = ifg2.FindFilterByName("Default DirectSound Device", d) 'Default_DirectSound_Device
         If hr = S_OK Then
-            Dim pinOutAudio As IPin = DsFindPin.ByDirection(d, PinDirection.Input, 0)
-            If pinOutAudio IsNot Nothing Then
+            Dim rendererInPin As IPin = DsFindPin.ByDirection(d, PinDirection.Input, 0)
+            If rendererInPin IsNot Nothing Then
                 Dim audioConnectedTo As IPin
-                hr = pinOutAudio.ConnectedTo(audioConnectedTo)
+                hr = rendererInPin.ConnectedTo(audioConnectedTo)
                 DsError.ThrowExceptionForHR(hr)
                 Dim mt As New AMMediaType
                 'FYI it seems that the output audio of video files is always PCM raw.. to be checked though
                 hr = audioConnectedTo.ConnectionMediaType(mt)
                 audioConnectedTo.Disconnect()
-                pinOutAudio.Disconnect()
+                rendererInPin.Disconnect()
                 Dim nullAudioRenderPin As IPin = DsFindPin.ByDirection(nullAudioRender, PinDirection.Input, 0)
                 hr = audioConnectedTo.Connect(nullAudioRenderPin, mt)
                 DsError.ThrowExceptionForHR(hr)
