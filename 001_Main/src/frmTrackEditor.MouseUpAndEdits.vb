@@ -17,7 +17,7 @@ Partial Public Class frmTrackEditor
 
             Move_CheckKeysTimer.Enabled = False
             util_SetTracksHighlight(False)
-            Dim Temp_AudioEngineLock As Boolean = False
+            Dim MoveCommitted As Boolean = False
             Select Case MouseHandlingMode
 
                 Case MouseHandlingMode_Enum.AutomationMovePoints
@@ -153,7 +153,7 @@ Partial Public Class frmTrackEditor
                         util_SetTracksCopyMode(False, True)
                         ' Makes the final view refresh pass a new object instead of Me as the
                         ' sender.
-                        Temp_AudioEngineLock = True
+                        MoveCommitted = True
                     End If
 
                     ' A vertical move to other tracks takes precedence over any horizontal
@@ -238,7 +238,7 @@ Partial Public Class frmTrackEditor
             MouseHandlingMode = MouseHandlingMode_Enum.None
 
             pvClearAllAutoEditor_MovePointsList()
-            If Temp_AudioEngineLock = True Then
+            If MoveCommitted = True Then
                 wProject.Edit.UpdateEventsView(New Object, -1)
             Else
                 wProject.Edit.UpdateEventsView(Me, -1)
