@@ -22,26 +22,26 @@ Partial Public Class EditTrackClass : Inherits EditParentClass
     ''' both groups.
     ''' </summary>
     Public Sub PutMainsAtLast()
-        Dim AudioChannelsID As New List(Of Long)
-        Dim SomethingElseID As New List(Of Long)
+        Dim MainChannelIDs As New List(Of Long)
+        Dim OtherChannelIDs As New List(Of Long)
         Dim Channel As Object
         Dim ChannelID As Int32
         For Each ChannelID In Project.ChannelsOrder
             Channel = Project.Channel(ChannelID)
             If TypeOf Channel Is AudioChannel Then
                 If CType(Channel, AudioChannel).Type = AudioChannel.AudioChannelType.Main Then
-                    AudioChannelsID.Add(ChannelID)
+                    MainChannelIDs.Add(ChannelID)
                 Else
-                    SomethingElseID.Add(ChannelID)
+                    OtherChannelIDs.Add(ChannelID)
                 End If
             Else
-                SomethingElseID.Add(ChannelID)
+                OtherChannelIDs.Add(ChannelID)
             End If
         Next
         ' Both lists are filled before clearing, since the loop above reads ChannelsOrder.
         Project.ChannelsOrder.Clear()
-        Project.ChannelsOrder.AddRange(SomethingElseID)
-        Project.ChannelsOrder.AddRange(AudioChannelsID)
+        Project.ChannelsOrder.AddRange(OtherChannelIDs)
+        Project.ChannelsOrder.AddRange(MainChannelIDs)
         Project.RaiseEvent_UpdateTracksView(Me)
     End Sub
 
