@@ -97,14 +97,14 @@ Public Class MusicLibraryClass
         RaiseEvent StartNewFilesScan(0)
         Dim NewFiles As New Collection
         For Each Path As String In ScanDirs
-            Dim Dirs As List(Of String) = Util_ScanForAudioFiles(Path)
-            For Each Dir As String In Dirs
+            Dim FoundFiles As List(Of String) = Util_ScanForAudioFiles(Path)
+            For Each FoundFile As String In FoundFiles
                 Dim Found As Boolean = False
-                If AudioFilesList.Contains(LCase(Dir)) Then
+                If AudioFilesList.Contains(LCase(FoundFile)) Then
                     Found = True
                 End If
-                If Found = False Then NewFiles.Add(Dir)
-            Next Dir
+                If Found = False Then NewFiles.Add(FoundFile)
+            Next FoundFile
         Next
         If NewFiles.Count > 0 Then
             Dim TotalAdded As Integer = 0
