@@ -161,12 +161,12 @@ Public Class MusicLibraryClass
         Dim FileScan As New GetFilesClass
         Dim Filters() As String = {"*.wma", "*.mp3", "*.ogg", "*.wav", "*.flac", "*.m4a"}
         Dim AudioFilesList As New List(Of String)
-        For Loopounter As Integer = 0 To Filters.Length - 1
-            FileScan.GetFiles(Path, Filters(Loopounter))
+        For FilterIndex As Integer = 0 To Filters.Length - 1
+            FileScan.GetFiles(Path, Filters(FilterIndex))
             For Each file As String In FileScan.FilesResult
                 AudioFilesList.Add(file)
             Next
-        Next Loopounter
+        Next FilterIndex
         Return AudioFilesList
     End Function
     Public Sub SaveToFile(ByVal FilePath As String, ByVal StartCounter As Integer)
