@@ -244,8 +244,8 @@ Public Class MusicLibraryClass
             Next
             FilePath = LatestFile
         End If
-        Dim SecondSuccess As Boolean
-        SecondSuccess = True
+        Dim LoadSucceeded As Boolean
+        LoadSucceeded = True
         Dim FF As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim FS As IO.FileStream
         Try
@@ -256,11 +256,11 @@ Public Class MusicLibraryClass
         Try
             AudioFilesList = FF.Deserialize(FS)
         Catch ex As Exception
-            SecondSuccess = False
+            LoadSucceeded = False
         End Try
         FS.Close()
 
-        Return SecondSuccess
+        Return LoadSucceeded
     End Function
 End Class
 <Serializable()> Public Class MusicLibraryFileHolder
