@@ -207,10 +207,10 @@ Public Class MusicLibraryClass
         End With
 
     End Sub
-    Private Function util_ByteArrayToString(ByRef wArray() As Byte, ByVal StartPos As Integer, ByVal Lengh As Integer) As String
+    Private Function util_ByteArrayToString(ByRef wArray() As Byte, ByVal StartPos As Integer, ByVal Length As Integer) As String
         Dim ReturnChar As String = ""
         Try
-            For Counter As Integer = StartPos To (StartPos + Lengh) - 1
+            For Counter As Integer = StartPos To (StartPos + Length) - 1
                 ReturnChar += Chr(wArray(Counter))
             Next
         Catch ex As Exception
