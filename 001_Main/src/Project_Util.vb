@@ -14,10 +14,10 @@ Public Class Project_Util
   Public Function IsEventSelected(ID As Long) As Boolean
     ' This searches every channel. It throws when the ID is unknown or the event type is
     ' unsupported.
-    Dim MidiEv = FindEvent(ID, 0L)
-    If MidiEv IsNot Nothing Then
-      If TypeOf MidiEv Is AudioEngine.WaveEventClass Then : Return CType(MidiEv, AudioEngine.WaveEventClass).Selected
-      ElseIf TypeOf MidiEv Is AudioEngine.MidiEvent Then : Return CType(MidiEv, AudioEngine.MidiEvent).Selected
+    Dim FoundEvent = FindEvent(ID, 0L)
+    If FoundEvent IsNot Nothing Then
+      If TypeOf FoundEvent Is AudioEngine.WaveEventClass Then : Return CType(FoundEvent, AudioEngine.WaveEventClass).Selected
+      ElseIf TypeOf FoundEvent Is AudioEngine.MidiEvent Then : Return CType(FoundEvent, AudioEngine.MidiEvent).Selected
       Else : Throw New Exception("IsEventSelected - Unsupported event type")
       End If
     Else : Throw New Exception("IsEventSelected - Event not found: " & CStr(ID))
@@ -36,7 +36,7 @@ Public Class Project_Util
   ''' ChannelID is set to its channel. Only Input-type audio channels are searched.
   ''' </summary>
   Public Function FindEvent(EventID As Long, ByRef ChannelID As Long) As Object
-    Dim MidiEV As Object = Nothing, AudioEV As AudioEngine.WaveEventClass = Nothing
+    Dim FoundEvent As Object = Nothing, AudioEV As AudioEngine.WaveEventClass = Nothing
     Dim Chan As Object = Nothing
     'Get event from channel
     If ChannelID <> 0 Then
@@ -47,8 +47,8 @@ Public Class Project_Util
         If TypeOf Chan Is AudioChannel Then : EventsObj = CType(Chan, AudioChannel).AudioEngineEvents
         Else : EventsObj = CType(Chan, MidiChannel).AudioEngineEvents
         End If
-        MidiEV = EventsObj.GetEvent(EventID)
-        If MidiEV IsNot Nothing Then Return MidiEV
+        FoundEvent = EventsObj.GetEvent(EventID)
+        If FoundEvent IsNot Nothing Then Return FoundEvent
       End If
     End If
     'Search all audio tracks
