@@ -408,17 +408,17 @@ Public Class Project_Util
 
   Public Function SaveChannelFX(ChannelID As Long, SavePath As String) As Boolean
     Dim AudChan As AudioChannel = Project.AudioChannel(ChannelID)
-    Dim TMPERR As String = ""
+    Dim FxPathList As String = ""
     Dim CurrentId As Integer = 0
     For Each tmpfx In AudChan.AudioEngineChannel.FXList
-      TMPERR &= tmpfx.Info.dllPath & vbCrLf
+      FxPathList &= tmpfx.Info.dllPath & vbCrLf
       ' State files are written before the .txt list, and the first failure stops the save.
       ' Already written .dat files then remain without a list.
       If Not tmpfx.Program_SaveToFile(SavePath & "-" & CurrentId & ".dat") Then Return False
       CurrentId += 1
     Next
     Try
-      System.IO.File.WriteAllText(SavePath & ".txt", TMPERR)
+      System.IO.File.WriteAllText(SavePath & ".txt", FxPathList)
     Catch ex As Exception
       Return False
     End Try
