@@ -466,10 +466,10 @@ Public Class Project_Util
         tmpSnapshots.Add(LCase(tmpEvent.FilePath))
       Next
     Next
-    Dim dummy As Boolean
+    Dim NothingRemoved As Boolean
 
     Do
-      dummy = True
+      NothingRemoved = True
       ' The enumeration restarts after every removal instead of removing while iterating, until a
       ' full pass removes nothing.
       For Each Tmp In Project.WaveFormSnapshotCache
@@ -487,11 +487,11 @@ Public Class Project_Util
             End Try
           End If
           Project.WaveFormSnapshotCache.Remove(Tmp)
-          dummy = False
+          NothingRemoved = False
           Exit For
         End If
       Next
-    Loop While Not dummy
+    Loop While Not NothingRemoved
   End Sub
 #End Region
 
