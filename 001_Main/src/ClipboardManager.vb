@@ -40,13 +40,13 @@ Public Class ClipboardManager
         ProjectID = Project.ProjectID
 
         Dim i As Int32
-        Dim UndoState As UndoClass
+        Dim CutUndo As UndoClass
         Dim ChannelsAffected() As Int64
         If CutMode Then
-            UndoState = New UndoClass
-            UndoState.ChannelID = 0
-            UndoState.UndoType = Global.Main.UndoState.UndoStateTypeENUM.MultipleChannels
-            UndoState.Title = "cut"
+            CutUndo = New UndoClass
+            CutUndo.ChannelID = 0
+            CutUndo.UndoType = Global.Main.UndoState.UndoStateTypeENUM.MultipleChannels
+            CutUndo.Title = "cut"
 
             ' The upper bound is the channel count, so the array has one more slot than channels;
             ' unused entries stay 0 and are still passed with UpdateChannels.
@@ -61,7 +61,7 @@ Public Class ClipboardManager
                 ClipAE.ChannelOrder = Project.ChannelOrder(Channel.ID)
                 Clipboard.Add(ClipAE)
                 If CutMode Then
-                    UndoState.States.Add(ClipAE.UndoState)
+                    CutUndo.States.Add(ClipAE.UndoState)
                     ChannelsAffected(i) = Channel.ID
                     i += 1
 
@@ -78,7 +78,7 @@ Public Class ClipboardManager
                 ClipME.ChannelOrder = Project.ChannelOrder(Channel.ID)
                 Clipboard.Add(ClipME)
                 If CutMode Then
-                    UndoState.States.Add(ClipME.UndoState)
+                    CutUndo.States.Add(ClipME.UndoState)
                     ChannelsAffected(i) = Channel.ID
                     i += 1
                 End If
@@ -105,7 +105,7 @@ Public Class ClipboardManager
                         ClipAu.ChannelOrder = Project.ChannelOrder(chan.ID)
                         Clipboard.Add(ClipAu)
                         If CutMode Then
-                            UndoState.States.Add(ClipAu.UndoState)
+                            CutUndo.States.Add(ClipAu.UndoState)
                             ' A channel already listed from the audio or MIDI pass is not added
                             ' again.
                             If ChannelsAffected.Contains(chan.id) = False Then
@@ -122,7 +122,7 @@ Public Class ClipboardManager
         'Not worried about extra space as users will typically copy only small lots out of a file - plus project file can be compacted etc
         If CutMode And i > 0 Then
             ' Undo is recorded only when at least one channel actually had events cut.
-            Project.Undo.AddUndo(UndoState)
+            Project.Undo.AddUndo(CutUndo)
             RaiseEvent UpdateChannels(ChannelsAffected)
         End If
     End Sub
@@ -333,10 +333,10 @@ SetError:
         ' Same sizing as in Copy: one extra slot, and unused entries stay 0.
         Dim ChannelsAffected(ClipGroups.Count) As Int64
 
-        Dim UndoState As New UndoClass
-        UndoState.ChannelID = 0
-        UndoState.UndoType = Global.Main.UndoState.UndoStateTypeENUM.MultipleChannels
-        UndoState.Title = "paste"
+        Dim PasteUndo As New UndoClass
+        PasteUndo.ChannelID = 0
+        PasteUndo.UndoType = Global.Main.UndoState.UndoStateTypeENUM.MultipleChannels
+        PasteUndo.Title = "paste"
 
         For Each Group As ClipGroup In ClipGroups
             If Group.DestChannelID <> -1 And Group.Paste = True Then
@@ -376,7 +376,7 @@ SetError:
                                 Dim UndoAction As New UndoState.AutomationEvents
                                 UndoAction.AutomationID = DestAutomation.ID
                                 UndoAction.SaveState(Project, Group.DestChannelID)
-                                UndoState.States.Add(UndoAction)
+                                PasteUndo.States.Add(UndoAction)
 
                                 AutomationItem.PasteAt(Project, Group.DestChannelID, offsetBeatPos, DestAutomation.ID)
                                 PastedFlag = True
@@ -393,7 +393,7 @@ SetError:
                             ' undo.
                             Dim CopyState As New UndoState.EventsCopy
                             CopyState.SaveState(Project, Group.DestChannelID)
-                            UndoState.States.Add(CopyState)
+                            PasteUndo.States.Add(CopyState)
                             Item.PasteAt(Project, Group.DestChannelID, offsetBeatPos)
                         End If
                     End If
@@ -405,7 +405,7 @@ SetError:
         If i > 0 Then
             ' Undo is added only if states were recorded, but channels are refreshed whenever a
             ' group was pasted.
-            If UndoState.States.Count > 0 Then Project.Undo.AddUndo(UndoState)
+            If PasteUndo.States.Count > 0 Then Project.Undo.AddUndo(PasteUndo)
             RaiseEvent UpdateChannels(ChannelsAffected)
         End If
 
