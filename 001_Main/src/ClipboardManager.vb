@@ -207,8 +207,8 @@ Public Class ClipboardManager
         Dim FirstChannelClipOrder As Int32 = -1
         If FirstChannelID <> -1 Then FirstChannelClipOrder = Project.ChannelOrder(FirstChannelID)   'clipboard event to paste=0 etc
 
-        Dim Flag As Boolean
-        Flag = False
+        Dim HasUnmappedGroup As Boolean
+        HasUnmappedGroup = False
         For x = 0 To ClipGroups.Count - 1
             ' Destination position is the group's relative offset plus the target channel's
             ' position. Example: groups copied from positions 3 and 5 (BasePos 3) have offsets 0
@@ -217,7 +217,7 @@ Public Class ClipboardManager
             ' Groups that run past the last channel get DestChannelID -1, which PasteAt skips.
             If i > Project.ChannelsOrder.Count - 1 Then
                 ClipGroups(x).DestChannelID = -1
-                Flag = True
+                HasUnmappedGroup = True
             Else
                 Select Case ClipGroups(x).SourceChanneType
                     Case ClipboardStorage_ParentClass.ChannelType_Enum.Audio
@@ -245,7 +245,7 @@ Public Class ClipboardManager
 SetError:
                             ClipGroups(x).DestChannelID = -1
                             ClipGroups(x).Paste = False
-                            Flag = True
+                            HasUnmappedGroup = True
                         End If
                     Case ClipboardStorage_ParentClass.ChannelType_Enum.Midi
                         If TypeOf Project.Channel(Project.ChannelsOrder(i)) Is MidiChannel Then
@@ -253,7 +253,7 @@ SetError:
                         Else
                             ClipGroups(x).DestChannelID = -1
                             ClipGroups(x).Paste = False
-                            Flag = True
+                            HasUnmappedGroup = True
                         End If
                 End Select
             End If
@@ -316,7 +316,7 @@ SetError:
 
         ' False means at least one group has no usable destination; the groups that were mapped
         ' can still be pasted.
-        Return Not Flag
+        Return Not HasUnmappedGroup
     End Function
 
     Public Function PasteAt(ByVal BeatPos As Double, ByVal OwnerWindow As Form, ByVal AllowDialogs As Boolean) As Boolean
