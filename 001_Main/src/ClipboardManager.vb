@@ -234,7 +234,7 @@ Public Class ClipboardManager
                                 End If
                             Next
                             If (NeedsAudio = False) OrElse _
-                                (Project.AudioChannel(Project.ChannelsOrder(i)).Type = AudioChannel.AudioChannelType.Input) Then       '10.0.0 - added check for audio input
+                                (Project.AudioChannel(Project.ChannelsOrder(i)).Type = AudioChannel.AudioChannelType.Input) Then       'check for audio input
                                 ClipGroups(x).DestChannelID = Project.ChannelsOrder(i)
                             Else
                                 ' Jumps into the Else block so that an unsuitable audio channel is
