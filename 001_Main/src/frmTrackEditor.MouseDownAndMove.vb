@@ -147,7 +147,7 @@ Partial Public Class frmTrackEditor
 
     End Sub
     Private Sub EvHandling_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs, ByRef Cancel As Boolean)
-        Dim intTmp As Integer
+        Dim TrackDistance As Integer
 
         'Auto-scroll if press on event
 
@@ -468,11 +468,11 @@ HovChFound:
                         Next
 HovChFound2:
                         If LastTrackID <> -1 Then
-                            intTmp = pvGetTrackDistances(MoveStartTrackID, LastTrackID)
+                            TrackDistance = pvGetTrackDistances(MoveStartTrackID, LastTrackID)
                             ' The events are re-placed only when the track distance changes.
-                            If PrevDifY <> intTmp Then
-                                pvMoveSelectedEventsVertical(intTmp)
-                                PrevDifY = intTmp
+                            If PrevDifY <> TrackDistance Then
+                                pvMoveSelectedEventsVertical(TrackDistance)
+                                PrevDifY = TrackDistance
                             End If
                         End If
                     ElseIf VerticalMoveMode = WorkMode_Enum.Midi Then
