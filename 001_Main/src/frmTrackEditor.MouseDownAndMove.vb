@@ -176,14 +176,14 @@ Partial Public Class frmTrackEditor
 
                         Dim DifY As Double = PrevDifY + (PrevDifY - PosDifY)
 
-                        Dim FacMul As Double = 1
+                        Dim CtrlDivisor As Double = 1
                         If Util.IsCtrlKeyPressed() Then
-                            FacMul = 3
+                            CtrlDivisor = 3
                         End If
 
                         ' Only the change since the last handled move is applied. Ctrl divides it
                         ' by 3 for finer control, so a 6 px drag with Ctrl adds 2.
-                        DifY = (PosDifY - PrevDifY) / FacMul
+                        DifY = (PosDifY - PrevDifY) / CtrlDivisor
 
                         ' Screen Y grows downward, so the delta is subtracted: dragging up raises
                         ' the accumulated value.
