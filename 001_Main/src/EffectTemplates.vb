@@ -113,13 +113,13 @@ Public Class EffectTemplateClass
                 ' Removes every existing effect whose path matches one in the template, so loading
                 ' never duplicates a plug-in.
                 For tmp = 0 To EffectsPath.Count - 1
-                    Dim pnv As String = Replace(EffectsPath(tmp), "gf:", "gf\")
+                    Dim EffectPathR As String = Replace(EffectsPath(tmp), "gf:", "gf\")
 
 retry:
                     For Each FxObj As VSTFx In oChn.AudioEngineChannel.FXList
                         Dim tmpFXName As String = FxObj.Info.dllPath
                         If Left(tmpFXName, 3) = "gf:" Then tmpFXName = "gf\" & Right(tmpFXName, Len(tmpFXName) - 3)
-                        If tmpFXName = pnv Then
+                        If tmpFXName = EffectPathR Then
                             Project.Edit.Track.RemoveTrackFX(oChn.ID, FxObj.ObjectID)
                             ' The scan restarts because removing an effect changes FXList during
                             ' the enumeration.
