@@ -131,12 +131,12 @@ retry:
 
             'Add effects
             For tmp2 = 0 To EffectsPath.Count - 1
-                Dim ccPath As String = Replace(EffectsPath(tmp2), "gf:", "gf\")
-                Dim vstc As VSTFx = VSTManager.GetVSTObj(ccPath, AE.SampleRate, Project.AudioEngine.MidiClock)
+                Dim EffectPath As String = Replace(EffectsPath(tmp2), "gf:", "gf\")
+                Dim vstc As VSTFx = VSTManager.GetVSTObj(EffectPath, AE.SampleRate, Project.AudioEngine.MidiClock)
                 ' A plug-in that fails to load is skipped, and settings file tmp2 still pairs with
                 ' EffectsPath(tmp2).
-                If vstc IsNot Nothing AndAlso vstc.LoadVST(ccPath) Then
-                    oChn.AddVstToChannel(vstc, ccPath, False)
+                If vstc IsNot Nothing AndAlso vstc.LoadVST(EffectPath) Then
+                    oChn.AddVstToChannel(vstc, EffectPath, False)
 
                     vstc.Program_LoadFromFile(Path & "\" & Name & "." & tmp2)
                 End If
