@@ -34,15 +34,15 @@ Public Class DSUtil
   ''' </summary>
   Public Shared Function CreateColorConverter_Filter() As DirectShowLib.IBaseFilter
     Dim wIBaseFilt As DirectShowLib.IBaseFilter = Nothing
-    Dim iid_WMAsfReader As New Guid(CLSID_Colour)
-    wIBaseFilt = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(iid_WMAsfReader)), DirectShowLib.IBaseFilter)
+    Dim ClsidColour As New Guid(CLSID_Colour)
+    wIBaseFilt = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(ClsidColour)), DirectShowLib.IBaseFilter)
     CreateColorConverter_Filter = wIBaseFilt
   End Function
 
   Public Shared Function CreateASFWriter_Filter() As DirectShowLib.IBaseFilter
     Dim wIBaseFilt As DirectShowLib.IBaseFilter = Nothing
-    Dim iid_WMAsfReader As New Guid(CLSID_WMAsfWriter)
-    wIBaseFilt = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(iid_WMAsfReader)), DirectShowLib.IBaseFilter)
+    Dim ClsidAsfWriter As New Guid(CLSID_WMAsfWriter)
+    wIBaseFilt = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(ClsidAsfWriter)), DirectShowLib.IBaseFilter)
     CreateASFWriter_Filter = wIBaseFilt
   End Function
 
