@@ -783,12 +783,12 @@ again:
             'update length
             Dim EndSample As Long
             Dim StartSample As Long
-            Dim CursorValue As Integer = 0
+            Dim TempoMapIdx As Integer = 0
 
             ' StartSample holds the start sample and EndSample the new end sample.
             ' Their difference is the new length.
-            StartSample = Project.AudioEngine.MidiClock.GetSample_From_BeatN(wAudioEvent.BeatPos, CursorValue)
-            EndSample = Project.AudioEngine.MidiClock.GetSample_From_BeatN(EndB, CursorValue)
+            StartSample = Project.AudioEngine.MidiClock.GetSample_From_BeatN(wAudioEvent.BeatPos, TempoMapIdx)
+            EndSample = Project.AudioEngine.MidiClock.GetSample_From_BeatN(EndB, TempoMapIdx)
 
             wAudioEvent.EndSampleMS = wAudioEvent.StartSampleMS + ((EndSample - StartSample) / AudioEngine.AE.SampleRate * 1000)
         Else

@@ -298,11 +298,11 @@ Partial Public Class frmTrackEditor
                 End If
 
                 Do While xpos < PanelVideo.Width
-                    Dim Sample As Integer
+                    Dim TempoMapIdx As Integer
 
                     ' Beat is converted to a sample position, then divided by the sample rate to
                     ' get seconds.
-                    Dim SecPos As Double = Project.AudioEngine.MidiClock.GetSample_From_BeatN(xBeatN, Sample) / AE.SampleRate
+                    Dim SecPos As Double = Project.AudioEngine.MidiClock.GetSample_From_BeatN(xBeatN, TempoMapIdx) / AE.SampleRate
 
                     Dim NearestSnapshot As Integer = Project.Video.Util_GetNearestSnapshotIndex(SecPos)
 

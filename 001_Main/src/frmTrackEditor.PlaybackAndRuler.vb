@@ -357,7 +357,7 @@ Partial Public Class frmTrackEditor
         Dim NextBeat As Double
         Dim NextTS As Project_Settings.TimeSignatureView
         Dim TSBeat As Double = 0
-        Dim SampleIdx As Integer
+        Dim TempoMapIdx As Integer
         Dim TS As Project_Settings.TimeSignatureView
         Dim Beat, StartBeat As Double
         Dim Level As Integer
@@ -392,7 +392,7 @@ Partial Public Class frmTrackEditor
         ' This is the last visible beat. For example, a width of 1000, EventsStartX of 200 and 20
         ' pixels per beat show 40 beats after ViewBeatPos.
         EndBeat = ViewBeatPos + (CType(GfControlContainer1, Control).Width - EventsStartX) / ViewPixelsPerBeat
-        SampleIdx = 0
+        TempoMapIdx = 0
 
         With wProject.TimeSignatureList
             ' This runs Count+1 times on purpose. The last pass has no next entry, so NextBeat
@@ -444,7 +444,7 @@ Partial Public Class frmTrackEditor
                                 If Level > 1 Then
                                     Dim Caption As New pvRulerCaptionData(X, Beat, Level)
                                     If wProject.TrackEditorSettings.RulerFormat = frmTrackEditorSettings.RulerFormatEnum.MinutesSecs Then
-                                        Caption.Secs = wProject.AudioEngine.MidiClock.GetSample_From_BeatN(Beat, SampleIdx) / AudioEngine.AE.SampleRate
+                                        Caption.Secs = wProject.AudioEngine.MidiClock.GetSample_From_BeatN(Beat, TempoMapIdx) / AudioEngine.AE.SampleRate
                                     End If
                                     Captions.Add(Caption)
                                 End If
