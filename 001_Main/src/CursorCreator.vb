@@ -117,15 +117,15 @@ Private Shared Function LoadCursorFromFile(ByVal lpFileName As String) As IntPtr
   ''' </summary>
   Private Function GenerateCursor32BPP(ByRef PixelData() As Integer, ByVal Width As Integer, ByVal Height As Integer, ByVal HotSpotX As Integer, ByVal HotSpotY As Integer) As Stream 'Create a memory pointer, and fill with Win32 bitmap file
     Dim SizeBmp, SizeAndBits As Integer
-    Dim bitCounter, cnt, byteCounter, bitmask As Integer
+    Dim bitCounter, cnt, byteCounter, LastPixelIndex As Integer
     Dim andBits() As Byte
     Dim TempBits(PixelData.Count) As Integer
     ReDim andBits(((Width + 31) \ 32) * 4 * Height)
     byteCounter = 0
     bitCounter = 0
     cnt = 7
-    bitmask = ((Width * Height) - 1)
-    For z As Integer = 0 To bitmask
+    LastPixelIndex = ((Width * Height) - 1)
+    For z As Integer = 0 To LastPixelIndex
       ' Only a pixel whose ARGB value is exactly 0 becomes transparent. Any other pixel keeps its
       ' RGB and loses its alpha byte, so opaque black (&HFF000000) stays visible as black.
       If PixelData(z) <> 0 Then
@@ -193,7 +193,7 @@ Private Shared Function LoadCursorFromFile(ByVal lpFileName As String) As IntPtr
   ''' </summary>
   Private Function GenerateCursor24BPP(ByRef PixelData() As Integer, ByVal Width As Integer, ByVal Height As Integer, ByVal HotSpotX As Integer, ByVal HotSpotY As Integer) As Stream 'Create a memory pointer, and fill with Win32 bitmap file
     Dim SizeBmp, PaddedRowLength, SizeAndBits As Integer
-    Dim bitCounter, cnt, byteCounter, andByte, bitmask As Integer
+    Dim bitCounter, cnt, byteCounter, andByte, LastPixelIndex As Integer
     Dim tempcolor As Integer
     Dim x As Integer
     Dim TempBits(CInt((PixelData.Count * 4))) As Byte
@@ -202,16 +202,16 @@ Private Shared Function LoadCursorFromFile(ByVal lpFileName As String) As IntPtr
     byteCounter = 0
     andByte = 0
     cnt = 7
-    bitmask = -1
+    LastPixelIndex = -1
     x = 0
     For y As Integer = 1 To Height
       ' Each row starts on a 4-byte boundary: a 10 px row ends at 30, so the next row starts at
       ' 32. At 32 px a row is 96 bytes and needs no padding.
       If (bitCounter Mod 4) <> 0 Then bitCounter = (bitCounter And &HFFFFFFC) + 4
-      bitmask += Width
+      LastPixelIndex += Width
       ' x is not reset. After the previous row's loop it equals that row's last index plus one, so
       ' it continues at the first pixel of this row.
-      For x = x To bitmask
+      For x = x To LastPixelIndex
         tempcolor = PixelData(x)
         If tempcolor <> 0 Then
 
