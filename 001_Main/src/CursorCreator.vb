@@ -117,12 +117,12 @@ Private Shared Function LoadCursorFromFile(ByVal lpFileName As String) As IntPtr
   ''' </summary>
   Private Function GenerateCursor32BPP(ByRef PixelData() As Integer, ByVal Width As Integer, ByVal Height As Integer, ByVal HotSpotX As Integer, ByVal HotSpotY As Integer) As Stream 'Create a memory pointer, and fill with Win32 bitmap file
     Dim SizeBmp, SizeAndBits As Integer
-    Dim bitCounter, cnt, byteCounter, LastPixelIndex As Integer
+    Dim andByte, cnt, byteCounter, LastPixelIndex As Integer
     Dim andBits() As Byte
     Dim TempBits(PixelData.Count) As Integer
     ReDim andBits(((Width + 31) \ 32) * 4 * Height)
     byteCounter = 0
-    bitCounter = 0
+    andByte = 0
     cnt = 7
     LastPixelIndex = ((Width * Height) - 1)
     For z As Integer = 0 To LastPixelIndex
@@ -134,17 +134,17 @@ Private Shared Function LoadCursorFromFile(ByVal lpFileName As String) As IntPtr
         ' Mask bits are filled most significant bit first. Pixel x of a row sets bit 7 - (x Mod 8)
         ' of byte x \ 8 of that row, so a transparent pixel 0 gives &H80. Each mask row is padded
         ' to a multiple of 4 bytes; at 32 px each row is 4 bytes.
-        bitCounter = CInt(bitCounter Or (2 ^ cnt))
+        andByte = CInt(andByte Or (2 ^ cnt))
       End If
       cnt -= 1
       If cnt = -1 Then
-        andBits(byteCounter) = CByte(bitCounter)
+        andBits(byteCounter) = CByte(andByte)
         cnt = 7
-        bitCounter = 0
+        andByte = 0
         byteCounter += 1
       End If
       If (z + 1) Mod Width = 0 Then
-        If cnt <> 7 Then andBits(byteCounter) = CByte(bitCounter) : byteCounter += 1 : cnt = 7 : bitCounter = 0
+        If cnt <> 7 Then andBits(byteCounter) = CByte(andByte) : byteCounter += 1 : cnt = 7 : andByte = 0
         If (byteCounter Mod 4) <> 0 Then byteCounter = (byteCounter And &HFFFFFFC) + 4
       End If
     Next
