@@ -159,7 +159,7 @@ Public Class ControlVolume
 
             Dim rect As Rectangle = BarRect
             rect.Y = BarDistance
-            Dim BarsToShow As Integer = Me.BarsToShow
+            Dim UnlitBarCount As Integer = Me.UnlitBarCount
             Dim i As Integer
             ' Draws 21 bars, indices 0 to 20, matching the array size set in Resize. Bar 0 is at
             ' the top.
@@ -176,7 +176,7 @@ Public Class ControlVolume
                 End If
                 ' Bars at or below the cutoff are filled and the ones above are only outlined, so
                 ' the column fills upward.
-                If i >= BarsToShow Then
+                If i >= UnlitBarCount Then
                     .FillRectangle(Gradients(i), rect)
                     .DrawRectangle(Pens.Green, rect)
                 Else
@@ -195,7 +195,7 @@ Public Class ControlVolume
     ''' Returns how many bars, counted from the top, stay unlit. With -60 to 6 and value 2: range
     ''' 66, offset 62, 21 - 21 * 0.939 = 1.27, so 1 bar unlit. At Maximum it is 0, at Minimum 21.
     ''' </summary>
-    Private Function BarsToShow() As Integer
+    Private Function UnlitBarCount() As Integer
         Dim TotalRange As Integer = CInt(maxValue - minValue)
         Dim Value As Integer = CInt(FixBound(curValue, minValue, maxValue) - minValue)
         Dim Percent As Double = Value / TotalRange
