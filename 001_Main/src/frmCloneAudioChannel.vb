@@ -62,18 +62,18 @@ Public Class frmCloneAudioChannel
             If chkSends.Checked Then Project.Util.CopyChannelSends(SrcChannelID, new_chid)
 
             Dim new_order As List(Of Long) = New List(Of Long)
-            Dim copy_done As Boolean = False
+            Dim InsertCloneNext As Boolean = False
             ' Builds the order with the clone right after the source, leaving out the last entry
             ' (master). With A, S, B before master and source S, this gives A, S, clone, B.
             For q = 0 To Project.ChannelsOrder.Count - 2 'from 0 to the last minus 1 (ignore last channelm that is master)
                 ' The clone is added one step late, so a source in the last non-master slot never
                 ' gets it here.
-                If copy_done Then
+                If InsertCloneNext Then
                     new_order.Add(new_chid)
-                    copy_done = False
+                    InsertCloneNext = False
                 End If
                 If Project.ChannelsOrder(q) = SrcChannelID Then
-                    copy_done = True
+                    InsertCloneNext = True
                 End If
                 new_order.Add(Project.ChannelsOrder(q))
             Next
