@@ -169,8 +169,8 @@ Public Class AudioChannel
                 If (Me.wOutputID And 281474976710656) = 0 Then
                     Dim NumID As Long = (Me.wOutputID And 17592186044415)
                     If Project_Audio.HardwareOutputIsValid(NumID) = False Then
-                        Dim Index As Long = (Me.wOutputID And 17592186044416)
-                        wOutputID = 1 + Index
+                        Dim StereoBit As Long = (Me.wOutputID And 17592186044416)
+                        wOutputID = 1 + StereoBit
                     End If
                 End If
 
