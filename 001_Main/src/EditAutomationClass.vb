@@ -335,16 +335,16 @@ Public Class EditAutomationClass
                 Else
 
                     'Point may be unselected, but be hidden into a selected zone
-                    Dim Move As Boolean = True
+                    Dim KeepPoint As Boolean = True
                     ' Unselected points that land under a moved zone are dropped, so they do not
                     ' mix with the moved points.
                     For Each Zone In MovePointsZones
                         If Zone.PointIsInsideZone(PointBeat, ShiftTime) Then
-                            Move = False
+                            KeepPoint = False
                             Exit For
                         End If
                     Next
-                    If Not Move Then
+                    If Not KeepPoint Then
                         Continue For
                     Else
                         If tmpPoint.Selected And Not CopyMode Then
