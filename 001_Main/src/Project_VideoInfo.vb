@@ -25,20 +25,20 @@ Public Class Project_VideoInfo
 
 #Region "Avi Snapshot Size"
     ''' <summary>
-    ''' Zoom ratio applied to the first frame's pixel size. Zooming keeps it between MinimunSize and
-    ''' MaximumSize, all scaled by DPI.
+    ''' Zoom ratio applied to the first frame's pixel size. Zooming keeps it between MinimumRatio and
+    ''' MaximumRatio, all scaled by DPI.
     ''' </summary>
     Private wSnapshotCurrentRatio As Double = 1
-    Private MinimunSize As Double = GUIControls.DPI.ScaleX_Float(0.5)
-    Private MaximumSize As Double = GUIControls.DPI.ScaleX_Float(1.0)
+    Private MinimumRatio As Double = GUIControls.DPI.ScaleX_Float(0.5)
+    Private MaximumRatio As Double = GUIControls.DPI.ScaleX_Float(1.0)
     Private SnapZoomStep As Double = GUIControls.DPI.ScaleX_Float(0.25)
     Public Sub SnapZoomIn()
         wSnapshotCurrentRatio += SnapZoomStep
-        If wSnapshotCurrentRatio > MaximumSize Then wSnapshotCurrentRatio = MaximumSize
+        If wSnapshotCurrentRatio > MaximumRatio Then wSnapshotCurrentRatio = MaximumRatio
     End Sub
     Public Sub SnapZoomOut()
         wSnapshotCurrentRatio -= SnapZoomStep
-        If wSnapshotCurrentRatio < MinimunSize Then wSnapshotCurrentRatio = MinimunSize
+        If wSnapshotCurrentRatio < MinimumRatio Then wSnapshotCurrentRatio = MinimumRatio
     End Sub
 #End Region
 
