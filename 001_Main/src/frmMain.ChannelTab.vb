@@ -254,7 +254,7 @@ Partial Public Class frmMain
     ''' </summary>
     Private Function UpdateEffectsTreeView(ByVal Filter As String) As Integer
 
-        Dim wLimit As Integer = 0
+        Dim wNodeCount As Integer = 0
         Dim wGetF As New GetFilesClass()
         wGetF.GetFiles(Util.GetAbsolutePath(GlobalSettings.EffectsTemplatePath, False), "*.xml")
         Dim wFileList As New List(Of String)
@@ -357,7 +357,7 @@ Partial Public Class frmMain
                                 Dim newNode As TreeNode = wPathNodes.Add(wFolder(wFolderCount_end))
                                 wDirList.Add(New PathList_Struct(wFullDir, newNode.Nodes))
                                 wPathNodes = newNode.Nodes
-                                wLimit += 1
+                                wNodeCount += 1
                                 ' wFullDir is extended before the next pass, so each newly added
                                 ' folder is registered under its own full path.
                                 If wFolderCount_end < wFolder.GetUpperBound(0) Then wFullDir &= "\" & wFolder(wFolderCount_end + 1)
@@ -384,7 +384,7 @@ Partial Public Class frmMain
             ' default image.
             wFileNode.ImageIndex = 2
             wFileNode.SelectedImageIndex = 3
-            wLimit += 1
+            wNodeCount += 1
             wh += FxTreeView.ItemHeight
 
         Next
