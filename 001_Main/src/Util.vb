@@ -321,7 +321,7 @@ End Function
 ''' </summary>
 Public Shared Function ColorToGrey(ByVal color As Color, ByVal Percentage As Double) As Color
     Dim wR, wG, wB As Integer
-    Dim wRMedium As Integer
+    Dim wMean As Integer
     Dim wRDelta, wGDelta, wBDelta As Integer
     Dim wRGrey, wGGrey, wBGrey As Integer
 
@@ -329,11 +329,11 @@ Public Shared Function ColorToGrey(ByVal color As Color, ByVal Percentage As Dou
     wG = color.G
     wB = color.B
 
-    wRMedium = (wR + wG + wB) / 3
+    wMean = (wR + wG + wB) / 3
 
-    wRDelta = wR - wRMedium
-    wGDelta = wG - wRMedium
-    wBDelta = wB - wRMedium
+    wRDelta = wR - wMean
+    wGDelta = wG - wMean
+    wBDelta = wB - wMean
 
     wRGrey = FixBound(wR - wRDelta * Percentage, 0, 255)
     wGGrey = FixBound(wG - wGDelta * Percentage, 0, 255)
