@@ -166,10 +166,10 @@ Public Class AudioChannel
                 wOutputID = Value
                 ' Bit 281474976710656 marks an output that is another channel's ID rather than a
                 ' hardware output, so only hardware outputs are checked for validity here.
-                If (Me.wOutputID And 281474976710656) = 0 Then
-                    Dim NumID As Long = (Me.wOutputID And 17592186044415)
+                If (Me.wOutputID And Project_Audio.SubgroupFlag) = 0 Then
+                    Dim NumID As Long = (Me.wOutputID And Project_Audio.IDMask)
                     If Project_Audio.HardwareOutputIsValid(NumID) = False Then
-                        Dim StereoBit As Long = (Me.wOutputID And 17592186044416)
+                        Dim StereoBit As Long = (Me.wOutputID And Project_Audio.StereoFlag)
                         wOutputID = 1 + StereoBit
                     End If
                 End If
@@ -204,7 +204,7 @@ Public Class AudioChannel
                 ' Bit 4503599627370496 marks a VST instrument input. The engine is stalled unless
                 ' both the old and the new input are VST instruments. Switching between two
                 ' instruments leaves it running.
-                If (Me.wInputID And 4503599627370496) = 0 OrElse (Value And 4503599627370496) = 0 Then
+                If (Me.wInputID And Project_Audio.VstInstrumentFlag) = 0 OrElse (Value And Project_Audio.VstInstrumentFlag) = 0 Then
                     If Not Project.StallEngine(StallResult) Then Throw New Exception("Set InputDeviceID - Error suspending engine")
                 End If
                 wInputID = Value
@@ -213,7 +213,7 @@ Public Class AudioChannel
                 Project.ResumeEngine(StallResult)
                 ' A VST instrument input may need the idle processing started, so that is checked
                 ' after the input is set up.
-                If (Me.wInputID And 4503599627370496) <> 0 Then
+                If (Me.wInputID And Project_Audio.VstInstrumentFlag) <> 0 Then
                     Project.StartStopIdleIfNecessary()
                 End If
             End If
@@ -260,8 +260,8 @@ Public Class AudioChannel
             Dim vstID As Long
             ' The VST flag is set, so the masked value is an instrument ID. "-" is returned when
             ' no loaded instrument has that ID.
-            If (wInputID And 4503599627370496) > 0 Then     'is VST channel
-                vstID = wInputID And 17592186044415
+            If (wInputID And Project_Audio.VstInstrumentFlag) > 0 Then     'is VST channel
+                vstID = wInputID And Project_Audio.IDMask
                 For Each Inst As VstInstrument In Project.VSTi.VSTInstrumentList
                     If Inst.ID = vstID Then Return Inst.DisplayName
                 Next
@@ -326,11 +326,11 @@ Public Class AudioChannel
             Dim channelID As Long
             ' The channel-ID flag is set, so the output is another channel and its name is shown.
             ' Otherwise "-" is returned when no device matches the masked ID.
-            If (wOutputID And 281474976710656) > 0 Then     'is Channel ID
-                channelID = (wOutputID And 17592186044415)
+            If (wOutputID And Project_Audio.SubgroupFlag) > 0 Then     'is Channel ID
+                channelID = (wOutputID And Project_Audio.IDMask)
                 Return Project.AudioChannel(channelID).ChannelName
             Else
-                If AE_Util.GetDeviceFromID(wOutputID And 17592186044415) IsNot Nothing Then
+                If AE_Util.GetDeviceFromID(wOutputID And Project_Audio.IDMask) IsNot Nothing Then
                     Return Project.Audio.GetOutputName(wOutputID)
                 End If
             End If
@@ -439,11 +439,11 @@ Public Class AudioChannel
             If Type = AudioChannelType.Main OrElse Type = AudioChannelType.SubGroup Then
                 Dim mychnID As Long = ID
                 If Type = AudioChannelType.Main Then
-                    mychnID = OutputDeviceID And 17592186044415
+                    mychnID = OutputDeviceID And Project_Audio.IDMask
                 End If
                 For Each chn As AudioChannel In Project.AudioChannels
                     If chn.ID <> ID Then
-                        If (chn.OutputDeviceID And 17592186044415) = mychnID Then
+                        If (chn.OutputDeviceID And Project_Audio.IDMask) = mychnID Then
                             chn.Solo = value
                         End If
                     End If
