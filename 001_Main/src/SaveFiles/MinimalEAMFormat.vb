@@ -213,9 +213,9 @@ Public Class MinimalEAMFormat
             ' When this flag bit is set, the low bits of OutputID hold a channel ID. That ID is
             ' remapped to the new numbering and the flag is added back. Values without the flag
             ' are kept as they are.
-            If (Source.OutputID And 281474976710656) > 0 Then
-                Dim oldID As Long = Source.OutputID And 17592186044415
-                Source.OutputID = utilGetNewID(oldID) + 281474976710656
+            If (Source.OutputID And Project_Audio.SubgroupFlag) > 0 Then
+                Dim oldID As Long = Source.OutputID And Project_Audio.IDMask
+                Source.OutputID = utilGetNewID(oldID) + Project_Audio.SubgroupFlag
             End If
         Next
 
