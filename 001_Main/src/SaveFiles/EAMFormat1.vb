@@ -331,10 +331,10 @@ Public Class EAMFormat1
 
         'fix all the output id's
         For Each wChn As AudioChannel In Me.AudioChannelsList
-            If (wChn.OutputID And &H1000000000000&) > 0 Then
-                Dim OldID As Long = wChn.OutputID And &HFFFFFFFFFFF&
+            If (wChn.OutputID And Project_Audio.SubgroupFlag) > 0 Then
+                Dim OldID As Long = wChn.OutputID And Project_Audio.IDMask
 
-                wChn.OutputID = (utilGetNewID(OldID) + &H1000000000000&)
+                wChn.OutputID = (utilGetNewID(OldID) + Project_Audio.SubgroupFlag)
             End If
         Next
     End Sub
@@ -547,7 +547,7 @@ Startover:
         '*******************************************
 
         'buscar el nombre del device
-        Dim ID As Long = DeviceID And &HFFFFFFFFFFF&
+        Dim ID As Long = DeviceID And Project_Audio.IDMask
         For Each wDevice As AudioEngine.DeviceID In AudioEngine.AE.ASIOInputs
             'si el ID el mismo y nombre sin ASIO puts o gets
             If wDevice.ID = ID Then
@@ -559,12 +559,12 @@ Startover:
         'buscar el nombre del device (incluyendo ASIO duplicados)
         For X As Integer = 0 To AudioEngine.AE.ASIOInputs.Count - 1
             Dim wDevice As AudioEngine.DeviceID = AudioEngine.AE.ASIOInputs(X)
-            If DeviceID And &H100000000000& Then
+            If DeviceID And Project_Audio.StereoFlag Then
                 'si el device contiene el bit ASIO duplicado, puede ser una device grabando o reproduciendo
                 If X Mod 2 = 0 Then
                     'si la posicion X es par, el device es una device de ASIO input
-                    If wProject.Audio.GetInputName(wDevice.ID Or &H100000000000&) = DeviceName Then
-                        Return wDevice.ID Or &H100000000000&
+                    If wProject.Audio.GetInputName(wDevice.ID Or Project_Audio.StereoFlag) = DeviceName Then
+                        Return wDevice.ID Or Project_Audio.StereoFlag
                     End If
                 End If
             Else
@@ -584,13 +584,13 @@ Startover:
         Return -1
     End Function
     Protected Function pvGetMatchingOutputDevice(ByVal DeviceID As Long, ByVal DeviceName As String) As Long
-        If (DeviceID And &H1000000000000&) <> 0 Then
+        If (DeviceID And Project_Audio.SubgroupFlag) <> 0 Then
             Return DeviceID
         End If
         '*******************************************
 
         'buscar el nombre del device
-        Dim ID As Long = DeviceID And &HFFFFFFFFFFF&
+        Dim ID As Long = DeviceID And Project_Audio.IDMask
         For Each wDevice As AudioEngine.DeviceID In AudioEngine.AE.ASIOOutputs
             'si el ID el mismo y nombre sin ASIO puts o gets
             If wDevice.ID = ID Then
@@ -603,11 +603,11 @@ Startover:
         For X As Integer = 0 To AudioEngine.AE.ASIOOutputs.Count - 1
             Dim wDevice As AudioEngine.DeviceID = AudioEngine.AE.ASIOOutputs(X)
 
-            If DeviceID And &H100000000000& Then
+            If DeviceID And Project_Audio.StereoFlag Then
                 'si el device contiene el bit ASIO duplicado, puede ser una device grabando o reproduciendo
                 If X Mod 2 = 0 Then
-                    If wProject.Audio.GetOutputName(wDevice.ID Or &H100000000000&) = DeviceName Then
-                        Return wDevice.ID Or &H100000000000&
+                    If wProject.Audio.GetOutputName(wDevice.ID Or Project_Audio.StereoFlag) = DeviceName Then
+                        Return wDevice.ID Or Project_Audio.StereoFlag
                     End If
                 End If
             Else
@@ -622,9 +622,9 @@ Startover:
         'no hacer nada, ya que el objecto resetea su data, queremos que se limpie el proyecto
         '*******************************************
 
-        If DeviceID And &H100000000000& Then
+        If DeviceID And Project_Audio.StereoFlag Then
             'si el device original es un asio device, retornar el default asio device, path id 1
-            Return &H100000000000&
+            Return Project_Audio.StereoFlag
         End If
 
         'ningun device compatible, ningun device (sets data to empty)
