@@ -682,7 +682,7 @@ Public Class ProjectClass
         Dim StartIdle As Boolean = False
         If GlobalSettings.Engine.AlwaysOn Then StartIdle = True
         For Each AC As AudioChannel In Me.AudioChannels
-            If (AC.InputDeviceID And CLng(&H10000000000000)) <> 0 Then
+            If (AC.InputDeviceID And Project_Audio.VstInstrumentFlag) <> 0 Then
                 StartIdle = True
                 Exit For
             End If
@@ -941,7 +941,7 @@ StartEngine:
                         ' Found normal wav input channel
                         Dim FW As New FileWriter
                         FW.TotalChannels = 1
-                        If (AC.InputDeviceID And CLng(&H100000000000)) <> 0 Then
+                        If (AC.InputDeviceID And Project_Audio.StereoFlag) <> 0 Then
                             FW.TotalChannels = 2
                         End If
                         FW.FilePath = Me.Util_GetRecordFileName(AC, Paths.AudioPath, Me.AudioEngine.RecorderOBJ.FileWriters)

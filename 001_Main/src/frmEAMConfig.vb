@@ -54,7 +54,7 @@ Public Class frmEAMConfig
                 ' it. That entry takes the earlier input's ID plus &H100000000000 (2^44), which
                 ' keeps it apart from the single-input IDs. For example, inputs 0 and 1 give the
                 ' entries 0, 1 and a pair entry.
-                ListBox1.Items.Add(New InputDeviceItem(PrevDevice.ID + &H100000000000L, Project_Audio.JoinInputNames(PrevDevice.Name, CurrentDevice.Name)))
+                ListBox1.Items.Add(New InputDeviceItem(PrevDevice.ID + Project_Audio.StereoFlag, Project_Audio.JoinInputNames(PrevDevice.Name, CurrentDevice.Name)))
             End If
             ' This must run after the pair entry is added, or the pair would join the current
             ' input with itself.

@@ -223,7 +223,7 @@ Partial Public Class frmTrackEditor
                         RecEvent.Project = wProject
                         RecEvent.RecordingNumber = wProject.Settings.RecordingCounter
                         RecEvent.WaveSnapshot = New RecWavesnapshot(.RecordingSnapshot)
-                        If (AudioCh.InputDeviceID And &H100000000000L) <> 0 Then
+                        If (AudioCh.InputDeviceID And Project_Audio.StereoFlag) <> 0 Then
                             RecEvent.WaveSnapshot.Channels = 2
                         Else
                             RecEvent.WaveSnapshot.Channels = 1
