@@ -767,7 +767,7 @@ again:
             Dim newLengthB As Double = EndB - wAudioEvent.BeatPos + DifBeats
 
             '`~Limit length
-            If newLengthB < 0.03 Then newLengthB = 0.03
+            If newLengthB < ConstantsAndTypes.MinEventSizeBEATS Then newLengthB = ConstantsAndTypes.MinEventSizeBEATS
             EndB = wAudioEvent.BeatPos + newLengthB
 
             ' When both fades no longer fit, the fade-out gives way first. Then the fade-in is
@@ -795,7 +795,7 @@ again:
             'midi
             Dim wEvent As AudioEngine.MidiEvent = ev
             wEvent.Length += DifBeats
-            If wEvent.Length < 0.03 Then wEvent.Length = 0.03
+            If wEvent.Length < ConstantsAndTypes.MinEventSizeBEATS Then wEvent.Length = ConstantsAndTypes.MinEventSizeBEATS
         End If
     End Sub
 
@@ -830,10 +830,10 @@ again:
             End If
 
             'limit length
-            If EndB - newStartB < 0.03 Then
+            If EndB - newStartB < ConstantsAndTypes.MinEventSizeBEATS Then
                 ' Keeps at least 0.03 beats and holds the end fixed. The offset is measured again
                 ' from the unchanged BeatPos.
-                newStartB = EndB - 0.03
+                newStartB = EndB - ConstantsAndTypes.MinEventSizeBEATS
                 startSample = clock.GetSample_From_BeatN(ev.BeatPos, 0)
                 newStartSample = clock.GetSample_From_BeatN(newStartB, 0)
                 ShiftSecs = (startSample - newStartSample) / clock.SampleRate
@@ -873,9 +873,9 @@ again:
             If newStartB < 0 Then
                 newStartB = 0
                 newLengthB = wEvent.Length + wEvent.BeatN
-            ElseIf newLengthB < 0.03 Then
-                newStartB = wEvent.Length + wEvent.BeatN - 0.03
-                newLengthB = 0.03
+            ElseIf newLengthB < ConstantsAndTypes.MinEventSizeBEATS Then
+                newStartB = wEvent.Length + wEvent.BeatN - ConstantsAndTypes.MinEventSizeBEATS
+                newLengthB = ConstantsAndTypes.MinEventSizeBEATS
             End If
 
             'apply

@@ -122,13 +122,13 @@ Public Class GFAudioTrackEventsCtrl
 
         If ResizeLeft_AddBeats <> 0 Then
             Dim NewStart As Double = Math.Max(0, V.StartBeatN + ResizeLeft_AddBeats)
-            If V.EndBeatN - NewStart < 0.03 Then NewStart = V.EndBeatN - 0.03
+            If V.EndBeatN - NewStart < ConstantsAndTypes.MinEventSizeBEATS Then NewStart = V.EndBeatN - ConstantsAndTypes.MinEventSizeBEATS
             V.StartMS += (NewStart - V.StartBeatN) * MSPerBeat
             V.StartBeatN = NewStart
         End If
 
         If ResizeRight_AddBeats <> 0 Then
-            Dim NewEnd As Double = Math.Max(V.EndBeatN + ResizeRight_AddBeats, V.StartBeatN + 0.03)
+            Dim NewEnd As Double = Math.Max(V.EndBeatN + ResizeRight_AddBeats, V.StartBeatN + ConstantsAndTypes.MinEventSizeBEATS)
             V.EndMS += (NewEnd - V.EndBeatN) * MSPerBeat
             V.EndBeatN = NewEnd
         End If

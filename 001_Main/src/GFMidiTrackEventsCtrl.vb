@@ -62,9 +62,9 @@ Public Class GFMidiTrackEventsCtrl
         Dim Length As Double = Ev.Length
         If ApplyPreview AndAlso Ev.Selected Then
             StartBeatN = Math.Max(0, StartBeatN + MoveHorizonal_AddBeats)
-            If ResizeRight_AddBeats <> 0 Then Length = Math.Max(0.03, Length + ResizeRight_AddBeats)
+            If ResizeRight_AddBeats <> 0 Then Length = Math.Max(ConstantsAndTypes.MinEventSizeBEATS, Length + ResizeRight_AddBeats)
             If ResizeLeft_AddBeats <> 0 Then
-                Dim NewStart As Double = Math.Min(Math.Max(0, StartBeatN + ResizeLeft_AddBeats), StartBeatN + Length - 0.03)
+                Dim NewStart As Double = Math.Min(Math.Max(0, StartBeatN + ResizeLeft_AddBeats), StartBeatN + Length - ConstantsAndTypes.MinEventSizeBEATS)
                 Length -= NewStart - StartBeatN
                 StartBeatN = NewStart
             End If
