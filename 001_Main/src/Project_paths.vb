@@ -72,8 +72,7 @@ Public Class Project_Paths
         Me.UndoPath = newPath & "\undo"
         If utilCreateFolder(Me.UndoPath, True) = False Then Return False
 
-        ' Same folder name as AudioPathAppend; keep the two in step.
-        Me.AudioPath = newPath & "\Audio"
+        Me.AudioPath = newPath & "\" & AudioPathAppend
         If utilCreateFolder(Me.AudioPath, True) = False Then Return False
 
         Return True

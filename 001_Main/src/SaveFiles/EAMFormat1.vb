@@ -357,7 +357,7 @@ Public Class EAMFormat1
     End Function
     Protected Sub FixAudioPath(ByVal chn As AudioChannel)
         Dim CurrDir As String = IO.Path.GetDirectoryName(ProjectFilePath)
-        Dim AudioDir As String = CurrDir & "\" & "Audio"
+        Dim AudioDir As String = CurrDir & "\" & Project_Paths.AudioPathAppend
 
 
 Startover:
