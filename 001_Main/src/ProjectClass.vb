@@ -372,7 +372,7 @@ Public Class ProjectClass
         Dim tev As New MidiEvent
         tev.ID = IDCounter
         tev.BeatN = 0
-        tev.EventType = &HFF58
+        tev.EventType = MidiEvent.MidiEvent_Type.TimeSignature
         tev.Data(0) = 5
         tev.Data(1) = 2
         tev.Data(2) = 8 * 2 + 2
