@@ -260,11 +260,9 @@ Public Shared Sub ConvertObj(ByVal src As MouseEventArgs, ByRef out As KeyEventA
 
     'create modifier (virtual key codes https://msdn.microsoft.com/en-us/library/windows/desktop/dd375731(v=vs.85).aspx)
     If Util.IsShiftKeyPressed Then
-        ' &H10000 is Keys.Shift.
-        wKey += &H10000
+        wKey += Keys.Shift
     ElseIf Util.IsCtrlKeyPressed Then
-        ' &H20000 is Keys.Control.
-        wKey += &H20000
+        wKey += Keys.Control
     End If
 
     out = New KeyEventArgs(wKey)
