@@ -151,7 +151,7 @@ Partial Public Class frmTrackEditor
 
         'Auto-scroll if press on event
 
-        If CInt(MouseHandlingMode) > 0 Then
+        If MouseHandlingMode <> MouseHandlingMode_Enum.None Then
             pvScrollIfOutsideBounds(e)
         End If
 
