@@ -490,7 +490,7 @@ Finder:
         wUndo.UndoType = UndoState.UndoStateTypeENUM.Events
         wUndo.Title = "delete event(s)"
 
-        If workMode = 0 Then ' Events
+        If workMode = GFTrackEventsCtrlParentClass.TrackEditorModeENUM.Standard Then ' Events
             ' In events mode, selected automation points are removed into the same undo entry
             ' as the events.
             pvDeleteSelectedAutomationPoints(False, True, wUndo)
@@ -501,7 +501,7 @@ Finder:
             Dim wChannelEvents As iEventsCommonFunctions = wProject.Channel(chn.ID).EventsObj
 
 
-            If workMode = 0 Then
+            If workMode = GFTrackEventsCtrlParentClass.TrackEditorModeENUM.Standard Then
                 Dim EvIDs2 As List(Of Long) = wChannelEvents.GetSelectedEventsIDs
                 If EvIDs2.Count > 0 And chn.TrackEventsCtrl.EventsEditable = True Then
                     Dim wUndoState As New UndoState.EventsCopy
