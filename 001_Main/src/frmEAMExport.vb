@@ -9,14 +9,14 @@ Public Class frmEAMExport
     Private Sub frmEAMExport_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         ' KeyPreview is on, so Escape (key code 27) closes the dialog even when a child control
         ' has focus.
-        If e.KeyValue = 27 Then Me.Close()
+        If e.KeyValue = Keys.Escape Then Me.Close()
     End Sub
     Private Sub frmEAMExport_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Habilito/inhabilito la opcion de exportar a video con el mix si el audio no tiene video
         btnExpVideoMix.Enabled = wProject.Video.HasVideoFile
     End Sub
     Private Sub frmEAMExport_PreviewKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.PreviewKeyDownEventArgs) Handles Me.PreviewKeyDown
-        If e.KeyValue = 27 Then Me.Close()
+        If e.KeyValue = Keys.Escape Then Me.Close()
     End Sub
 #End Region
 #Region "EXPORT AUDIO"
