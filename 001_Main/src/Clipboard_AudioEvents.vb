@@ -127,7 +127,7 @@ Public Class Clipboard_AudioEvents
                 ' before Brush_RemoveEvents clears the whole brush range on the channel.
                 Dim FirstState As UndoState.UndoState_ParentClass = New UndoState.EventsCopy
                 FirstState.SaveState(Project, Me.ChannelID)
-                Me.UndoState = CType(FirstState, UndoState.UndoState_ParentClass)
+                Me.UndoState = FirstState
 
                 chn.AudioEngineEvents.LockEventList()
 
@@ -170,7 +170,7 @@ Public Class Clipboard_AudioEvents
                         If Me.UndoState Is Nothing Then
                             Dim UnState As UndoState.UndoState_ParentClass = New UndoState.EventsCopy
                             UnState.SaveState(Project, Me.ChannelID)
-                            Me.UndoState = CType(UnState, UndoState.UndoState_ParentClass)
+                            Me.UndoState = UnState
                         End If
                     End If
 

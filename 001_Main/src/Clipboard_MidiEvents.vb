@@ -45,7 +45,7 @@ Public Class Clipboard_MidiEvents
                         If Me.UndoState Is Nothing Then
                             Dim UnState As UndoState.UndoState_ParentClass = New UndoState.EventsCopy
                             UnState.SaveState(Project, Me.ChannelID)
-                            Me.UndoState = CType(UnState, UndoState.UndoState_ParentClass)
+                            Me.UndoState = UnState
                         End If
                     End If
 
