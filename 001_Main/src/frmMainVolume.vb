@@ -14,13 +14,13 @@ Partial Public Class frmMainVolume
 
     Private Sub TrackBar1_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TrackBar1.Scroll
         ' Slider range 0 to 100 maps to a factor of 0.0 to 1.0, e.g. 75 gives 0.75.
-        AudioEngine.AE_WDM.WDM_VolumeFactor = CDbl(TrackBar1.Value / 100.0#)
+        AudioEngine.AE_WDM.WDM_VolumeFactor = TrackBar1.Value / 100.0#
         GlobalSettings.Engine.WDM.Volume = AudioEngine.AE_WDM.WDM_VolumeFactor
         frmMainObj.UpdateVolumeButton()
     End Sub
 
     Private Sub TrackBar1_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TrackBar1.ValueChanged
-        AudioEngine.AE_WDM.WDM_VolumeFactor = CDbl(TrackBar1.Value / 100.0#)
+        AudioEngine.AE_WDM.WDM_VolumeFactor = TrackBar1.Value / 100.0#
         GlobalSettings.Engine.WDM.Volume = AudioEngine.AE_WDM.WDM_VolumeFactor
         frmMainObj.UpdateVolumeButton()
     End Sub
