@@ -60,7 +60,7 @@ Public Class CursorCreator
     wCursor.DrawStretched(g, r)
     DrawToCursor(g, r2)
     Dim im As Imaging.BitmapData = BMP.LockBits(r2, Imaging.ImageLockMode.ReadWrite, Imaging.PixelFormat.Format32bppArgb)
-    Dim PixelData(CInt(im.Width * im.Height)) As Integer
+    Dim PixelData(im.Width * im.Height) As Integer
     Dim ptr As IntPtr
     ptr = im.Scan0
     Marshal.Copy(ptr, PixelData, 0, im.Width * im.Height)
@@ -196,7 +196,7 @@ Private Shared Function LoadCursorFromFile(ByVal lpFileName As String) As IntPtr
     Dim bitCounter, cnt, byteCounter, andByte, LastPixelIndex As Integer
     Dim tempcolor As Integer
     Dim x As Integer
-    Dim TempBits(CInt((PixelData.Count * 4))) As Byte
+    Dim TempBits(PixelData.Count * 4) As Byte
     Dim andBits(((Width + 31) \ 32) * 4 * Height) As Byte
     bitCounter = 0
     byteCounter = 0

@@ -122,7 +122,7 @@ Partial Public Class frmTrackEditor
 
                     ' Color.FromArgb(Integer) reads alpha from the top byte, so the stored value
                     ' must carry alpha as well as RGB.
-                    Itm.TrackEventsCtrl.EventsColor = Color.FromArgb(CInt(Chn.EventsColorRGB))
+                    Itm.TrackEventsCtrl.EventsColor = Color.FromArgb(Chn.EventsColorRGB)
 
                     Itm.TrackEventsCtrl.UpdateEvents()
                 Else
@@ -152,7 +152,7 @@ Partial Public Class frmTrackEditor
                         Trk.EventBackBrush = ColorSettings.MidiEventColor(MidiChnIndex)
                         Trk.EventBorderColor = Util.ColorBrightness(Trk.EventBackBrush, -70)
 
-                        Trk.EventsColor = Color.FromArgb(CInt(MidiChn.EventsColorRGB))
+                        Trk.EventsColor = Color.FromArgb(MidiChn.EventsColorRGB)
 
                         Trk.UpdateEvents()
 

@@ -283,7 +283,7 @@ Partial Public Class frmTrackEditor
                 ' snapshot. For example, width 80 at 30 px/beat gives 80\30+1 = 3 beats, a 90 px
                 ' slot. The +1 always adds a beat, so an exact fit (80 at 40 px/beat) still gives
                 ' 3 beats and 120 px. ViewPixelsPerBeat must not be zero.
-                BeatsPerSnapshot = CInt(Width \ ViewPixelsPerBeat) + 1
+                BeatsPerSnapshot = Width \ ViewPixelsPerBeat + 1
                 Width = BeatsPerSnapshot * ViewPixelsPerBeat
 
                 Dim xpos, xBeatN As Integer
