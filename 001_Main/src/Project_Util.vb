@@ -571,7 +571,7 @@ Public Class Project_Util
         ' every .jpg here is deleted.
         If Left(IO.Path.GetFileName(Tmp), 5) = CurrentVideoPrefix Then Continue For
         Try
-          File.Delete(CStr(Tmp))
+          File.Delete(Tmp)
           Cont += 1
         Catch ex As Exception
         End Try
