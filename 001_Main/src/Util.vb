@@ -494,7 +494,7 @@ Public Shared Function DeSerializeOBJ_FromFile(ByVal FilePath As String, ByRef O
         Try
             Using xmlR As Xml.XmlReader = Xml.XmlReader.Create(FilePath)
             Dim serializerDes As New Xml.Serialization.XmlSerializer(Obj.GetType())
-            Obj = DirectCast(serializerDes.Deserialize(xmlR), Object)
+            Obj = serializerDes.Deserialize(xmlR)
             xmlR.Close()
             End Using
 
