@@ -111,9 +111,9 @@ Partial Public Class VSTManager
     ''' stripped. Any other path gets a blank VSTFx, which the caller must then load with LoadVST.
     ''' </summary>
     Public Shared Function GetVSTObj(ByVal dllVstPath As String, ByVal SampleRate As Integer, ByVal MidiClock As AudioEngine.MidiClock) As AudioEngine.VSTFx
-        If StrComp(Left(dllVstPath, "3"), "gf\", CompareMethod.Text) = 0 Then
+        If StrComp(Left(dllVstPath, 3), "gf\", CompareMethod.Text) = 0 Then
             Return DrateRix.FxList.GetNewFxObj(Replace(dllVstPath, "gf\", "", 1, -1, CompareMethod.Text), SampleRate, MidiClock)
-        ElseIf StrComp(Left(dllVstPath, "3"), "gf:", CompareMethod.Text) = 0 Then
+        ElseIf StrComp(Left(dllVstPath, 3), "gf:", CompareMethod.Text) = 0 Then
             Return DrateRix.FxList.GetNewFxObj(Replace(dllVstPath, "gf:", "", 1, -1, CompareMethod.Text), SampleRate, MidiClock)
         Else
             Return New VSTFx(SampleRate, MidiClock)
@@ -223,7 +223,7 @@ jmp:
     Public Shared Function GetVstInfo(ByVal FilePath As String) As VstInfo
         ' Turns the ":" form into "\" to match paths stored by LoadDrateRix. The lookup ignores
         ' case and returns Nothing if no entry matches.
-        If StrComp(Left(FilePath, "3"), "gf:", CompareMethod.Text) = 0 Then FilePath = Replace(FilePath, "gf:", "gf\", 1, 1, CompareMethod.Text)
+        If StrComp(Left(FilePath, 3), "gf:", CompareMethod.Text) = 0 Then FilePath = Replace(FilePath, "gf:", "gf\", 1, 1, CompareMethod.Text)
 
         For Each it In VSTList
             If StrComp(it.Path, FilePath, CompareMethod.Text) = 0 Then Return it
