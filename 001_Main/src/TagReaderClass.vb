@@ -56,8 +56,6 @@ Public Class TagReaderClass
     Private Function GetTag(ByVal Tag As String) As String
         Dim gRetPtr As IntPtr = TAGS_Read(wStream, Tag)
         If gRetPtr = IntPtr.Zero Then Return ""
-        Dim pPtr As System.IntPtr = gRetPtr
-        Dim wRet As String = Runtime.InteropServices.Marshal.PtrToStringAnsi(pPtr)
-        Return wRet
+        Return Runtime.InteropServices.Marshal.PtrToStringAnsi(gRetPtr)
     End Function
 End Class
