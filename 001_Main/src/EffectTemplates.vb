@@ -156,13 +156,11 @@ retry:
     End Function
 
     Private Shared Sub SortChannelFX(ByVal chn As AudioChannel)
-        Dim fxlist As List(Of VSTFx) = chn.AudioEngineChannel.FXList
         ' Sorting in place under the channel lock keeps other holders of the lock from seeing a
         ' half-sorted list.
         chn.AudioEngineChannel.LockChannel()
         chn.AudioEngineChannel.FXList.Sort()
         chn.AudioEngineChannel.UnlockChannel()
-        fxlist = Nothing
     End Sub
 End Class
 
