@@ -555,7 +555,6 @@ Here:
 
     Private Sub EditToolStripMenuItem_DropDownOpening(ByVal sender As Object, ByVal e As EventArgs) Handles EditToolStripMenuItem.DropDownOpening
         pvSetDropDownMenuStatus(sender)
-        Dim tmpProject As ProjectClass = Project
 
     End Sub
 
