@@ -178,8 +178,7 @@ Public Class Project_VideoInfo
     Public Function Util_GetNearestSnapshotIndex(ByVal Sec As Double) As Integer
         ' Example: 7.4 s at a 2 s interval gives 3.7, which rounds to 4. Math.Round rounds halves
         ' to even, so 2.5 gives 2. The result is not clamped to TotalSnapshots.
-        Dim tmp As Double = Sec / wSnapshotsIntervalSecs
-        Return CInt(Math.Round(tmp))
+        Return CInt(Math.Round(Sec / wSnapshotsIntervalSecs))
     End Function
 
     Public Sub ClearCurrentVideo()
