@@ -183,8 +183,7 @@ Private Shared Function LoadCursorFromFile(ByVal lpFileName As String) As IntPtr
     Dim FinalData(ImageSize - 1) As Byte
     Marshal.Copy(BufferPtr, FinalData, 0, ImageSize)
     Marshal.FreeHGlobal(BufferPtr)
-    Dim mStr As New System.IO.MemoryStream(FinalData)
-    Return mStr
+    Return New System.IO.MemoryStream(FinalData)
   End Function
 
   ''' <summary>
@@ -267,8 +266,7 @@ Private Shared Function LoadCursorFromFile(ByVal lpFileName As String) As IntPtr
     Dim FinalData(ImageSize - 1) As Byte
     Marshal.Copy(BufferPtr, FinalData, 0, ImageSize)
     Marshal.FreeHGlobal(BufferPtr)
-    Dim mStr As New System.IO.MemoryStream(FinalData)
-    Return mStr
+    Return New System.IO.MemoryStream(FinalData)
   End Function
 
   ''' <summary>
