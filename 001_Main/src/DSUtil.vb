@@ -33,17 +33,13 @@ Public Class DSUtil
   ''' Activator.CreateInstance throws COMException if the class is not registered.
   ''' </summary>
   Public Shared Function CreateColorConverter_Filter() As DirectShowLib.IBaseFilter
-    Dim wIBaseFilt As DirectShowLib.IBaseFilter = Nothing
     Dim ClsidColour As New Guid(CLSID_Colour)
-    wIBaseFilt = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(ClsidColour)), DirectShowLib.IBaseFilter)
-    CreateColorConverter_Filter = wIBaseFilt
+    CreateColorConverter_Filter = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(ClsidColour)), DirectShowLib.IBaseFilter)
   End Function
 
   Public Shared Function CreateASFWriter_Filter() As DirectShowLib.IBaseFilter
-    Dim wIBaseFilt As DirectShowLib.IBaseFilter = Nothing
     Dim ClsidAsfWriter As New Guid(CLSID_WMAsfWriter)
-    wIBaseFilt = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(ClsidAsfWriter)), DirectShowLib.IBaseFilter)
-    CreateASFWriter_Filter = wIBaseFilt
+    CreateASFWriter_Filter = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(ClsidAsfWriter)), DirectShowLib.IBaseFilter)
   End Function
 
   Public Shared Sub PrintDMOInputTypes(ByVal wGuid As Guid)
