@@ -183,12 +183,6 @@ Public Class frmAddVideoFile
             hasVideo = True
         End If
 
-        Dim scrnWidth As Double
-        scrnWidth = 480 / iWidth
-
-        Dim scrnHeight As Double
-        scrnHeight = 160 / iWidth
-
         wnd.put_Width(DPI.ScaleX(160))
         wnd.put_Height(DPI.ScaleY(120))
         wnd.put_Left(DPI.ScaleX(290))
