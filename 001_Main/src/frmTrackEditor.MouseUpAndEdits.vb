@@ -107,7 +107,6 @@ Partial Public Class frmTrackEditor
 
                 Case MouseHandlingMode_Enum.SelectionBox
 
-                    Dim AddBeatN As Integer = ViewBeatPos - MouseDownBeatPos
                     Dim wAddY As Integer = MouseDownAddY - AddY
 
                     ' Both corners are turned into absolute positions by adding the scroll
