@@ -978,8 +978,6 @@ StartEngine:
     ''' disk and with the paths of open writers.
     ''' </summary>
     Private Function Util_GetRecordFileName(ByVal Chn As AudioChannel, ByVal audioPath As String, ByVal fileWriters As List(Of FileWriter)) As String
-        Dim RetFN As String
-
         Dim dtpos As DateTime = Date.Now
 
         Dim dt As String
@@ -1034,9 +1032,7 @@ StartEngine:
 
         End If
 
-        RetFN = audioPath & "\" & FN & FE
-
-        Return RetFN
+        Return audioPath & "\" & FN & FE
 
 
     End Function
