@@ -117,8 +117,7 @@ Partial Public Class frmMain
     Public Sub mnuOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOpen.Click
         ' The save-changes prompt comes before the file dialog, and Cancel there aborts before
         ' anything else happens.
-        Dim result As Microsoft.VisualBasic.MsgBoxResult = SaveFileManager.ShowSaveChangesDialog(Me.Project, True)
-        If result = MsgBoxResult.Cancel Then Exit Sub
+        If SaveFileManager.ShowSaveChangesDialog(Me.Project, True) = MsgBoxResult.Cancel Then Exit Sub
 
         Dim dResult As DialogResult = OpenFileDialog1.ShowDialog(Me)
         Dim filename As String = OpenFileDialog1.FileName
@@ -134,16 +133,14 @@ Partial Public Class frmMain
 
     Private Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click, mnuSave.Click
         If Project Is Nothing Then Exit Sub
-        Dim Successfull As Boolean = SaveFileManager.SaveProject(Project, False)
-        If Successfull = False Then
+        If SaveFileManager.SaveProject(Project, False) = False Then
             MsgBox("Error saving project", MsgBoxStyle.Exclamation, "Error")
             Exit Sub
         End If
     End Sub
 
     Private Sub NewToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NewToolStripMenuItem.Click
-        Dim Result As Microsoft.VisualBasic.MsgBoxResult = SaveFileManager.ShowSaveChangesDialog(Me.Project, True)
-        If Result = MsgBoxResult.Cancel Then Exit Sub
+        If SaveFileManager.ShowSaveChangesDialog(Me.Project, True) = MsgBoxResult.Cancel Then Exit Sub
 
         ShowNewProjectWindow("")
     End Sub
