@@ -1,4 +1,3 @@
-Imports AudioEngine.CSDSP.plugin
 Imports System.Windows.Forms
 Imports System
 
