@@ -16,7 +16,7 @@ Public Class FxSaturation
     Public Shared MinValues() As Single = New Single() {0, 0, -12}
     Public Shared MaxValues() As Single = New Single() {4, 0.5, 12}
 
-    Private frmAmpSimOBJ As frmSaturation
+    Private frmSaturationOBJ As frmSaturation
 
 #Region "Fields"
     ' Fields
@@ -86,10 +86,10 @@ Public Class FxSaturation
         ' The editor is created once and reused. FirstTime pushes the current values into it.
         If wEditorForm Is Nothing Then
             ' shows a form containing a VSTeditor
-            frmAmpSimOBJ = New frmSaturation
-            wEditorForm = frmAmpSimOBJ
+            frmSaturationOBJ = New frmSaturation
+            wEditorForm = frmSaturationOBJ
             wEditorForm.VST = Me
-            frmAmpSimOBJ.VSTSaturation = Me
+            frmSaturationOBJ.VSTSaturation = Me
 
             wEditorForm.FormBorderStyle = Windows.Forms.FormBorderStyle.FixedSingle
             wEditorForm.MaximizeBox = False
@@ -256,9 +256,9 @@ Public Class FxSaturation
     Public Overrides Function Free(ByVal TemporaryRelease As Boolean) As Boolean
         ' A temporary release keeps the editor open.
         If TemporaryRelease = False Then
-            If frmAmpSimOBJ IsNot Nothing Then
-                frmAmpSimOBJ.Close()
-                frmAmpSimOBJ = Nothing
+            If frmSaturationOBJ IsNot Nothing Then
+                frmSaturationOBJ.Close()
+                frmSaturationOBJ = Nothing
             End If
         End If
         Return Nothing
