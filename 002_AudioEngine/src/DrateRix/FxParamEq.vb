@@ -83,13 +83,13 @@ Public Class FxParamEq
 
     Private frmParamEqOBJ As frmParamEq
     Public Overrides Sub ShowEditor(ByVal Owner As System.Windows.Forms.IWin32Window, ByVal OwnerForm As System.Windows.Forms.Form)
-        Dim SkipUpdate As Boolean
+        Dim NewEditorCreated As Boolean
 
         If DisplayName = "" Then
 
         End If
 
-        SkipUpdate = False
+        NewEditorCreated = False
         ' The editor is built once and reused, so later calls only show it and bring it to the
         ' front.
         If wEditorForm Is Nothing Then
@@ -122,7 +122,7 @@ Public Class FxParamEq
 
             ' Only a newly created form needs its knobs filled. That waits until after Show so its
             ' Load handler has set the knob ranges.
-            SkipUpdate = True
+            NewEditorCreated = True
         End If
 
         If wEditorForm.Visible = False Then
@@ -135,7 +135,7 @@ Public Class FxParamEq
 
         wEditorForm.BringToFront()
 
-        If SkipUpdate = True Then
+        If NewEditorCreated = True Then
             UpdateControls()
         End If
     End Sub
