@@ -1,7 +1,7 @@
 Partial Public Class frmVoiceRemoval
     Inherits AudioEngine.frmVSTHolder
 
-    Public WithEvents VSTParamEq As AudioEngine.DrateRix.FxVoiceRemoval
+    Public WithEvents VSTVoiceRemoval As AudioEngine.DrateRix.FxVoiceRemoval
     Dim Loaded As Boolean
     Private WithEvents RemovalCtrl As New GUIControls.GFPotParameter("Removal", "", 32, 32)
 
@@ -40,14 +40,14 @@ Partial Public Class frmVoiceRemoval
     ''' <summary>
     ''' Shows the effect's parameter 0 whenever the effect reports a change.
     ''' </summary>
-    Private Sub VSTVoiceRemoval_evUpdateControls() Handles VSTParamEq.evUpdateControls
+    Private Sub VSTVoiceRemoval_evUpdateControls() Handles VSTVoiceRemoval.evUpdateControls
         If Loaded = True Then
-            RemovalCtrl.CurValue = VSTParamEq.Program_GetParamValue(0)
+            RemovalCtrl.CurValue = VSTVoiceRemoval.Program_GetParamValue(0)
             GfControlContainer1.Refresh()
         End If
     End Sub
 
     Private Sub RemovalCtrl_ValueChanged(ByVal Sender As System.Object, ByVal NewValue As System.Single) Handles RemovalCtrl.ValueChanged
-        VSTParamEq.Program_SetParameter(0, NewValue)
+        VSTVoiceRemoval.Program_SetParameter(0, NewValue)
     End Sub
 End Class

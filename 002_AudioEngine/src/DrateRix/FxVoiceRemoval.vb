@@ -76,7 +76,7 @@ Public Class FxVoiceRemoval
             WEditorForm = frmVoiceRemovalOBJ
             wEditorForm.VST = Me
 
-            frmVoiceRemovalOBJ.VSTParamEq = Me
+            frmVoiceRemovalOBJ.VSTVoiceRemoval = Me
             wEditorForm.FormBorderStyle = FormBorderStyle.FixedSingle
             wEditorForm.MaximizeBox = False
 
