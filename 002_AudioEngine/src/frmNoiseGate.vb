@@ -111,7 +111,7 @@ Public Class frmNoiseGate
 
     End Sub
 
-    Private Sub VSTCompressor_evUpdateControls() Handles VSTNoiseGate.evUpdateControls
+    Private Sub VSTNoiseGate_evUpdateControls() Handles VSTNoiseGate.evUpdateControls
         If Not Me.Loaded Then Exit Sub
 
         AttackCtrl.CurValue = Me.VSTNoiseGate.Program_GetDeNormalizedParamValue(0)

@@ -66,7 +66,7 @@ Public Class frmSaturation
         VSTSaturation.Program_SetDeNormalizedParameter(0, NewValue)
     End Sub
 
-    Private Sub QCtrl_ValueChanged(ByVal Sender As Object, ByVal NewValue As Single) Handles HarmonicsCtrl.ValueChanged
+    Private Sub HarmonicsCtrl_ValueChanged(ByVal Sender As Object, ByVal NewValue As Single) Handles HarmonicsCtrl.ValueChanged
         VSTSaturation.Program_SetDeNormalizedParameter(1, NewValue)
     End Sub
 
