@@ -171,8 +171,8 @@ Public Class AE_WDM
         BASS_RecordSetDevice(DeviceIndex)
         If (BASS_RecordInit(DeviceIndex)) Then
             ' start recording
-            Dim asfds As Integer = BASS_RecordStart(WDM_SampleFreq, 2, 256, Nothing, Nothing)
-            BASS_ChannelPlay(asfds, 0)
+            Dim RecordChannel As Integer = BASS_RecordStart(WDM_SampleFreq, 2, 256, Nothing, Nothing)
+            BASS_ChannelPlay(RecordChannel, 0)
             System.Threading.Thread.Sleep(2)
             Dim t As Integer = System.Environment.TickCount
             ' verify that data is being captured
@@ -180,11 +180,11 @@ Public Class AE_WDM
             Do
 
                 ' A length of 0 asks how many bytes are buffered without reading any.
-                DummyBuffer = BASS_ChannelGetData(asfds, 0, 0)
+                DummyBuffer = BASS_ChannelGetData(RecordChannel, 0, 0)
             Loop While DummyBuffer = 0
 
             util_GetDeviceLatency = System.Environment.TickCount - t
-            BASS_ChannelStop(asfds)
+            BASS_ChannelStop(RecordChannel)
             BASS_RecordFree()
         End If
 
