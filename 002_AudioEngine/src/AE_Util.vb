@@ -47,15 +47,15 @@ Public Class AE_Util
     ''' Nothing when no device matches.
     ''' </summary>
     Public Shared Function GetDeviceFromID(ByVal ID As Long) As DeviceID
-        For Each as8 As DeviceID In AE.ASIOInputs
-            If as8.ID = ID Then
-                Return as8
+        For Each Device As DeviceID In AE.ASIOInputs
+            If Device.ID = ID Then
+                Return Device
             End If
         Next
 
-        For Each as8 As DeviceID In AE.ASIOOutputs
-            If as8.ID = ID Then
-                Return as8
+        For Each Device As DeviceID In AE.ASIOOutputs
+            If Device.ID = ID Then
+                Return Device
             End If
         Next
         Return Nothing

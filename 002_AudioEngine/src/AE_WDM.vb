@@ -87,26 +87,26 @@ Public Class AE_WDM
 
 
         ''=============
-        Dim as8 As New DeviceID
-        as8.WDM_DeviceIndex = DeviceN
-        as8.WDM_ChannelNumber = 0
-        as8.Name = "Output L"
-        as8.ASIO_SampleType = ASIO.ASIOSampleType.ASIOSTInt16LSB
-        as8.AsioOutputOBJ = New ASIOReferenceCounter
+        Dim OutputDevice As New DeviceID
+        OutputDevice.WDM_DeviceIndex = DeviceN
+        OutputDevice.WDM_ChannelNumber = 0
+        OutputDevice.Name = "Output L"
+        OutputDevice.ASIO_SampleType = ASIO.ASIOSampleType.ASIOSTInt16LSB
+        OutputDevice.AsioOutputOBJ = New ASIOReferenceCounter
         ' 22051 elements hold both buffer halves only while ASIO_BufferSize is at most 11025.
-        as8.WDM_BufferArrayINT16 = New Short(22050) {}
+        OutputDevice.WDM_BufferArrayINT16 = New Short(22050) {}
 
-        AE.ASIOOutputs.Add(as8)
+        AE.ASIOOutputs.Add(OutputDevice)
         '===========================================
-        as8 = as8.Clone
-        as8.WDM_ChannelNumber = 1
-        as8.Name = "Output R"
+        OutputDevice = OutputDevice.Clone
+        OutputDevice.WDM_ChannelNumber = 1
+        OutputDevice.Name = "Output R"
         ' The clone gets its own counter and buffer, so the right channel shares neither with the
         ' left.
-        as8.AsioOutputOBJ = New ASIOReferenceCounter
-        as8.WDM_BufferArrayINT16 = New Short(22050) {}
+        OutputDevice.AsioOutputOBJ = New ASIOReferenceCounter
+        OutputDevice.WDM_BufferArrayINT16 = New Short(22050) {}
 
-        AE.ASIOOutputs.Add(as8)
+        AE.ASIOOutputs.Add(OutputDevice)
         '================================================
 
         ''====================
@@ -123,24 +123,24 @@ Public Class AE_WDM
             Dim DeviceName As String = Marshal.PtrToStringAnsi(di.name)
 
             ''====================
-            Dim as8I As New DeviceID
-            as8I.WDM_RecordLatencyMS = latency
-            as8I.isInput = True
-            as8I.Name = DeviceName & " LEFT"
-            as8I.WDM_DeviceIndex = deviceNumber
-            as8I.WDM_ChannelNumber = 0
-            as8I.ASIO_SampleType = ASIO.ASIOSampleType.ASIOSTFloat32LSB
-            as8I.AsioInputOBJ = New ASIOReferenceCounter
-            as8I.WDM_BufferArrayFLOAT = New Single(22050) {}
-            AE.ASIOInputs.Add(as8I)
+            Dim InputDevice As New DeviceID
+            InputDevice.WDM_RecordLatencyMS = latency
+            InputDevice.isInput = True
+            InputDevice.Name = DeviceName & " LEFT"
+            InputDevice.WDM_DeviceIndex = deviceNumber
+            InputDevice.WDM_ChannelNumber = 0
+            InputDevice.ASIO_SampleType = ASIO.ASIOSampleType.ASIOSTFloat32LSB
+            InputDevice.AsioInputOBJ = New ASIOReferenceCounter
+            InputDevice.WDM_BufferArrayFLOAT = New Single(22050) {}
+            AE.ASIOInputs.Add(InputDevice)
             '=========================
-            as8I = as8I.Clone
-            as8I.WDM_RecordLatencyMS = latency
-            as8I.Name = DeviceName & " RIGHT"
-            as8I.WDM_ChannelNumber = 1
-            as8I.AsioInputOBJ = New ASIOReferenceCounter
-            as8I.WDM_BufferArrayFLOAT = New Single(22050) {}
-            AE.ASIOInputs.Add(as8I)
+            InputDevice = InputDevice.Clone
+            InputDevice.WDM_RecordLatencyMS = latency
+            InputDevice.Name = DeviceName & " RIGHT"
+            InputDevice.WDM_ChannelNumber = 1
+            InputDevice.AsioInputOBJ = New ASIOReferenceCounter
+            InputDevice.WDM_BufferArrayFLOAT = New Single(22050) {}
+            AE.ASIOInputs.Add(InputDevice)
 
             deviceNumber = deviceNumber + 1
         Loop
