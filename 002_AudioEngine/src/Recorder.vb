@@ -126,18 +126,18 @@ Public Class Recorder
 
     Private Sub utilConvertFloatBufferToShort(ByRef InputBuffer() As Single, ByRef OutputBuffer() As Short, ByVal TotalSamples As Integer)
         For i = 0 To TotalSamples
-            Dim yyy As Single
-            yyy = InputBuffer(i)
-            If yyy > 1.0 Then
-                yyy = 1.0
-            ElseIf yyy < -1.0 Then
-                yyy = -1.0
+            Dim Sample As Single
+            Sample = InputBuffer(i)
+            If Sample > 1.0 Then
+                Sample = 1.0
+            ElseIf Sample < -1.0 Then
+                Sample = -1.0
             End If
-            If Double.IsInfinity(yyy) Then
-                yyy = 0
+            If Double.IsInfinity(Sample) Then
+                Sample = 0
             End If
             ' Scales by 32767. For example, 0.5 gives 16383.5, which CShort rounds to 16384.
-            OutputBuffer(i) = CShort(yyy * Short.MaxValue)
+            OutputBuffer(i) = CShort(Sample * Short.MaxValue)
         Next
     End Sub
 
