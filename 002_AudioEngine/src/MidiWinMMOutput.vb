@@ -244,8 +244,8 @@ Public Class MidiWinMMOutput
 
     Public Sub MidiAllNotesOff()
         ' Sends the same controller as TEST_MidiMuteChannel to channels 0-15, status &HB0-&HBF.
-        For indie As Integer = 0 To 15
-            MidiStatusByte = &HB0 + indie
+        For Channel As Integer = 0 To 15
+            MidiStatusByte = &HB0 + Channel
             MidiDataByte2 = 0
             MidiDataByte1 = &H78
             pvSendMidiMsg()
