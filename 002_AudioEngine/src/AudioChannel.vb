@@ -159,22 +159,22 @@ Public Class AudioChannel
                 Return AverageLevel_PrevL
             End If
 
-            Dim wten_decimal As Double
+            Dim wMaxLevel As Double
 
             Dim wReadElements As Integer = AverageLevel_Counter
             If wReadElements > AverageLevel_BitMask Then wReadElements = AverageLevel_BitMask
 
-            wten_decimal = 0.00001
+            wMaxLevel = 0.00001
             ' The result is the highest per-buffer average of the last 16 buffers, never below
             ' 0.00001.
             For count As Integer = 0 To wReadElements
-                If wAverageLevel_Left(count) > wten_decimal Then
+                If wAverageLevel_Left(count) > wMaxLevel Then
                     'Level will be higher than previous readings (Must increase it)
-                    wten_decimal = wAverageLevel_Left(count)
+                    wMaxLevel = wAverageLevel_Left(count)
                 End If
             Next
-            AverageLevel_PrevL = wten_decimal
-            Return wten_decimal
+            AverageLevel_PrevL = wMaxLevel
+            Return wMaxLevel
         End Get
     End Property
     Public ReadOnly Property AverageLevel_Right As Double
@@ -182,20 +182,20 @@ Public Class AudioChannel
             If AverageLevel_Counter = -1 Then
                 Return AverageLevel_PrevR
             Else
-                Dim wten_decimal As Double
+                Dim wMaxLevel As Double
 
                 Dim wReadElements As Integer = AverageLevel_Counter
                 If wReadElements > AverageLevel_BitMask Then wReadElements = AverageLevel_BitMask
 
-                wten_decimal = 0.00001
+                wMaxLevel = 0.00001
                 For count As Integer = 0 To wReadElements
-                    If wAverageLevel_Right(count) > wten_decimal Then
+                    If wAverageLevel_Right(count) > wMaxLevel Then
                         'Level will be higher than previous readings (Must increase it)
-                        wten_decimal = wAverageLevel_Right(count)
+                        wMaxLevel = wAverageLevel_Right(count)
                     End If
                 Next
-                AverageLevel_PrevR = wten_decimal
-                Return wten_decimal
+                AverageLevel_PrevR = wMaxLevel
+                Return wMaxLevel
             End If
         End Get
     End Property
