@@ -324,9 +324,9 @@ Public Class AudioEventsData
         Next
         'Read the audio of the events to play And check For events that ended (Index>EndSampleN)
         Dim RemoveEventsMarked As Boolean = False
-        ' e1 turns true after the first clip writes into Buffer, so that clip overwrites stale
+        ' DataAdded turns true after the first clip writes into Buffer, so that clip overwrites stale
         ' data and every later clip is mixed on top of it.
-        Dim e1 As Boolean = False
+        Dim DataAdded As Boolean = False
         For Each EvObj1 In Me.ActiveEvents
             Dim EvObj As ActiveEventClass = EvObj1
             With EvObj
@@ -340,8 +340,8 @@ Public Class AudioEventsData
                                 'YES
                                 DoFadeOut(.ConnectorOBJ.Buffer, ReadToEndLenght, 1 - (CurIndex - .FadeOutStartSample) * .FadeOutAddFactor, .FadeOutAddFactor)
                             End If
-                            AddAudioDataToBuffer(.ConnectorOBJ.Buffer, ReadToEndLenght, Not e1, 0, .GainFactor)
-                            e1 = True
+                            AddAudioDataToBuffer(.ConnectorOBJ.Buffer, ReadToEndLenght, Not DataAdded, 0, .GainFactor)
+                            DataAdded = True
                         End If
                     End If
                     ' The clip is only marked here, because removing it from ActiveEvents inside
@@ -370,8 +370,8 @@ Public Class AudioEventsData
                     If CurPos >= .FadeOutStartSample Then
                         DoFadeOut(.ConnectorOBJ.Buffer, RequestedSamples2, 1 - (CurPos + FixFadeIn - .FadeOutStartSample) * .FadeOutAddFactor, .FadeOutAddFactor)
                     End If
-                    AddAudioDataToBuffer(.ConnectorOBJ.Buffer, RequestedSamples2, Not e1, CurStart1, .GainFactor)
-                    e1 = True
+                    AddAudioDataToBuffer(.ConnectorOBJ.Buffer, RequestedSamples2, Not DataAdded, CurStart1, .GainFactor)
+                    DataAdded = True
                 End If
             End With
 NextEvent:
@@ -389,7 +389,7 @@ NextEvent:
                 RemoveEventsMarked = False
             End If
         End While
-        If e1 Then
+        If DataAdded Then
             Me.BufferEmpty = False
             Return RequestDataResult.Valid
         Else
