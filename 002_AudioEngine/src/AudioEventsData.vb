@@ -182,17 +182,17 @@ Public Class AudioEventsData
                 ' -72000, so timeline sample 96000 reads file sample 24000.
                 .SubSampleN = -(WaveStartSample - DstEventStartSampleN)
                 .EndSampleN = MS_to_Samples(SrcEvent.EndSampleMS)
-                Dim MSFadeIN_Length As Long = MS_to_Samples(SrcEvent.FadeIN_LengthMS)
-                Dim MSFadeOUT_Length As Long = MS_to_Samples(SrcEvent.FadeOUT_LengthMS)
-                If MSFadeIN_Length > 0 Then
-                    .FadeInEndSample = DstEventStartSampleN + MSFadeIN_Length
+                Dim FadeInLengthSamples As Long = MS_to_Samples(SrcEvent.FadeIN_LengthMS)
+                Dim FadeOutLengthSamples As Long = MS_to_Samples(SrcEvent.FadeOUT_LengthMS)
+                If FadeInLengthSamples > 0 Then
+                    .FadeInEndSample = DstEventStartSampleN + FadeInLengthSamples
                 Else
                     ' -1 disables the fade-in through the FadeInEndSample > 0 check.
                     .FadeInEndSample = -1
                 End If
-                If MSFadeOUT_Length > 0 Then
-                    .FadeOutStartSample = .EndSampleN - MSFadeOUT_Length
-                    .FadeOutAddFactor = 1 / MSFadeOUT_Length
+                If FadeOutLengthSamples > 0 Then
+                    .FadeOutStartSample = .EndSampleN - FadeOutLengthSamples
+                    .FadeOutAddFactor = 1 / FadeOutLengthSamples
                 Else
                     ' Without a fade-out, the start lies past EndSampleN, so the fade-out checks
                     ' do not hold while the clip is inside its range. The zero step would keep the
@@ -201,10 +201,10 @@ Public Class AudioEventsData
                     .FadeOutAddFactor = 0
                 End If
                 .WaveStartSample = DstEventStartSampleN
-                If MSFadeIN_Length > 0 Then
+                If FadeInLengthSamples > 0 Then
                     ' This step raises the gain from 0 to 1 across the fade. Example: a 10 ms fade
                     ' at 48000 Hz spans 480 samples, so the step is 1/480.
-                    .FadeInAddFactor = 1 / MSFadeIN_Length
+                    .FadeInAddFactor = 1 / FadeInLengthSamples
                 Else
                     .FadeInAddFactor = 0
                 End If
