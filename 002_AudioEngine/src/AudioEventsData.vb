@@ -468,13 +468,13 @@ NextEvent:
         Return Nothing
     End Function
     ''' <summary>
-    ''' wChannelLength is the beat where the latest clip ends. EventEndSample holds milliseconds
+    ''' wChannelLength is the beat where the latest clip ends. EventEndMS holds milliseconds
     ''' (start in ms plus LengthMS) until it is converted to samples and then beats.
     ''' wMaxEventLengthID records the longest clip's ID.
     ''' </summary>
     Private Sub CalculateMaxEventLength()
         Dim EventLength As Long = 0
-        Dim EventEndSample As Long = 0
+        Dim EventEndMS As Long = 0
         Dim CurStartSample As Integer
         For Each E In EventsList
             If E.LengthMS > EventLength Then
@@ -482,11 +482,11 @@ NextEvent:
                 wMaxEventLengthID = E.ID
             End If
             Dim EventStartSampleMS As Double = Me.MidiClock.GetSample_From_BeatN(E.BeatPos, CurStartSample) / AE.SampleRate * 1000
-            If (E.LengthMS + EventStartSampleMS) > EventEndSample Then
-                EventEndSample = (E.LengthMS + EventStartSampleMS)
+            If (E.LengthMS + EventStartSampleMS) > EventEndMS Then
+                EventEndMS = (E.LengthMS + EventStartSampleMS)
             End If
         Next
-        wChannelLength = Me.MidiClock.GetBeatN_From_Sample(EventEndSample * AE.SampleRate / 1000)
+        wChannelLength = Me.MidiClock.GetBeatN_From_Sample(EventEndMS * AE.SampleRate / 1000)
     End Sub
     Public ReadOnly Property MaxEventLength() As Double Implements iEventsCommonFunctions.MaxEventLength
         Get
