@@ -475,13 +475,13 @@ NextEvent:
     Private Sub CalculateMaxEventLength()
         Dim EventLength As Long = 0
         Dim EventEndMS As Long = 0
-        Dim CurStartSample As Integer
+        Dim TempoMapI As Integer
         For Each E In EventsList
             If E.LengthMS > EventLength Then
                 EventLength = E.LengthMS
                 wMaxEventLengthID = E.ID
             End If
-            Dim EventStartSampleMS As Double = Me.MidiClock.GetSample_From_BeatN(E.BeatPos, CurStartSample) / AE.SampleRate * 1000
+            Dim EventStartSampleMS As Double = Me.MidiClock.GetSample_From_BeatN(E.BeatPos, TempoMapI) / AE.SampleRate * 1000
             If (E.LengthMS + EventStartSampleMS) > EventEndMS Then
                 EventEndMS = (E.LengthMS + EventStartSampleMS)
             End If
