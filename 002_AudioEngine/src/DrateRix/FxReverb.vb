@@ -429,8 +429,8 @@ Namespace DrateRix
             Dim AP3rd_DelayOutL As Single
             Dim AP3rd_DelayOutR As Single
             ' Mix 0.1 gives 10% reverb and 90% dry signal.
-            Dim LeftIsOutput As Double = Mix
-            Dim LeftIsDry As Double = (1 - LeftIsOutput)
+            Dim WetMix As Double = Mix
+            Dim DryMix As Double = (1 - WetMix)
             Dim R_DelayBufferInterval As Integer
             Dim F_AP1_DelLeftOut As Single
             Dim F_AP1_DelRightOut As Single
@@ -557,8 +557,8 @@ Namespace DrateRix
                 ReverbBufferWriteI = (ReverbBufferWriteI - 1) And IndexMask
 
                 'add the stuff to the Output-buffer
-                Buffer(i3) = (ReverbLeft * LeftIsOutput) + InBuf.Buffer(i3) * LeftIsDry
-                Buffer(i4) = (ReverbRight * LeftIsOutput) + InBuf.Buffer(i4) * LeftIsDry
+                Buffer(i3) = (ReverbLeft * WetMix) + InBuf.Buffer(i3) * DryMix
+                Buffer(i4) = (ReverbRight * WetMix) + InBuf.Buffer(i4) * DryMix
             Next
             InBuf = Nothing
         End Function
