@@ -231,14 +231,14 @@ Namespace DrateRix
 
             ' Step between taps in dB: starting at -3 dB, each tap is 60 / 23, about 2.61 dB,
             ' quieter than the one before.
-            Dim DelayOffsetMS As Double = -(60 / (MaxDelays - 1))
+            Dim TapStep_dB As Double = -(60 / (MaxDelays - 1))
             Dim CurOffset As Double = -3 'in dB
             Dim i As Integer
             For i = 0 To MaxDelays
                 ' Treats 6 dB as a factor of 2. Tap 0: 2^(-0.5) is about 0.707; tap 23 at -63 dB
                 ' is about 0.00069.
                 DelayAttenuationFactor(i) = 2 ^ (CurOffset / 6)
-                CurOffset += DelayOffsetMS
+                CurOffset += TapStep_dB
             Next
 
             ' Must stay after wSampleRate and Info are set: each call rebuilds the delay buffers
