@@ -141,7 +141,7 @@ Public Class FxVoiceRemoval
         With InputObj
 
             Dim SamplePosition As Integer
-            Dim RX, LX, R, L As Single
+            Dim RX, LX, SideSignal, MidSignal As Single
             For SamplePosition = 0 To len
                 ' The input is planar, with left at 0..n-1 and right at n..2n-1. It must hold 2 ×
                 ' RequestedSamples values.
@@ -151,11 +151,11 @@ Public Class FxVoiceRemoval
                 ' Example: LX = 0.6 and RX = 0.2 give mid 0.4 and side 0.2. With a factor of 1.8
                 ' the outputs are 0.76 and 0.04. A signal that is purely centre has zero side and
                 ' passes unchanged.
-                L = (LX + RX) / 2.0
-                R = (LX - RX) / 2.0 'Remove the center
+                MidSignal = (LX + RX) / 2.0
+                SideSignal = (LX - RX) / 2.0 'Remove the center
 
-                Buffer(SamplePosition) = L + R * removal
-                Buffer(SamplePosition + RequestedSamples) = L - R * removal
+                Buffer(SamplePosition) = MidSignal + SideSignal * removal
+                Buffer(SamplePosition + RequestedSamples) = MidSignal - SideSignal * removal
             Next
         End With
 
