@@ -81,7 +81,7 @@ Public Class FxDelay
     Public Overrides Sub ShowEditor(ByVal Owner As System.Windows.Forms.IWin32Window, ByVal OwnerForm As System.Windows.Forms.Form)
         If Me.DisplayName = "" Then
         End If
-        Dim UpdateControls As Boolean = False
+        Dim NewEditorCreated As Boolean = False
         If Me.wEditorForm Is Nothing Then
             Me.frmDelayOBJ = New frmDelay()
             Me.wEditorForm = frmDelayOBJ
@@ -109,7 +109,7 @@ Public Class FxDelay
             If Me.Bypass = True Then
                 Me.wEditorForm.btnBypass.Checked = True
             End If
-            UpdateControls = True
+            NewEditorCreated = True
         End If
 
         If Me.wEditorForm.Visible = False Then
@@ -123,7 +123,7 @@ Public Class FxDelay
 
         ' Controls are refreshed only when the form was just created, so a new form shows the
         ' current values.
-        If UpdateControls = True Then
+        If NewEditorCreated = True Then
             Me.UpdateControls()
         End If
     End Sub
