@@ -166,13 +166,13 @@ Public Class FxDelay
                 Me.FeedbackFactor_R = Me.FeedbackFactor_L
             End If
 
-            Dim we As Integer
-            we = IIf(Me.DelayAddPosition_L > Me.DelayAddPosition_R, Me.DelayAddPosition_L, Me.DelayAddPosition_R)
+            Dim MaxDelaySamples As Integer
+            MaxDelaySamples = IIf(Me.DelayAddPosition_L > Me.DelayAddPosition_R, Me.DelayAddPosition_L, Me.DelayAddPosition_R)
             ' Rounds up to a power-of-two buffer that holds the longest delay, so indexes can wrap
             ' with And instead of a modulo. Assigning to Integer rounds the logarithm, yet the
             ' result always exceeds the delay. For example, 5292 samples gives log2 12.37, plus 1
             ' rounds to 13, so the upper bound is 2^13 - 1 = 8191 and each array has 8192 slots.
-            Dim NewBufferSize As Integer = Math.Log(we, 2) + 1
+            Dim NewBufferSize As Integer = Math.Log(MaxDelaySamples, 2) + 1
             NewBufferSize = (2 ^ NewBufferSize) - 1
             If Me.DelayBufferL Is Nothing Then
                 OldUB = -1
