@@ -242,13 +242,13 @@ Public Class FxChorus
         wBufferSize = BufferSize_Samples
         wSampleRate = EngineSampleRate
 
-        Dim numChans As Integer
+        Dim TotalSamples As Integer
         ' Room for at least two channels. For example, 512 samples × 2 = 1024, and ReDim's upper
         ' bound adds one element.
-        numChans = BufferSize_Samples * Me.Info.numOutputs
-        If Me.Info.numOutputs < 2 Then numChans = BufferSize_Samples * 2
+        TotalSamples = BufferSize_Samples * Me.Info.numOutputs
+        If Me.Info.numOutputs < 2 Then TotalSamples = BufferSize_Samples * 2
 
-        ReDim Buffer(numChans)
+        ReDim Buffer(TotalSamples)
 
         If Me.workMode = VSTFx.workMode_Enum.RequestData Then
             If (InitNextChildObj Or Me.InitializeInputs) Then

@@ -133,13 +133,13 @@ Namespace DrateRix
 
             ' The buffer holds two channel blocks, each BufferSize_Samples long: left first, then
             ' right. It is sized for at least two channels even when numOutputs is lower.
-            Dim IOChannels As Integer = BufferSize_Samples * Me.Info.numOutputs
+            Dim TotalSamples As Integer = BufferSize_Samples * Me.Info.numOutputs
 
             If Me.Info.numOutputs < 2 Then
-                IOChannels = BufferSize_Samples * 2
+                TotalSamples = BufferSize_Samples * 2
             End If
 
-            ReDim Me.Buffer(IOChannels)
+            ReDim Me.Buffer(TotalSamples)
 
             ' Only pull mode initializes the upstream chain. The side-chain input is optional and
             ' is started only after InputObj succeeds.
