@@ -259,7 +259,7 @@ Public Class FxBandTest
     WindowFixedSize = CInt(AE.SampleRate / 40)
 
 
-    Dim BandWidth As Integer = BufferSize_Samples
+    Dim BandBufferSize As Integer = BufferSize_Samples
 
     Dim LastBufferIndex As Integer = Buffer.Length - 1
 
@@ -271,7 +271,7 @@ Public Class FxBandTest
     ' Notes 40 to 100 inclusive give 61 bands, from about 82.4 Hz to about 2637.0 Hz; the list
     ' grows past its initial capacity of 60.
     For CurNote = 40 To 100
-      Bands.Add(New BandBufferClass(BandWidth, Math.Round(util_Get_MidiNoteFreq440(CurNote), 1)))
+      Bands.Add(New BandBufferClass(BandBufferSize, Math.Round(util_Get_MidiNoteFreq440(CurNote), 1)))
       With Bands.Last
         ' A Q of 100 gives a bandwidth of about Freq / Q, e.g. about 4.4 Hz at 440 Hz.
         .BandPassOBJ.Q = CurQ
