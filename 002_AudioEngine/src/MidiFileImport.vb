@@ -226,22 +226,22 @@ Public Class MidiFileImport
 
         Dim DeltaTicks As Integer = Get_VariableLength_Value(Data, CurBytepos)
         ' Delta times are relative to the previous event. With PPQN 480, 240 ticks add 0.5 beat.
-        Dim DeltaBeatN As Double = PrevBeatN + (DeltaTicks / PPQN)
+        Dim EventBeatN As Double = PrevBeatN + (DeltaTicks / PPQN)
 
-        PrevBeatN = DeltaBeatN
+        PrevBeatN = EventBeatN
 
         If Data(CurBytepos) = &HFF Then
             CurBytepos += 1
-            Return ProcessMetaEvent(Data, CurBytepos, DeltaBeatN)
+            Return ProcessMetaEvent(Data, CurBytepos, EventBeatN)
         Else
 
             'Get StatusByte or reuse the previous if it's not given
             If Data(CurBytepos) And &H80 Then
                 PrevStatusByte = Data(CurBytepos)
                 CurBytepos += 1
-                Return ProcessEvent(Data, CurBytepos, DeltaBeatN, PrevStatusByte)
+                Return ProcessEvent(Data, CurBytepos, EventBeatN, PrevStatusByte)
             Else
-                Return ProcessEvent(Data, CurBytepos, DeltaBeatN, PrevStatusByte)
+                Return ProcessEvent(Data, CurBytepos, EventBeatN, PrevStatusByte)
             End If
         End If
     End Function
