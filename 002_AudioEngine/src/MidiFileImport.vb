@@ -258,7 +258,7 @@ Public Class MidiFileImport
         ' The high nibble picks the type. The full byte, including the channel nibble, is passed
         ' to MidiEvent.
         Dim StatType As MidiFileImport.StatusByte = StatusByte And &HF0
-        Dim SysExEvent As Integer
+        Dim SysExLength As Integer
 
         Select Case StatType
             Case _
@@ -279,8 +279,8 @@ Public Class MidiFileImport
             ' as length-prefixed data.
             Case MidiFileImport.StatusByte.SYSEX
                 'Read SYSEX length in bytes and skip
-                SysExEvent = Get_VariableLength_Value(data, CurBytepos)
-                CurBytepos += System.Math.Min(SysExEvent, data.Length - CurBytepos)
+                SysExLength = Get_VariableLength_Value(data, CurBytepos)
+                CurBytepos += System.Math.Min(SysExLength, data.Length - CurBytepos)
         End Select
 
         Return False
