@@ -291,9 +291,9 @@ Public Class MidiFileImport
     ''' </summary>
     Private Function ProcessMetaEvent(ByRef data() As Byte, ByRef CurBytepos As Integer, ByVal BeatN As Double) As Boolean
 
-        Dim AllEvents As MidiFile_Events
+        Dim MetaEventType As MidiFile_Events
         ' Type byte plus &HFF00 matches the MidiFile_Events values.
-        AllEvents = data(CurBytepos) + &HFF00
+        MetaEventType = data(CurBytepos) + &HFF00
         CurBytepos += 1
 
         Dim Length As Integer
@@ -305,7 +305,7 @@ Public Class MidiFileImport
         Dim newtimeSign As MidiEvent
         Dim newKeySign As MidiEvent
 
-        Select Case AllEvents
+        Select Case MetaEventType
             Case MidiFile_Events.Text
                 SkipLength = Get_VariableLength_Value(data, CurBytepos)
                 ' Text events from all tracks accumulate, one per line.
