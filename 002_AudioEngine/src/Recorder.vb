@@ -197,13 +197,13 @@ Public Class Recorder
 
     Public Sub StartRecording()
         'when recording starts, adjust the BytesToSkip on the FileWriters.
-        Dim BytesPerSample As Integer
+        Dim BytesPerFrame As Integer
         For Each fwriter In FileWriters
-            BytesPerSample = fwriter.BytesPerSample * fwriter.TotalChannels
+            BytesPerFrame = fwriter.BytesPerSample * fwriter.TotalChannels
             ' Rounds the skip down to whole frames, so writing always resumes on a frame boundary.
             ' For example, 10.5 samples of latency at 4 bytes per frame is 42 bytes, and 42 \ 4 *
             ' 4 gives 40.
-            fwriter.BytesToSkip = CInt((CLng((wLatencySamples + fwriter.InputDeviceLatencyMS * AE.SampleRate / 1000) * BytesPerSample) \ BytesPerSample) * BytesPerSample)
+            fwriter.BytesToSkip = CInt((CLng((wLatencySamples + fwriter.InputDeviceLatencyMS * AE.SampleRate / 1000) * BytesPerFrame) \ BytesPerFrame) * BytesPerFrame)
             fwriter.Start()
             fwriter.Enabled = True
         Next
