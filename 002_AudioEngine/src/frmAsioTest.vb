@@ -26,9 +26,9 @@ Public Class frmAsioTest
         If ASIO.ASIOInit(ClassIdGUID, Nothing) = True Then
 
             ' Get sizes
-            Dim thebuffersizes, currentBufferSize As Integer
+            Dim granularity, currentBufferSize As Integer
             Dim minSize, maxSize As Integer
-            If ASIO.ASIOGetBufferSize(ASIO.This, minSize, maxSize, currentBufferSize, thebuffersizes) = 0 Then
+            If ASIO.ASIOGetBufferSize(ASIO.This, minSize, maxSize, currentBufferSize, granularity) = 0 Then
                 wBufferSize = currentBufferSize
 
                 ' SampleRate
