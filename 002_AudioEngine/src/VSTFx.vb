@@ -926,11 +926,11 @@ Public Class VSTFx
             Const ChunkStr As String = "Chunk01"
             ' In binary mode FileGet reads as many characters as the string already holds, so it
             ' is pre-filled with a tag of the expected length.
-            Dim i2 As String = ChunkStr
+            Dim Header As String = ChunkStr
             FileOpen(n, FilePath, OpenMode.Binary, OpenAccess.Read)
-            FileGet(n, i2, 1)
+            FileGet(n, Header, 1)
 
-            If i2 <> ChunkStr Then
+            If Header <> ChunkStr Then
                 FileClose(n)
                 Return False
             End If
