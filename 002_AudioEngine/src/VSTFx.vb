@@ -253,10 +253,10 @@ Public Class VSTFx
     Private Function Dispatcher_ToString(ByVal OpCode As Integer, ByVal Index As Integer, ByVal value As Integer, ByRef Str As String, ByVal opt As Single) As Integer
         ' A 512-byte scratch buffer receives the plug-in's null-terminated ANSI text and is freed
         ' after the copy.
-        Dim ResukltPtr As IntPtr = Marshal.AllocHGlobal(512)
-        Dim res As Integer = CInt(Dispatcher(AEffectPTR, OpCode, Index, CType(value, IntPtr), ResukltPtr, opt))
-        Str = Marshal.PtrToStringAnsi(ResukltPtr)
-        Marshal.FreeHGlobal(ResukltPtr)
+        Dim ResultPtr As IntPtr = Marshal.AllocHGlobal(512)
+        Dim res As Integer = CInt(Dispatcher(AEffectPTR, OpCode, Index, CType(value, IntPtr), ResultPtr, opt))
+        Str = Marshal.PtrToStringAnsi(ResultPtr)
+        Marshal.FreeHGlobal(ResultPtr)
         Return res
     End Function
 
