@@ -142,7 +142,7 @@ Public Class InternalConnector
         '*************************************
         'APPLY TRIM AND PAN AUTOMATION
         '*************************************
-        Dim inputValue As Double
+        Dim TrimFactor As Double
         Dim InBuffer() As Single = InputObj.Buffer
 
 
@@ -152,8 +152,8 @@ Public Class InternalConnector
         If TotalChannels = 1 Then
             ' The right channel of the planar input starts at this offset.
             Dim step1 As Integer = RequestedSamples
-            inputValue = TrimAuto(0)
-            ' Cleared after moving into inputValue so the loop's first addition does not count
+            TrimFactor = TrimAuto(0)
+            ' Cleared after moving into TrimFactor so the loop's first addition does not count
             ' the start gain twice.
             TrimAuto(0) = 0
 
@@ -162,16 +162,16 @@ Public Class InternalConnector
                 ' reach 2.
                 For n As Integer = 0 To RequestedSamples - 1
                     'IF TRIM AUTOMATION PRESENT
-                    inputValue += TrimAuto(n)
+                    TrimFactor += TrimAuto(n)
                     'AUDIO PROCESS STEREO TO MONO
-                    Buffer(n) = CSng((InBuffer(n) + InBuffer(n + step1)) * inputValue)
+                    Buffer(n) = CSng((InBuffer(n) + InBuffer(n + step1)) * TrimFactor)
                 Next
             Else
                 For n As Integer = 0 To RequestedSamples - 1
                     'IF TRIM AUTOMATION PRESENT
-                    inputValue += TrimAuto(n)
+                    TrimFactor += TrimAuto(n)
                     'AUDIO PROCESS MONO TO MONO
-                    Buffer(n) = CSng(InBuffer(n) * inputValue)
+                    Buffer(n) = CSng(InBuffer(n) * TrimFactor)
                 Next
             End If
 
@@ -185,7 +185,7 @@ Public Class InternalConnector
             End If
 
             'IF TRIM AUTOMATION NOT PRESENT - APPLY TO FIRST ELEMENT
-            inputValue = TrimAuto(0)
+            TrimFactor = TrimAuto(0)
             ' The gain at sample n is element 0 plus the increments up to n, kept separately
             ' for trim and for each pan side.
             LeftA = PanAuto(0)
@@ -196,14 +196,14 @@ Public Class InternalConnector
 
             For n As Integer = 0 To RequestedSamples - 1
                 'IF TRIM AUTOMATION PRESENT
-                inputValue += TrimAuto(n)
+                TrimFactor += TrimAuto(n)
                 'IF PAN  AUTOMATION PRESENT
                 LeftA += PanAuto(n)
                 RightA += PanAuto(n + step1)
                 'COPY L TO L
-                Buffer(n) = CSng(InBuffer(n) * inputValue * LeftA)
+                Buffer(n) = CSng(InBuffer(n) * TrimFactor * LeftA)
                 'COPY R TO R
-                Buffer(n + step1) = CSng(InBuffer(n + step2) * inputValue * RightA)
+                Buffer(n + step1) = CSng(InBuffer(n + step2) * TrimFactor * RightA)
             Next
 
         End If
