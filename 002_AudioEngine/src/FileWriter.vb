@@ -301,18 +301,18 @@ Public Class FileWriter
     ''' indexes 0..4 step by 0.2, giving 0, 0.2, 0.4, 0.6, 0.8.
     ''' </summary>
     Private Sub Util_FillBuffer(ByVal buffer() As Single, ByVal StartIndex As Integer, ByVal EndIndex As Integer, ByVal FillValue As Single)
-        Dim MaxScan As Double
+        Dim RampValue As Double
         ' If EndIndex equals StartIndex the step is infinite, but only the single value 0 is
         ' written.
         Dim StepValue As Double = 0.8 / (EndIndex - StartIndex)
 
         If FillValue < 0 Then StepValue = -StepValue
 
-        MaxScan = 0
+        RampValue = 0
 
         For n As Integer = StartIndex To EndIndex
-            buffer(n) = MaxScan
-            MaxScan += StepValue
+            buffer(n) = RampValue
+            RampValue += StepValue
         Next
     End Sub
 
