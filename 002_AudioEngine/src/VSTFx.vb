@@ -153,19 +153,19 @@ Public Class VSTFx
 
     Private Sub Suspend()
         ' Suspend and Resume send the same opcode, with value 0 and 1 respectively.
-        Dispatcher(AEffectPTR, 12, 0, 0, Nothing, 0)
+        Dispatcher(AEffectPTR, VstConstants.AEffectOpcodes.effMainsChanged, 0, 0, Nothing, 0)
     End Sub
 
     Private Sub [Resume]()
-        Dispatcher(AEffectPTR, 12, 0, 1, Nothing, 0)
+        Dispatcher(AEffectPTR, VstConstants.AEffectOpcodes.effMainsChanged, 0, 1, Nothing, 0)
     End Sub
 
     Private Sub startProcess()
-        Dispatcher(AEffectPTR, 71, 0, 0, Nothing, 0)
+        Dispatcher(AEffectPTR, VstConstants.AEffectXOpcodes.effStartProcess, 0, 0, Nothing, 0)
     End Sub
 
     Private Sub stopProcess()
-        Dispatcher(AEffectPTR, 72, 0, 0, Nothing, 0)
+        Dispatcher(AEffectPTR, VstConstants.AEffectXOpcodes.effStopProcess, 0, 0, Nothing, 0)
     End Sub
 
     Private Function pvIsValidString(ByVal Str As String) As Boolean
@@ -176,7 +176,7 @@ Public Class VSTFx
     End Function
     Private Sub LoadVstInfo(ByVal dllPath As String)
 
-        Info.effectWrittenForVstVersion = CInt(Dispatcher(AEffectPTR, 58, 0, 0, Nothing, 0.0F))
+        Info.effectWrittenForVstVersion = CInt(Dispatcher(AEffectPTR, VstConstants.AEffectXOpcodes.effGetVstVersion, 0, 0, Nothing, 0.0F))
 
         Info.numInputs = AEffect.numInputs
         Info.numOutputs = AEffect.numOutputs
@@ -184,9 +184,9 @@ Public Class VSTFx
         Info.numPrograms = AEffect.numPrograms
         Info.initialDelay = AEffect.initialDelay
 
-        Dispatcher_ToString(45, 0, 0, Info.effectName, 0)
-        Dispatcher_ToString(47, 0, 0, Info.vendorName, 0)
-        Dispatcher_ToString(48, 0, 0, Info.productName, 0)
+        Dispatcher_ToString(VstConstants.AEffectXOpcodes.effGetEffectName, 0, 0, Info.effectName, 0)
+        Dispatcher_ToString(VstConstants.AEffectXOpcodes.effGetVendorString, 0, 0, Info.vendorName, 0)
+        Dispatcher_ToString(VstConstants.AEffectXOpcodes.effGetProductString, 0, 0, Info.productName, 0)
 
         ' A name containing a control character is replaced by the product name, or failing that
         ' by the DLL file name. An empty name passes the check and is kept.
@@ -204,9 +204,9 @@ Public Class VSTFx
         Info.CanReplacingProcess = ((AEffect.flags And 16) <> 0)
         Info.usesProgramChunks = ((AEffect.flags And 32) <> 0)
 
-        Info.midiInputChannels = CInt(Dispatcher(AEffectPTR, 78, 0, 0, Nothing, 0))
+        Info.midiInputChannels = CInt(Dispatcher(AEffectPTR, VstConstants.AEffectXOpcodes.effGetNumMidiInputChannels, 0, 0, Nothing, 0))
 
-        Dim GetTailRes As Integer = CInt(Dispatcher(AEffectPTR, 52, 0, 0, Nothing, 0))
+        Dim GetTailRes As Integer = CInt(Dispatcher(AEffectPTR, VstConstants.AEffectXOpcodes.effGetTailSize, 0, 0, Nothing, 0))
         ' HasTail is True when the plug-in replies 0.
         Info.HasTail = (GetTailRes = 0)
 
@@ -216,7 +216,7 @@ Public Class VSTFx
         If Info.HasEditor Then
             pRect = Marshal.AllocHGlobal(32)
             ReDim BufferRect(10)
-            Dispatcher(AEffectPTR, 13, 0, 0, pRect, 0)
+            Dispatcher(AEffectPTR, VstConstants.AEffectOpcodes.effEditGetRect, 0, 0, pRect, 0)
             ' The reply is a pointer to a rectangle. Four shorts are read from it; width is
             ' element 3 minus element 1 and height is element 2 minus element 0. For example, {0,
             ' 0, 300, 400} gives 400 by 300.
@@ -234,7 +234,7 @@ Public Class VSTFx
             ResultBool = False
             ' Only a reply of exactly 1 counts as supported. Any other value, including negative
             ' ones, gives False.
-            If Dispatcher(AEffectPTR, 51, 0, 0, strPointer, 0) = CType(&H1, IntPtr) Then
+            If Dispatcher(AEffectPTR, VstConstants.AEffectXOpcodes.effCanDo, 0, 0, strPointer, 0) = CType(&H1, IntPtr) Then
                 ResultBool = True
             End If
             Select Case curStr
@@ -288,7 +288,7 @@ Public Class VSTFx
                 ' Callbacks can arrive from inside pluginMain, before Dispatcher is assigned, so
                 ' the call is skipped while it is Nothing.
                 If Dispatcher IsNot Nothing Then
-                    If Dispatcher(AEffectPTR, 53, 0, 0, Nothing, 0) = CType(1, IntPtr) Then
+                    If Dispatcher(AEffectPTR, VstConstants.AEffectXOpcodes.DEPRECATED_effIdle, 0, 0, Nothing, 0) = CType(1, IntPtr) Then
                         ' Once set, Call_effIdle is never cleared, so EditorTimerPROC sends this
                         ' opcode on every tick from then on.
                         Call_effIdle = True
@@ -485,7 +485,7 @@ Public Class VSTFx
 
         Marshal.Copy(EventStructPtr, 0, RemapedAddr, EventStructPtr.Count)
 
-        Dispatcher(AEffectPTR, 25, 0, CType(0, IntPtr), VSTEvents, 0)
+        Dispatcher(AEffectPTR, VstConstants.AEffectXOpcodes.effProcessEvents, 0, CType(0, IntPtr), VSTEvents, 0)
         ' The block is freed as soon as the call returns, so the plug-in must read the events
         ' during the call.
         Marshal.FreeHGlobal(VSTEvents)
@@ -642,8 +642,8 @@ Public Class VSTFx
             stopProcess()
             Suspend()
 
-            Dispatcher(AEffectPTR, 10, 0, CType(EngineSampleRate, IntPtr), Nothing, 0)
-            Dispatcher(AEffectPTR, 11, 0, CType(BufferSize_Samples, IntPtr), Nothing, 0)
+            Dispatcher(AEffectPTR, VstConstants.AEffectOpcodes.effSetSampleRate, 0, CType(EngineSampleRate, IntPtr), Nothing, 0)
+            Dispatcher(AEffectPTR, VstConstants.AEffectOpcodes.effSetBlockSize, 0, CType(BufferSize_Samples, IntPtr), Nothing, 0)
 
             Info.initialDelay = AEffect.initialDelay
 
@@ -670,7 +670,7 @@ Public Class VSTFx
 
     Private Sub EffOpen()
         If (Not EffOpen_Called) Then
-            Dispatcher(AEffectPTR, 0, 0, 0, Nothing, 0)
+            Dispatcher(AEffectPTR, VstConstants.AEffectOpcodes.effOpen, 0, 0, Nothing, 0)
             EffOpen_Called = True
         End If
     End Sub
@@ -733,7 +733,7 @@ Public Class VSTFx
         wEditorForm.BringToFront()
 
         If AfterCreatedEditor Then
-            Dispatcher(AEffectPTR, 14, 0, 0, wEditorForm.CtrlContainer1.Handle, 0)
+            Dispatcher(AEffectPTR, VstConstants.AEffectOpcodes.effEditOpen, 0, 0, wEditorForm.CtrlContainer1.Handle, 0)
             EditorTimer.Change(100, 100)
         End If
     End Sub
@@ -741,7 +741,7 @@ Public Class VSTFx
         ' The close opcode is not sent for internal effects.
         If Not InternalEffect Then
             EditorTimer.Change(-1, 100)
-            Dispatcher(AEffectPTR, 15, 0, 0, Nothing, 0)
+            Dispatcher(AEffectPTR, VstConstants.AEffectOpcodes.effEditClose, 0, 0, Nothing, 0)
         End If
     End Sub
 
@@ -750,9 +750,9 @@ Public Class VSTFx
     ''' System.Threading.Timer runs this on a thread-pool thread, not the UI thread.
     ''' </summary>
     Private Sub EditorTimerPROC()
-        Dispatcher(AEffectPTR, 19, 0, 0, Nothing, 0)
+        Dispatcher(AEffectPTR, VstConstants.AEffectOpcodes.effEditIdle, 0, 0, Nothing, 0)
         If Call_effIdle Then
-            Dispatcher(AEffectPTR, 53, 0, 0, Nothing, 0)
+            Dispatcher(AEffectPTR, VstConstants.AEffectXOpcodes.DEPRECATED_effIdle, 0, 0, Nothing, 0)
         End If
     End Sub
 #End Region
@@ -777,12 +777,12 @@ Public Class VSTFx
     End Property
     Public Overridable Sub Program_SetProgram(ByVal Index As Integer)
         ' The program index is passed both as index and as value.
-        Dispatcher(AEffectPTR, 2, Index, CType(Index, IntPtr), Nothing, 0.0F)
+        Dispatcher(AEffectPTR, VstConstants.AEffectOpcodes.effSetProgram, Index, CType(Index, IntPtr), Nothing, 0.0F)
     End Sub
 
     Public Overridable ReadOnly Property Program_CurrentProgramIndex As Integer
         Get
-            Return CInt(Dispatcher(AEffectPTR, 3, 0, CType(0, IntPtr), CType(0, IntPtr), 0.0F))
+            Return CInt(Dispatcher(AEffectPTR, VstConstants.AEffectOpcodes.effGetProgram, 0, CType(0, IntPtr), CType(0, IntPtr), 0.0F))
         End Get
     End Property
 
@@ -799,14 +799,14 @@ Public Class VSTFx
     Public Overridable ReadOnly Property Program_GetProgramName(ByVal Index As Integer) As String
         Get
             Dim Res As String
-            Dispatcher_ToString(29, Index, 0, Res, 0)
+            Dispatcher_ToString(VstConstants.AEffectXOpcodes.effGetProgramNameIndexed, Index, 0, Res, 0)
             Return Res
         End Get
     End Property
     Public Overridable ReadOnly Property Program_GetCurrentProgramName As String
         Get
             Dim Res As String
-            Dispatcher_ToString(5, 0, 0, Res, 0)
+            Dispatcher_ToString(VstConstants.AEffectOpcodes.effGetProgramName, 0, 0, Res, 0)
             Return Res
         End Get
     End Property
@@ -816,7 +816,7 @@ Public Class VSTFx
     Public Overridable ReadOnly Property Program_GetParamName(ByVal Index As Integer) As String
         Get
             Dim Result As String
-            Dispatcher_ToString(8, Index, 0, Result, 0)
+            Dispatcher_ToString(VstConstants.AEffectOpcodes.effGetParamName, Index, 0, Result, 0)
             Return pvClearString(Result)
         End Get
     End Property
@@ -824,7 +824,7 @@ Public Class VSTFx
     Public Overridable ReadOnly Property Program_GetParamLabel(ByVal Index As Integer) As String
         Get
             Dim Result As String
-            Dispatcher_ToString(6, Index, 0, Result, 0)
+            Dispatcher_ToString(VstConstants.AEffectOpcodes.effGetParamLabel, Index, 0, Result, 0)
             Return pvClearString(Result)
         End Get
     End Property
@@ -835,7 +835,7 @@ Public Class VSTFx
     Public Overridable ReadOnly Property Program_GetParamDisplay(ByVal Index As Integer) As String
         Get
             Dim Result As String
-            Dispatcher_ToString(7, Index, 0, Result, 0)
+            Dispatcher_ToString(VstConstants.AEffectOpcodes.effGetParamDisplay, Index, 0, Result, 0)
             Return pvClearString(Result)
         End Get
     End Property
@@ -843,7 +843,7 @@ Public Class VSTFx
     Public Overridable Function Program_BeginSetProgram() As Boolean
         ' When the plug-in answers 1, SyncLockOBJ stays held until Program_EndSetProgram. Both
         ' calls must come from the same thread.
-        If Dispatcher(AEffectPTR, 67, 0, CType(0, IntPtr), CType(0, IntPtr), 0) = CType(1, IntPtr) Then
+        If Dispatcher(AEffectPTR, VstConstants.AEffectXOpcodes.effBeginSetProgram, 0, CType(0, IntPtr), CType(0, IntPtr), 0) = CType(1, IntPtr) Then
             ChangingProgram = True
             Monitor.Enter(SyncLockOBJ)
         Else
@@ -852,7 +852,7 @@ Public Class VSTFx
 
     End Function
     Public Overridable Sub Program_EndSetProgram()
-        Dispatcher(AEffectPTR, 68, 0, CType(0, IntPtr), CType(0, IntPtr), 0)
+        Dispatcher(AEffectPTR, VstConstants.AEffectXOpcodes.effEndSetProgram, 0, CType(0, IntPtr), CType(0, IntPtr), 0)
         If ChangingProgram Then
             Monitor.Exit(SyncLockOBJ)
             ChangingProgram = False
@@ -876,7 +876,7 @@ Public Class VSTFx
             Dim dataPtr As IntPtr
             dataPtr = Marshal.AllocHGlobal(1000000)
             Dim dataPtrTmp As Long = dataPtr.ToInt64
-            i = CInt(Dispatcher(AEffectPTR, 23, 1, 0, dataPtr, 0))
+            i = CInt(Dispatcher(AEffectPTR, VstConstants.AEffectOpcodes.effGetChunk, 1, 0, dataPtr, 0))
 
             ' Chunk layout: the tag "Chunk01", an Int32 size, then the chunk bytes.
             FilePut(n, ChunkStr, CLng(-1), False)
@@ -953,7 +953,7 @@ Public Class VSTFx
             Marshal.Copy(prog, 0, progPtr, size)
 
             Me.Program_BeginSetProgram()
-            Dispatcher(AEffectPTR, 24, 1, CType(size, IntPtr), progPtr, 0)
+            Dispatcher(AEffectPTR, VstConstants.AEffectOpcodes.effSetChunk, 1, CType(size, IntPtr), progPtr, 0)
             Me.Program_EndSetProgram()
             Marshal.FreeHGlobal(progPtr)
             FileClose(n)
