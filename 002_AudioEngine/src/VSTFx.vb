@@ -123,7 +123,7 @@ Public Class VSTFx
         AEffect = CType(Marshal.PtrToStructure(AEffectPTR, GetType(VstConstants.AEffect)), VstConstants.AEffect)
         ' The load is rejected unless the structure's first field equals this constant. No
         ' delegates are built before the check passes.
-        If AEffect.magic <> 1450406992 Then Return False
+        If AEffect.magic <> VstConstants.kEffectMagic Then Return False
 
         Dispatcher = CType(Marshal.GetDelegateForFunctionPointer(AEffect.dispatcher, GetType(VSTCALLBACK)), VSTCALLBACK)
         processReplacing = CType(Marshal.GetDelegateForFunctionPointer(AEffect.processReplacing, GetType(AEffectProcessProc)), AEffectProcessProc)
@@ -199,10 +199,10 @@ Public Class VSTFx
         End If
         Info.dllPath = dllPath
 
-        Info.isInstrument = ((AEffect.flags And 256) <> 0)
-        Info.HasEditor = ((AEffect.flags And 1) <> 0)
-        Info.CanReplacingProcess = ((AEffect.flags And 16) <> 0)
-        Info.usesProgramChunks = ((AEffect.flags And 32) <> 0)
+        Info.isInstrument = ((AEffect.flags And VstConstants.VstAEffectFlags.effFlagsIsSynth) <> 0)
+        Info.HasEditor = ((AEffect.flags And VstConstants.VstAEffectFlags.effFlagsHasEditor) <> 0)
+        Info.CanReplacingProcess = ((AEffect.flags And VstConstants.VstAEffectFlags.effFlagsCanReplacing) <> 0)
+        Info.usesProgramChunks = ((AEffect.flags And VstConstants.VstAEffectFlags.effFlagsProgramChunks) <> 0)
 
         Info.midiInputChannels = CInt(Dispatcher(AEffectPTR, VstConstants.AEffectXOpcodes.effGetNumMidiInputChannels, 0, 0, Nothing, 0))
 
@@ -279,7 +279,7 @@ Public Class VSTFx
                 ' &H2345678.
                 Return New IntPtr(ObjectID And &HFFFFFFF)
             Case VstConstants.AudioMasterOpcodes.audioMasterVersion
-                Return New IntPtr(2400)
+                Return New IntPtr(VstConstants.kVstVersion)
             Case VstConstants.AudioMasterOpcodes.audioMasterIdle
                 ' Pumps the Windows message queue from inside a plug-in call, so UI handlers can
                 ' run before that call returns.
@@ -310,18 +310,18 @@ Public Class VSTFx
                 ' The reply's flags start as the requested mask. The bits cleared below are never
                 ' reported, even when requested.
                 Timeinfo.flags = value
-                If (value And &H800) <> 0 Then Timeinfo.flags = Timeinfo.flags And Not (&H800)
-                If (value And &H8000) <> 0 Then Timeinfo.flags = Timeinfo.flags And Not (&H8000)
-                If (value And &H1000) <> 0 Then Timeinfo.flags = Timeinfo.flags And Not (&H1000)
+                If (value And VstConstants.VstTimeInfoFlags.kVstBarsValid) <> 0 Then Timeinfo.flags = Timeinfo.flags And Not (VstConstants.VstTimeInfoFlags.kVstBarsValid)
+                If (value And VstConstants.VstTimeInfoFlags.kVstClockValid) <> 0 Then Timeinfo.flags = Timeinfo.flags And Not (VstConstants.VstTimeInfoFlags.kVstClockValid)
+                If (value And VstConstants.VstTimeInfoFlags.kVstCyclePosValid) <> 0 Then Timeinfo.flags = Timeinfo.flags And Not (VstConstants.VstTimeInfoFlags.kVstCyclePosValid)
 
-                If (value And &H100) <> 0 Then Timeinfo.nanoSeconds = DateTime.Now.Ticks * 100
+                If (value And VstConstants.VstTimeInfoFlags.kVstNanosValid) <> 0 Then Timeinfo.nanoSeconds = DateTime.Now.Ticks * 100
                 ' ppqPos and tempo are filled only when their request bit is set. Otherwise they
                 ' keep the structure's default of zero.
-                If (value And &H200) <> 0 Then Timeinfo.ppqPos = Me.MidiClock.GetBeatN_From_Sample(CurSamplePosition, MidiClock_PrevTempoMap)
-                If (value And &H4000) <> 0 Then Timeinfo.flags = Timeinfo.flags And Not (&H4000)
+                If (value And VstConstants.VstTimeInfoFlags.kVstPpqPosValid) <> 0 Then Timeinfo.ppqPos = Me.MidiClock.GetBeatN_From_Sample(CurSamplePosition, MidiClock_PrevTempoMap)
+                If (value And VstConstants.VstTimeInfoFlags.kVstSmpteValid) <> 0 Then Timeinfo.flags = Timeinfo.flags And Not (VstConstants.VstTimeInfoFlags.kVstSmpteValid)
 
-                If (value And &H400) <> 0 Then Timeinfo.tempo = Me.MidiClock.GetTempo_At_SampleN(CurSamplePosition, MidiClock_PrevTempoMap)
-                If (value And &H2000) <> 0 Then Timeinfo.flags = Timeinfo.flags And Not (&H2000)
+                If (value And VstConstants.VstTimeInfoFlags.kVstTempoValid) <> 0 Then Timeinfo.tempo = Me.MidiClock.GetTempo_At_SampleN(CurSamplePosition, MidiClock_PrevTempoMap)
+                If (value And VstConstants.VstTimeInfoFlags.kVstTimeSigValid) <> 0 Then Timeinfo.flags = Timeinfo.flags And Not (VstConstants.VstTimeInfoFlags.kVstTimeSigValid)
 
                 Marshal.StructureToPtr(Timeinfo, VSTTimeInfo_Ptr, True)
                 Return VSTTimeInfo_Ptr
