@@ -97,22 +97,22 @@ Public Class MidiChannel
                 For i As Integer = 0 To 127
                     ' Note-off (0x80 + channel) is sent for all 128 keys. It is followed by
                     ' controller 0x78 (All Sound Off).
-                    RawEvents.Add(New RawMidiEvent(0, 128 + Me.OutputChannel, i, 0, 0))
+                    RawEvents.Add(New RawMidiEvent(0, MidiEvent.MidiEvent_Type.NoteOff + Me.OutputChannel, i, 0, 0))
                 Next
                 'we don't know if the last CC reset is successfull, so we should explicily set the cc controller
-                RawEvents.Add(New RawMidiEvent(0, 176 + Me.OutputChannel, &H78, 0, 0))
+                RawEvents.Add(New RawMidiEvent(0, MidiEvent.MidiEvent_Type.Controller + Me.OutputChannel, MidiEvent.Controllers.All_Sound_Off, 0, 0))
         End Select
         ' A special event is dispatched once and then cleared.
         DispatchSpecialEvent = MidiEvent.MidiChannel_SpecialEvent.None
         ' After Start, pan (CC 10), volume (CC 7) and patch are all sent on the first block. After
         ' that, pan and volume are sent only once their update flags are set.
-        If Me.InitChannelSettings Or updatePan Then RawEvents.Add(New RawMidiEvent(0, 176 + Me.OutputChannel, 10, wPan, 0))
+        If Me.InitChannelSettings Or updatePan Then RawEvents.Add(New RawMidiEvent(0, MidiEvent.MidiEvent_Type.Controller + Me.OutputChannel, MidiEvent.Controllers.Pan_position_COARSE, wPan, 0))
         updatePan = False
-        If Me.InitChannelSettings Or updateVolume Then RawEvents.Add(New RawMidiEvent(0, 176 + Me.OutputChannel, 7, wVolume, 0))
+        If Me.InitChannelSettings Or updateVolume Then RawEvents.Add(New RawMidiEvent(0, MidiEvent.MidiEvent_Type.Controller + Me.OutputChannel, MidiEvent.Controllers.Volume_COARSE, wVolume, 0))
         updateVolume = False
         If Me.InitChannelSettings Then
             ' Program change (0xC0 + channel) is sent only when a patch is set.
-            If Patch.HasValue Then RawEvents.Add(New RawMidiEvent(0, 192 + Me.OutputChannel, Patch.Value, 0, 0))
+            If Patch.HasValue Then RawEvents.Add(New RawMidiEvent(0, MidiEvent.MidiEvent_Type.Patch + Me.OutputChannel, Patch.Value, 0, 0))
             Me.InitChannelSettings = False
         End If
 
