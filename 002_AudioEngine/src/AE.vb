@@ -442,7 +442,7 @@ Public Class AE
         Select Case selector
             Case ASIOMessageSelector.kAsioSelectorSupported
                 ' Only these selector values are reported as supported; any other value gets 0.
-                If value = 3 Or value = 2 Or value = 5 Or value = 6 Or value = 7 Then
+                If value = ASIOMessageSelector.kAsioResetRequest Or value = ASIOMessageSelector.kAsioEngineVersion Or value = ASIOMessageSelector.kAsioResyncRequest Or value = ASIOMessageSelector.kAsioLatenciesChanged Or value = ASIOMessageSelector.kAsioSupportsTimeInfo Then
                     ret = 1
                 End If
             Case ASIOMessageSelector.kAsioResetRequest
