@@ -136,7 +136,7 @@ Public Class AE
         ' On error code 14 the library is freed and initialization is retried once; any other
         ' failure ends here.
         If BassModule.BASS_Init(0, wSampleRate, 256, hWnd, 0) = 0 Then
-            If BassModule.BASS_ErrorGetCode = 14 Then
+            If BassModule.BASS_ErrorGetCode = BassModule.BASSErrors.BASS_ERROR_ALREADY Then
                 BassModule.BASS_Free()
             Else
                 Return False

@@ -173,11 +173,11 @@ Public Class AE_FastBounce
             Dim e As Integer = BassModule.BASS_ErrorGetCode()
 
             ' Any other error code leaves ErrorStr empty.
-            If (e = 5) Then ' BASS_ERROR_HANDLE
+            If (e = BassModule.Error_Enum.BASS_ERROR_HANDLE) Then
                 ErrorStr = " [Invalid input handle]"
-            ElseIf (e = 33) Then
+            ElseIf (e = BassModule.Error_Enum.BASS_ERROR_CREATE) Then
                 ErrorStr = " [Error creating file]"
-            ElseIf (e = 37) Then
+            ElseIf (e = BassModule.Error_Enum.BASS_ERROR_NOTAVAIL) Then
                 ErrorStr = " [Invalid format]"
             End If
             Return False

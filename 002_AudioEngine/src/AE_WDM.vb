@@ -296,7 +296,7 @@ Public Class AE_WDM
                 If BASS_RecordInit(dev.WDM_DeviceIndex) = 0 Then
                     ' Error code 14 is tolerated. Any other failure shows a message and aborts
                     ' Init.
-                    If BASS_ErrorGetCode() <> 14 Then
+                    If BASS_ErrorGetCode() <> BASSErrors.BASS_ERROR_ALREADY Then
                         MsgBox("Error opening Input device")
                         Return False
                     End If

@@ -55,7 +55,7 @@ Public Class WmaEncoder
 
         If wmaStream = 0 Then   ' Failed to open
             errorString = "Error creating output file"
-            If BASS_ErrorGetCode() = 37 Then
+            If BASS_ErrorGetCode() = Error_Enum.BASS_ERROR_NOTAVAIL Then
                 errorString &= vbNewLine & "Input file format not support by encoder"
             End If
             BASS_StreamFree(wavStream)
