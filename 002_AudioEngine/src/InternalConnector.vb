@@ -110,7 +110,7 @@ Public Class InternalConnector
         '*************************************
 
         'COPY EMPTY VALUES VALUES TO AUTOMATION 
-        System.Buffer.BlockCopy(AutomationClass.EmptyValueArray, 0, TrimAuto, 0, RequestedSamples * 8)
+        System.Buffer.BlockCopy(AutomationClass.EmptyValueArray, 0, TrimAuto, 0, RequestedSamples * DoubleSize)
         ' BlockCopy counts bytes, so RequestedSamples * 8 covers RequestedSamples Doubles.
         ' Element 0 holds the starting gain and later elements are summed onto it sample by
         ' sample.
