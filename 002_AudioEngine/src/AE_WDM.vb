@@ -511,7 +511,7 @@ s:
 
                     ' Reads RequestedSamples stereo float frames, at 4 bytes per sample and 2
                     ' channels.
-                    Dim BytesRead As Integer = BassModule.BASS_ChannelGetData(dev.WDM_RecordHandle, dev.ASIO_Buffer(0), (RequestedSamples * 4 * 2))
+                    Dim BytesRead As Integer = BassModule.BASS_ChannelGetData(dev.WDM_RecordHandle, dev.ASIO_Buffer(0), (RequestedSamples * AE.FloatSize * 2))
 
                     Dim LeftBuf(), RightBuf() As Single
                     Dim otherChanIndex As Integer

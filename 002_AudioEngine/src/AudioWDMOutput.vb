@@ -96,7 +96,7 @@ Public Class AudioWDMOutput
 
             ' Length in bytes: samples × 2 channels × 4 bytes per Single. 512 samples push 4096
             ' bytes.
-            Call BASS_StreamPutData(streamHandle, Buffer, RequestedSamples * TotalChannels * 4)
+            Call BASS_StreamPutData(streamHandle, Buffer, RequestedSamples * TotalChannels * AE.FloatSize)
         End If
     End Function
 

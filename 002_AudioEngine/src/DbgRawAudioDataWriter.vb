@@ -43,8 +43,8 @@ Public Class DbgRawAudioDataWriter
             FileInfo = GetFile(Caller.GetHashCode)
             If FileInfo Is Nothing Then FileInfo = OpenFile(Caller.GetHashCode)
 
-            Dim BCount As Integer = Data.Count * 4
-            Dim B(Data.Count * 4) As Byte
+            Dim BCount As Integer = Data.Count * AE.FloatSize
+            Dim B(Data.Count * AE.FloatSize) As Byte
             Buffer.BlockCopy(Data, 0, B, 0, BCount)
             FileInfo.fileStream.Write(B, 0, BCount)
         End SyncLock

@@ -38,7 +38,7 @@ Public Class FileInput
             Array.Clear(Buffer, 0, Buffer.GetUpperBound(0) + 1)
         Else
             ' Buffer holds Singles, so its capacity in bytes is Count × 4.
-            If ReadBytes > Buffer.Count * 4 Then Throw New Exception("FileInput::RequestData" & vbCrLf & _
+            If ReadBytes > Buffer.Count * AE.FloatSize Then Throw New Exception("FileInput::RequestData" & vbCrLf & _
                                                                      "Requested bytes bigger than buffer size")
             BytesRead = Bass.BassModule.BASS_ChannelGetData(wHandle, Buffer, ReadBytes)
             'This is a workaround because sometimes the system zeros the buffer in the middle of the play
