@@ -136,9 +136,9 @@ Public Class FxGraphicEq
         For K As Integer = 2 To 11
             ParamValues(K) = NormalizeValue(0, MinValues(K), MaxValues(K))
         Next
-        ParamValues(12) = 0
-        ParamValues(13) = NormalizeValue(8.0, MinValues(13), MaxValues(13))
-        ParamValues(14) = NormalizeValue(0.0, MinValues(14), MaxValues(14))
+        ParamValues(Params_HiCut_Enabled) = 0
+        ParamValues(Params_HiCut_Frequency) = NormalizeValue(8.0, MinValues(Params_HiCut_Frequency), MaxValues(Params_HiCut_Frequency))
+        ParamValues(Params_Gain) = NormalizeValue(0.0, MinValues(Params_Gain), MaxValues(Params_Gain))
         ' Builds the coefficients once, so the effect is consistent before Init runs.
         UpdateParamsToEffectFormat()
     End Sub
