@@ -86,7 +86,7 @@ Public Class DPI
 
     Public Shared Function ScaleX_Float(ByVal X As Integer) As Double
         ' This result is unrounded; 10 at 144 DPI gives 15.0.
-        Return (X * DPI.dpiX / 96)
+        Return (X * DPI.dpiX / BaseDPI)
     End Function
 
     Public Shared Function ScaleY(ByVal Y As Integer) As Integer
