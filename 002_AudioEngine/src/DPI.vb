@@ -133,7 +133,7 @@ Public Class DPI
     ''' </summary>
     Public Shared Function PointsToPixels(ByVal pt As Integer) As Double
         ' *** ALLWAYS USE DPIY FOR POINTS TO PIXEL CONVERSION
-        PointsToPixels = CDbl(pt * DPI.dpiY / 72)
+        PointsToPixels = pt * DPI.dpiY / 72
     End Function
 
 #End Region

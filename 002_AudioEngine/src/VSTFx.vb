@@ -687,7 +687,7 @@ Public Class VSTFx
             If wEditorForm Is Nothing Then
                 ShowEditor(Nothing, Nothing)
             End If
-            Return CType(wEditorForm, System.Windows.Forms.Form)
+            Return wEditorForm
         End Get
     End Property
     Public Sub ShowEditor()

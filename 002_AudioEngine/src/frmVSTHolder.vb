@@ -80,7 +80,7 @@ Public Class frmVSTHolder
 
     Private Sub Preset_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim TSMI As ToolStripMenuItem = sender
-        If Strings.Left(TSMI.Tag, "2") = "//" Then
+        If Strings.Left(TSMI.Tag, 2) = "//" Then
             'el preset seleccionado es uno de los presets "internos", es decir, uno de aquellos que se
             'suministran con el plugin.
             Dim presetIndex As Integer = Replace(TSMI.Tag, "//", "")

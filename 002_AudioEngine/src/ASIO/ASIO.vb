@@ -469,7 +469,7 @@ Namespace ASIO
     Private Sub InitDelegates()
         Dim vTablePtr As IntPtr = Marshal.ReadIntPtr(Me.QueriedPointer, 0)
         Dim vTableArray(31 - 1) As IntPtr ' we need 24 entries count from 0
-        Marshal.Copy(CType(vTablePtr, IntPtr), vTableArray, 0, 24)
+        Marshal.Copy(vTablePtr, vTableArray, 0, 24)
 
         init = CType(Marshal.GetDelegateForFunctionPointer(vTableArray(3), GetType(d_init)), d_init)
 

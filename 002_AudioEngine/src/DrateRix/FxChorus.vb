@@ -415,7 +415,7 @@ Public Class FxChorus
     End Sub
     Public ReadOnly Property Program_GetDeNormalizedParamValue(ByVal Index As Integer) As Single
         Get
-            Return FxUtil.Functions.DeNormalizeValue(CSng(Me.Program_GetParamValue(Index)), MinValues(Index), MaxValues(Index))
+            Return FxUtil.Functions.DeNormalizeValue(Me.Program_GetParamValue(Index), MinValues(Index), MaxValues(Index))
         End Get
     End Property
 
