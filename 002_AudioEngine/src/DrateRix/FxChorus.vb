@@ -210,7 +210,6 @@ Public Class FxChorus
         If Me.wByPass Then Return RequestDataResult.Valid
 
         Dim wet, dry As Double
-        Dim retval As AudioEngine.DataFlow_ParentClass.RequestDataResult
 
 
         ' Wet is capped at 0.7. For example, Mix 0.5 gives wet 0.35 and dry 0.65.
@@ -221,8 +220,7 @@ Public Class FxChorus
         ' The count of RequestedSamples * 2 assumes two interleaved channels.
         FxUtil.Functions.SumBuffers(Me.InputObj.Buffer, Me.Buffer, RequestedSamples * 2, CSng(dry), CSng(wet))
 
-        retval = RequestDataResult.Valid
-        Return retval
+        Return RequestDataResult.Valid
 
     End Function
 
@@ -410,8 +408,7 @@ Public Class FxChorus
     ''' Param is in real units. Index must be 0–2 to match MinValues and MaxValues.
     ''' </summary>
     Public Sub Program_SetDeNormalizedParameter(ByVal Index As Integer, ByVal Param As Double)
-        Dim newVal As Double = FxUtil.Functions.NormalizeValue(CSng(Param), MinValues(Index), MaxValues(Index))
-        Me.Program_SetParameter(Index, newVal)
+        Me.Program_SetParameter(Index, FxUtil.Functions.NormalizeValue(CSng(Param), MinValues(Index), MaxValues(Index)))
     End Sub
     Public ReadOnly Property Program_GetDeNormalizedParamValue(ByVal Index As Integer) As Single
         Get
