@@ -327,8 +327,7 @@ Public Class AudioEventsData
         ' DataAdded turns true after the first clip writes into Buffer, so that clip overwrites stale
         ' data and every later clip is mixed on top of it.
         Dim DataAdded As Boolean = False
-        For Each EvObj1 In Me.ActiveEvents
-            Dim EvObj As ActiveEventClass = EvObj1
+        For Each EvObj As ActiveEventClass In Me.ActiveEvents
             With EvObj
                 Dim IndexEndSampleN As Long = CurSampleN + .SubSampleN + RequestedSamples
                 If IndexEndSampleN > .EndSampleN Then 'Event ended
