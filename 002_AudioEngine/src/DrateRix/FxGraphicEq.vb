@@ -226,8 +226,7 @@ Public Class FxGraphicEq
         ' Coefficients, ValidBands and TotalValidBands are replaced together while the lock is
         ' held.
         SyncLock SyncLockOBJ
-            Dim Gain As Double = dB_Functions.Get_Factor_from_dB(Program_GetDeNormalizedParamValue(Params_Gain))
-            Me.GainFactor = Gain
+            Me.GainFactor = dB_Functions.Get_Factor_from_dB(Program_GetDeNormalizedParamValue(Params_Gain))
 
             ' Only entries 0 to TotalValidBands are read, so leftovers after the last valid slot
             ' are ignored.
