@@ -168,8 +168,6 @@ Public Class FxSaturation
                 Dim I2 As Integer
                 Dim X1d, X2d As Double
 
-                Dim X1 As Double
-
                 For cont As Integer = 0 To RSamplesMin1
 
                     I2 = cont + RequestedSamples
@@ -185,10 +183,8 @@ Public Class FxSaturation
 
                     If SaturationFactor > 1 Then
 
-                        X1 = X1d * SaturationFactor
-
                         ' tanh limits the signal to -1..1 before gain is applied.
-                        X1d = Math.Tanh(X1)
+                        X1d = Math.Tanh(X1d * SaturationFactor)
                         X2d = Math.Tanh(X2d * SaturationFactor)
                     End If
 
@@ -203,9 +199,7 @@ Public Class FxSaturation
                     If X1d < 0 Then X1d *= HalfWaveFactor
 
                     If SaturationFactor > 1 Then
-                        Dim X1 As Double
-                        X1 = X1d * SaturationFactor
-                        X1d = Math.Tanh(X1)
+                        X1d = Math.Tanh(X1d * SaturationFactor)
                     End If
 
                     Buffer(cont) = X1d * GainFactor
