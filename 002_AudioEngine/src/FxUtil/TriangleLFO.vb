@@ -13,14 +13,11 @@ Public Class TriangleLFO
     ''' 1200 gives 0.5.
     ''' </summary>
     Public Function LFOValue(ByVal CurSample As Long) As Double
-        Dim Res As Double
-
         Dim WP As Long = (CurSample And &H3FFFFFFF)
 
         WP = WP Mod SamplesPerPeriod
 
-        Res = Math.Abs(0.5 - (WP / SamplesPerPeriod)) * 2
-        Return Res
+        Return Math.Abs(0.5 - (WP / SamplesPerPeriod)) * 2
     End Function
 End Class
 End Namespace
