@@ -143,7 +143,6 @@ Public Class GeneralConnector
             Dim nBufferIn As Integer = CInt(((nChannel - 1) * Int(RequestedSamples * SampleRateFactor)))
 
             'Init parameters for Interpolation restricted to 1:1 and 1:2 conversion
-            Dim BufferOut_iM1 As Single
             Dim Factor As Double = (InputSampleNumber / RequestedSamples)
             Dim RequestedSamples_Interpolation_1 As Integer = RequestedSamples_1
             ' Output positions whose next input index would reach the channel end are cut by
@@ -158,9 +157,8 @@ Public Class GeneralConnector
                 Dim BufferIn_I_Int As Integer = CInt(Int(BufferIn_I_Exact))
                 Dim Interpolant1 As Double = 1 - (BufferIn_I_Exact - BufferIn_I_First)
                 Dim Interpolant2 As Double = 1 - Interpolant1
-                BufferOut_iM1 = CSng((InputBuffer(BufferIn_I_Int + nBufferIn) * Interpolant1) + _
+                OutputBuffer(nBufferOut_Rel + nBufferOut) = CSng((InputBuffer(BufferIn_I_Int + nBufferIn) * Interpolant1) + _
                                        (InputBuffer(BufferIn_I_Int + 1 + nBufferIn) * Interpolant2))
-                OutputBuffer(nBufferOut_Rel + nBufferOut) = BufferOut_iM1
             Next
             For nBufferOut_Rel As Integer = RequestedSamples_Interpolation_1 + 1 To RequestedSamples_1
                 ' Holds the channel's last input sample rather than interpolating past its
