@@ -344,8 +344,7 @@ Public Class VSTFx
         If ModuleHandle = 0 Then Return Nothing
         Dim pAddressOfFunctionToCall As IntPtr = GetProcAddress(ModuleHandle, MethodName)
         If pAddressOfFunctionToCall.ToInt64 = 0 Then Return Nothing
-        Dim myDelegate As [Delegate] = Marshal.GetDelegateForFunctionPointer(pAddressOfFunctionToCall, DelegateFunctionType)
-        Return myDelegate
+        Return Marshal.GetDelegateForFunctionPointer(pAddressOfFunctionToCall, DelegateFunctionType)
     End Function
 
     ''' <summary>
