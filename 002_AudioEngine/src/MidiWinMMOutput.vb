@@ -210,16 +210,13 @@ Public Class MidiWinMMOutput
 
 
     Public Function MidiOpenDevice(ByVal DeviceID As Integer) As Boolean
-        Dim dOrg As Integer
-
         ' Any nonzero handle counts as open, and it is kept even if DeviceID differs from the open
         ' device.
         If hMidiOut Then
             MidiOpenDevice = True
             Exit Function
         End If
-        dOrg = DeviceID
-        MidiOpenError = midiOutOpen(hMidiOut, dOrg, 0&, 0&, 0&)
+        MidiOpenError = midiOutOpen(hMidiOut, DeviceID, 0&, 0&, 0&)
         If MidiOpenError <> MidiOpenError_ENUM.MMSYSERR_BASE Then 'Failed
             MidiOpenDevice = False
             Exit Function
