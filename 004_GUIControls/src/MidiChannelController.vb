@@ -558,13 +558,13 @@ Partial Public Class MidiChannelController
     End Sub
 
 
-    Private Sub AudioChannel_StartPlayback() Handles MidiChannel.StartPlayback
+    Private Sub MidiChannel_StartPlayback() Handles MidiChannel.StartPlayback
         ' Controls driven by automation are locked during playback. Stop unlocks all of them.
         If MidiChannel.AutomationInfo.HasVolumeAutomation Then VolumeBar.Enabled = False
         If MidiChannel.AutomationInfo.HasPanAutomation Then PanControl.Enabled = False
         If MidiChannel.AutomationInfo.HasVelocityAutomation Then VelocityBar.Enabled = False
     End Sub
-    Private Sub AudioChannel_StopPlayback() Handles MidiChannel.StopPlayback
+    Private Sub MidiChannel_StopPlayback() Handles MidiChannel.StopPlayback
         VolumeBar.Enabled = True
         PanControl.Enabled = True
         VelocityBar.Enabled = True
