@@ -53,7 +53,7 @@ Partial Public Class AudioChannelController
     Private TitleBarRect As Rectangle
     Private TitleColorBrush As SolidBrush
     Private BackColorBrush As SolidBrush
-    Private SelectTitleBarBrush As Brush = New SolidBrush(Color.FromArgb(InsertCtrlHeight, Color.White))
+    Private SelectTitleBarBrush As Brush = New SolidBrush(Color.FromArgb(100, Color.White))
     Private PrevColor As Integer = -1
     Private CancelUpdateProperties As Boolean
 
@@ -577,7 +577,7 @@ Partial Public Class AudioChannelController
                 Me.VFader.Rect.X = CInt(e.X - Me.VFader.FaderCenterX)
                 Me.VFader.Rect.Y = CInt(e.Y - Me.VFader.FaderCenterY)
                 ' zOrder is set to 100 to draw the fader above the other controls.
-                Me.VFader.zOrder = Me.InsertCtrlHeight
+                Me.VFader.zOrder = 100
                 Me.VFader.Tag = Me.btnTrim
                 Me.VFader.Visible = True
                 ' If an old fader was removed, the whole container is refreshed to erase it.
