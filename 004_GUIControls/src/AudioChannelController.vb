@@ -152,7 +152,7 @@ Partial Public Class AudioChannelController
                 ' LightColor_Background is cast to SolidBrush here and below. Assigning any
                 ' other brush type to it throws at redraw.
                 Me.PanControl.BackBrush = CType(Me.LightColor_Background, SolidBrush)
-                Me.PanControl.SomePathColor = Color.Green
+                Me.PanControl.ValueBarColor = Color.Green
                 Me.PanControl.TextColorBrush = Brushes.Black
                 ' The stock Pens objects cannot be changed, so the pan control gets its own
                 ' copy before it is scaled.

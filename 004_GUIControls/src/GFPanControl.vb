@@ -9,7 +9,7 @@ Public Class GFPanControl
     ''' <summary>
     ''' Colour of the bar drawn from the centre to the current value.
     ''' </summary>
-    Public SomePathColor As Color
+    Public ValueBarColor As Color
     Public TextColorBrush As Brush
     Public BorderPen As Pen
     Public Font As New Font("Arial", 10, FontStyle.Regular, GraphicsUnit.Pixel)
@@ -38,7 +38,7 @@ Public Class GFPanControl
 
     Public Sub SetDefaultColors()
         BackBrush = New SolidBrush(Color.FromArgb(70, 70, 80))
-        SomePathColor = Color.LimeGreen
+        ValueBarColor = Color.LimeGreen
         TextColorBrush = Brushes.White
         BorderPen = New Pen(Color.Black)
         ScaleBorderPen_by_DPI()
@@ -90,7 +90,7 @@ Public Class GFPanControl
             Dim CenterX As Integer = Rect.X + Rect.Width \ 2
             Dim ValueX As Integer = Rect.X + CInt((wValue + 1) / 2 * Rect.Width)
             If ValueX <> CenterX Then
-                Using PathBrush As New SolidBrush(SomePathColor)
+                Using PathBrush As New SolidBrush(ValueBarColor)
                     .FillRectangle(PathBrush, Math.Min(CenterX, ValueX), Rect.Y + 2, Math.Abs(ValueX - CenterX), Rect.Height - 4)
                 End Using
             End If
