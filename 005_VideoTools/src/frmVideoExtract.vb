@@ -620,7 +620,7 @@ Partial Public Class frmVideoExtract
                 Return False
             End If
 
-            If (Me.Format.wFormatTag >= 1 And Me.Format.wFormatTag <= 3) Or _
+            If (Me.Format.wFormatTag >= WAVE_FORMAT_PCM And Me.Format.wFormatTag <= WAVE_FORMAT_IEEE_FLOAT) Or _
                 Me.Format.wFormatTag = -2 Then
                 If Me.Format.nChannels <= 2 Then
                     Return True
