@@ -557,7 +557,7 @@ Partial Public Class frmVideoExtract
                 ' nAvgBytesPerSec is 352800.
                 .nBlockAlign = CShort(.wBitsPerSample / 8 * .nChannels)
                 .nSamplesPerSec = Me.Format.nSamplesPerSec
-                .nAvgBytesPerSec = CInt(.nSamplesPerSec * .nBlockAlign)
+                .nAvgBytesPerSec = .nSamplesPerSec * .nBlockAlign
             End With
 
             'write
