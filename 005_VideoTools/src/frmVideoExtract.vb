@@ -685,7 +685,7 @@ Partial Public Class frmVideoExtract
         ProgressBarVideo.Value = 0
         ProgressBarAudio.Value = 0
 
-        Dim VideoOK As Boolean
+        Dim AudioOK As Boolean
         If vtPars Is Nothing OrElse Not vtPars.ExtractOptions.ExtractAudioOnly Then
             wRet = VideoExtractFrames(txtSourceVideo.Text, txtSnapshotsFolder.Text, 1)
             Dim SnapshotsOK As Boolean
@@ -733,7 +733,7 @@ Partial Public Class frmVideoExtract
 
                 Else
                     lblOK2.Visible = True
-                    VideoOK = True
+                    AudioOK = True
                 End If
             Else
                 MsgBox("Error getting audio length", MsgBoxStyle.Critical, "Error")
@@ -745,7 +745,7 @@ Partial Public Class frmVideoExtract
             With vtPars.Result
                 ' Set only when audio extraction returned 0; otherwise ExitCode keeps its prior
                 ' value.
-                If VideoOK Then
+                If AudioOK Then
                     .ExitCode = 0
                 End If
 
