@@ -79,8 +79,7 @@ Public Class Util
             Try
                 Using topReader As XmlReader = XmlReader.Create(FilePath)
                 Dim ser As New XmlSerializer(Obj.GetType)
-                Dim newObj As Object = ser.Deserialize(topReader)
-                Obj = newObj
+                Obj = ser.Deserialize(topReader)
                 topReader.Close()
                 End Using
                 Return True
