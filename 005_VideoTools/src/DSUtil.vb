@@ -154,7 +154,7 @@ Public Class DSUtil
 
             Dim pVal As Object
             hr = pPropertyBag.Read("FriendlyName", pVal, Nothing)
-            If hr = 0 Then
+            If hr = S_OK Then
                 wDisplayName = CStr(pVal)
             End If
             ' Compressors that are not DMOs cannot bind IMediaObject, so MediaObject stays Nothing
@@ -460,7 +460,7 @@ Public Class DSUtil
         DsError.ThrowExceptionForHR(hr)
         ' ThrowExceptionForHR already throws on failure codes, so only positive success codes
         ' reach this return.
-        If hr <> 0 Then
+        If hr <> S_OK Then
             Return hr
         End If
 
@@ -548,7 +548,7 @@ Public Class DSUtil
         Dim VideoRenderer As IBaseFilter
         hr = oFilterGraph2.FindFilterByName("Video Renderer", VideoRenderer)
 
-        If hr = 0 Then
+        If hr = S_OK Then
             Dim pin As IPin
             Dim mt As AMMediaType
 
@@ -586,7 +586,7 @@ Public Class DSUtil
                 ' The edited header is written back into the same format block that
                 ' ConnectionMediaType allocated.
                 Marshal.StructureToPtr(Vih, VideoFormat.formatPtr, True)
-            ElseIf hr = 0 Then
+            ElseIf hr = S_OK Then
                 DsUtils.FreeAMMediaType(mt)
             End If
 

@@ -63,7 +63,7 @@ Partial Public Class frmVideoExtract
             Dim sg As DirectShowLib.ISampleGrabber = GrabberO
 
             wRet = fg.AddFilter(sg, "SampleGrabber")
-            If wRet <> 0 Then
+            If wRet <> S_OK Then
                 DirectShowLib.DsError.ThrowExceptionForHR(wRet)
             End If
 
@@ -156,7 +156,7 @@ Partial Public Class frmVideoExtract
                 Dim p1, p2 As IntPtr
 
                 wRet = me_.GetEvent(wEC, p1, p2, 0)
-                If wRet = 0 Then
+                If wRet = S_OK Then
                     If wEC = EventCode.Complete Then
                         ProgressBarVideo.Value = 100
                         me_.FreeEventParams(wEC, p1, p2)
@@ -228,7 +228,7 @@ Partial Public Class frmVideoExtract
             Dim g As DirectShowLib.IBaseFilter = GrabberA
             Dim sg As DirectShowLib.ISampleGrabber = GrabberA
 
-            If fg.AddFilter(sg, "SampleGrabber") <> 0 Then
+            If fg.AddFilter(sg, "SampleGrabber") <> S_OK Then
             End If
 
             DSUtil.DisplayPins(g, "-- Grabber Pins")
@@ -336,7 +336,7 @@ Partial Public Class frmVideoExtract
                 Dim p1, p2 As IntPtr
 
                 wRet = me_.GetEvent(wEC, p1, p2, 0)
-                If wRet = 0 Then
+                If wRet = S_OK Then
                     If wEC = EventCode.Complete Then
                         ProgressBarAudio.Value = 100
                         me_.FreeEventParams(wEC, p1, p2)

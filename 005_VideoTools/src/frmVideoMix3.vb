@@ -59,7 +59,7 @@ Public Class frmVideoMix3
             Dim f As IBaseFilter = g
             Dim sg As ISampleGrabber = g
             hr = ifg2.AddFilter(sg, "SampleGrabber")
-            If (hr <> 0) Then
+            If (hr <> S_OK) Then
                 DirectShowLib.DsError.ThrowExceptionForHR(hr)
             End If
 
