@@ -103,18 +103,18 @@ Partial Public Class frmVideoExtract
             mf.SetSyncSource(Nothing)
 
             'get graphbuilder media seeking interface
-            Dim ii As DirectShowLib.IMediaSeeking = CType(wfg, DirectShowLib.IMediaSeeking)
+            Dim MediaSeeking As DirectShowLib.IMediaSeeking = CType(wfg, DirectShowLib.IMediaSeeking)
 
             Dim iCaps As DirectShowLib.AMSeekingSeekingCapabilities
 
             Dim wDuration As Long       'from DirectShow: REFERENCE_TIME,64-bit integer that contains time in 100 nanosecond units
 
-            wRet = ii.GetCapabilities(iCaps)
+            wRet = MediaSeeking.GetCapabilities(iCaps)
             DirectShowLib.DsError.ThrowExceptionForHR(wRet)
 
             If (iCaps And DirectShowLib.AMSeekingSeekingCapabilities.CanGetDuration) Then
 
-                wRet = ii.GetDuration(wDuration)
+                wRet = MediaSeeking.GetDuration(wDuration)
                 DirectShowLib.DsError.ThrowExceptionForHR(wRet)
 
                 ' REFERENCE_TIME has 10,000,000 units per second, e.g. 1,200,000,000 gives 120 s.
@@ -299,18 +299,18 @@ Partial Public Class frmVideoExtract
                 ' Get the IMediaSeeking for the overall graph.  IMediaSeeking 
                 ' has methods to get the duration of the file.
 
-                Dim ii As DirectShowLib.IMediaSeeking = CType(wfg, DirectShowLib.IMediaSeeking)
+                Dim MediaSeeking As DirectShowLib.IMediaSeeking = CType(wfg, DirectShowLib.IMediaSeeking)
 
                 Dim iCaps As DirectShowLib.AMSeekingSeekingCapabilities
 
                 Dim wDuration As Long       'from DirectShow: REFERENCE_TIME, 64-bit integer that contains time in 100 nanosecond units
 
-                wRet = ii.GetCapabilities(iCaps)
+                wRet = MediaSeeking.GetCapabilities(iCaps)
                 DirectShowLib.DsError.ThrowExceptionForHR(wRet)
 
                 If (iCaps And DirectShowLib.AMSeekingSeekingCapabilities.CanGetDuration) Then
 
-                    wRet = ii.GetDuration(wDuration)
+                    wRet = MediaSeeking.GetDuration(wDuration)
 
                     DirectShowLib.DsError.ThrowExceptionForHR(wRet)
 
