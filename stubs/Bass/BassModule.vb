@@ -1,5 +1,5 @@
 ' Stand-in for bass.dll, the BASS audio library, as the module AudioEngine.Bass.BassModule that
-' 002_AudioEngine and 001_Main call. Only the called members exist. File streams decode WAV files
+' AudioEngine and Main call. Only the called members exist. File streams decode WAV files
 ' into float or 16-bit samples for real (NAudio reads the file); push streams queue the bytes put
 ' into them and hand them back on ChannelGetData. The sound card itself is not rebuilt: see
 ' BassDevice.vb for the stand-in device that plays at the real rate and records silence.

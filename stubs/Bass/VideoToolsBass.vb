@@ -1,4 +1,4 @@
-' Stand-in for bass.dll as 005_VideoTools calls it, VideoTools.Bass.BassModule: each member hands the
+' Stand-in for bass.dll as VideoTools calls it, VideoTools.Bass.BassModule: each member hands the
 ' call to the stand-in AudioEngine.Bass.BassModule (BassModule.vb).
 Namespace VideoTools.Bass
 

@@ -1,4 +1,4 @@
-' Stand-in for the DirectShow filter graph manager and the filters that 005_VideoTools and 001_Main build
+' Stand-in for the DirectShow filter graph manager and the filters that VideoTools and Main build
 ' graphs from: the file source (MediaFile.vb), the sample grabber, the null renderer and the WM ASF writer.
 ' Run starts a streaming thread that reads the connected streams of each source in time order and hands
 ' each sample to the sample grabbers on its path (BufferCB), then queues EC_COMPLETE. Without a reference

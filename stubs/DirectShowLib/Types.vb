@@ -1,5 +1,5 @@
 ' Stand-in for DirectShowLib (the .NET interop library for Microsoft DirectShow): the GUIDs, structures,
-' enums, interfaces and helper classes that 005_VideoTools and 001_Main call. COM does not exist under
+' enums, interfaces and helper classes that VideoTools and Main call. COM does not exist under
 ' Mono, so the interfaces are plain .NET interfaces, implemented by the filters of FilterGraph.vb.
 Imports System.Runtime.InteropServices
 Imports System.Text

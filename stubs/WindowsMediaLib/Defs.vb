@@ -1,5 +1,5 @@
 ' Stand-in for WindowsMediaLib.Defs, the shared structures and GUIDs of the WindowsMediaLib interop
-' library (Windows Media Format SDK) that 005_VideoTools calls.
+' library (Windows Media Format SDK) that VideoTools calls.
 Imports System.Drawing
 Imports System.Runtime.InteropServices
 

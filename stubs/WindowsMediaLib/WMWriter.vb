@@ -1,5 +1,5 @@
 ' Stand-in for WindowsMediaLib, the .NET interop library for the Windows Media Format SDK: the profile
-' manager, profiles read from .prx XML, and the writer that 005_VideoTools calls. There is no Windows
+' manager, profiles read from .prx XML, and the writer that VideoTools calls. There is no Windows
 ' Media codec here: the writer takes RGB24 video and PCM sound on its inputs and writes them as an
 ' uncompressed AVI file (RIFF 'AVI ' with an idx1 index) whatever the output file's extension.
 Imports System.IO
