@@ -274,6 +274,7 @@ Partial Public Class frmTrackEditor
             For Each ch As ChannelData In Channels
                 If ch.IsAudioChannel Then
                     ' Each channel keeps its own previous readings: L, R, record L, record R.
+                    ' They start at -100 dB as a floor, since 0 dB means full scale.
                     Dim PrevLevels As Double() = Nothing
                     If Not VU_PrevLevels.TryGetValue(ch.ID, PrevLevels) Then
                         PrevLevels = New Double() {-100.0#, -100.0#, -100.0#, -100.0#}

@@ -127,14 +127,6 @@ Partial Public Class frmTrackEditor
     '''''''''''''''''''''''''''''''''''''''''''
     Dim WithEvents VUMeterTimer As New System.Windows.Forms.Timer
 
-    ''' <summary>
-    ''' Previous levels start at -100 dB as a floor, since 0 dB means full scale.
-    ''' </summary>
-    Dim prev_dBL As Double = -100.0#
-    Dim prev_dBR As Double = -100.0#
-    Dim prev_RECdBL As Double = -100.0#
-    Dim prev_RECdBR As Double = -100.0#
-
 
     Dim PrevTempoMap As Integer 'Controllo interno per vedere se fare il controllo che il cursore AudioPresentation sia uguale al LeftBeat della Form.
 
