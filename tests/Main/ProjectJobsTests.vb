@@ -205,7 +205,7 @@ Public Class ProjectJobsTests
         Directory.CreateDirectory(Audio)
         File.Copy(Tone, Path.Combine(Audio, "take.wav"))
         Dim Channel = Function(Title As String, Mode As Integer, Volume As Integer, Pan As Integer, Fx As String, Events As String) _
-            "<Channel_Class><Title>str: " & Title & "</Title><Volume>int: " & Volume & "</Volume><Pan>int: " & Pan & "</Pan>" &
+            "<Channel_Class><Title>str: " & Title & "</Title><Comment/><Volume>int: " & Volume & "</Volume><Pan>int: " & Pan & "</Pan>" &
             "<Mute>bool: false</Mute><ChannelMode>int: " & Mode & "</ChannelMode><FX><FX_ChainList><TotalN>int: 1</TotalN>" &
             "<FxChain item=""1""><FX_Chain_Class><TotalFx>int: " & If(Fx = "", 0, 1) & "</TotalFx>" & Fx & "</FX_Chain_Class></FxChain></FX_ChainList></FX>" &
             "<Events><ChannelDataClass>" & Events & "</ChannelDataClass></Events></Channel_Class>"

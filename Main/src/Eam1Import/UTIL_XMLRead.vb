@@ -54,8 +54,7 @@ Friend Class UTIL_XMLRead
                     privStack_Add(CurrentTag)
                 End If
             ElseIf FoundType = privXmlElem_Enum.eEmpty Then
-                ' A self-closing element anywhere ends the search.
-                Exit Do
+                ' A self-closing element holds no content, so the search goes on past it.
             ElseIf FoundType = privXmlElem_Enum.eClose AndAlso ElemText = SearchTag Then
                 privStack_RemoveLast()
                 If StackC = StartLevel Then
