@@ -239,6 +239,8 @@ Public Class frmVideoPreview
             hr = imc.Stop()
             DsError.ThrowExceptionForHR(hr)
             If Marshal.IsComObject(fg) Then Marshal.ReleaseComObject(fg)
+            ' The null renderer belonged to the old graph; the new graph gets its own.
+            nullAudioRender = Nothing
         End If
         fg = New FilterGraph
         ifg2 = fg
@@ -282,6 +284,8 @@ Public Class frmVideoPreview
         Dim Factor As Double = 1
         Dim w As Integer = Me.ClientRectangle.Width
         Dim h As Integer = Me.ClientRectangle.Height
+        ' A minimized form has a zero client area, which leaves nothing to fit.
+        If w = 0 OrElse h = 0 Then Exit Sub
         If FactorIsX Then 'ok ridimensiona x in base a H
             Factor = ClientRectangle.Width / w
             h = w / Ratio
