@@ -356,77 +356,82 @@ Public Class AE
         ' is running.
         Threading.Interlocked.Increment(InsideBufferSwitch)
         Runtime.GCSettings.LatencyMode = Runtime.GCLatencyMode.LowLatency
+        Try
 
-        ' bufferSwitch passes a zero address, so timeInfo is read only when the driver supplies
-        ' one.
-        If timeInfoAddress <> IntPtr.Zero Then
-            timeInfo.timeCode.Init()
-            timeInfo = CType(Runtime.InteropServices.Marshal.PtrToStructure(timeInfoAddress, GetType(ASIOTime)), ASIOTime)
-        End If
+            ' bufferSwitch passes a zero address, so timeInfo is read only when the driver supplies
+            ' one.
+            If timeInfoAddress <> IntPtr.Zero Then
+                timeInfo.timeCode.Init()
+                timeInfo = CType(Runtime.InteropServices.Marshal.PtrToStructure(timeInfoAddress, GetType(ASIOTime)), ASIOTime)
+            End If
 
-        ' Device input is converted to float first so input channels read this cycle's samples
-        ' when the output is generated.
-        If DriverMode = DriverMode_Enum.ASIO Then
-            For Each inDevice As DeviceID In ASIOInputs
-                If inDevice.Initialized Then
-                    Select Case inDevice.ASIO_SampleType
-                        Case ASIOSampleType.ASIOSTInt16LSB
-                            AudioDataConversion.Convert_ASIOSTInt16LSB_to_Float(ASIO_BufferSize, inDevice.ASIO_Buffer(bufferindex), inDevice.AsioInputOBJ.Buffer)
-                        Case ASIOSampleType.ASIOSTInt32LSB
-                            AudioDataConversion.Convert_ASIOSTInt32LSB_to_Float(ASIO_BufferSize, inDevice.ASIO_Buffer(bufferindex), inDevice.AsioInputOBJ.Buffer)
-                        Case ASIOSampleType.ASIOSTInt24LSB
-                            AudioDataConversion.Convert_ASIOSTInt24LSB_to_Float(ASIO_BufferSize, inDevice.ASIO_Buffer(bufferindex), inDevice.AsioInputOBJ.Buffer)
-                        Case Else
-                            Throw New Exception("Format not supported (input): " & inDevice.ASIO_SampleType.ToString)
-                    End Select
-                End If
+            ' Device input is converted to float first so input channels read this cycle's samples
+            ' when the output is generated.
+            If DriverMode = DriverMode_Enum.ASIO Then
+                For Each inDevice As DeviceID In ASIOInputs
+                    If inDevice.Initialized Then
+                        Select Case inDevice.ASIO_SampleType
+                            Case ASIOSampleType.ASIOSTInt16LSB
+                                AudioDataConversion.Convert_ASIOSTInt16LSB_to_Float(ASIO_BufferSize, inDevice.ASIO_Buffer(bufferindex), inDevice.AsioInputOBJ.Buffer)
+                            Case ASIOSampleType.ASIOSTInt32LSB
+                                AudioDataConversion.Convert_ASIOSTInt32LSB_to_Float(ASIO_BufferSize, inDevice.ASIO_Buffer(bufferindex), inDevice.AsioInputOBJ.Buffer)
+                            Case ASIOSampleType.ASIOSTInt24LSB
+                                AudioDataConversion.Convert_ASIOSTInt24LSB_to_Float(ASIO_BufferSize, inDevice.ASIO_Buffer(bufferindex), inDevice.AsioInputOBJ.Buffer)
+                            Case Else
+                                Throw New Exception("Format not supported (input): " & inDevice.ASIO_SampleType.ToString)
+                        End Select
+                    End If
+                Next
+            End If
+
+            ' Beat position for the start of this cycle, read before the cursor moves.
+            wCurBeatPos = Me.MidiClock.GetBeatN_From_Sample(CurSamplePos, PrevTempoMapI)
+            NewSamplePos = GenerateOutputData(CurSamplePos)
+
+            For Each outChn As OutputChannel In OutputChannels
+                For o = 0 To 1
+                    If outChn.DeviceIDs(o) IsNot Nothing AndAlso outChn.DeviceIDs(o).Initialized Then
+                        Select Case outChn.DeviceIDs(o).ASIO_SampleType
+                            Case ASIOSampleType.ASIOSTInt16LSB
+                                ' outChn.Buffer holds the left block followed by the right block, so
+                                ' channel o starts at o * ASIO_BufferSize. With 1024 samples, left is
+                                ' 0 to 1023 and right is 1024 to 2047.
+                                AudioDataConversion.Convert_Float_to_ASIOSTInt16LSB(ASIO_BufferSize, outChn.Buffer, outChn.DeviceIDs(o).ASIO_Buffer(bufferindex), o * ASIO_BufferSize)
+                            Case ASIOSampleType.ASIOSTInt32LSB
+                                AudioDataConversion.Convert_Float_to_ASIOSTInt32LSB(ASIO_BufferSize, outChn.Buffer, outChn.DeviceIDs(o).ASIO_Buffer(bufferindex), o * ASIO_BufferSize)
+                            Case ASIOSampleType.ASIOSTInt24LSB
+                                AudioDataConversion.Convert_Float_to_ASIOSTInt24LSB(ASIO_BufferSize, outChn.Buffer, outChn.DeviceIDs(o).ASIO_Buffer(bufferindex), o * ASIO_BufferSize)
+                            Case Else
+                                Throw New Exception("Format not supported (output): " & outChn.DeviceIDs(o).ASIO_SampleType.ToString)
+                        End Select
+                    End If
+                Next o
             Next
-        End If
 
-        ' Beat position for the start of this cycle, read before the cursor moves.
-        wCurBeatPos = Me.MidiClock.GetBeatN_From_Sample(CurSamplePos, PrevTempoMapI)
-        NewSamplePos = GenerateOutputData(CurSamplePos)
+            ' Tells the driver that all outputs for this cycle are written; done only when the driver
+            ' reports support for it.
+            If ASIOObj IsNot Nothing AndAlso ASIOObj.OutputReadySupport Then
+                ASIOObj.ASIOOutputReady(ASIOObj.This)
+            End If
 
-        For Each outChn As OutputChannel In OutputChannels
-            For o = 0 To 1
-                If outChn.DeviceIDs(o) IsNot Nothing AndAlso outChn.DeviceIDs(o).Initialized Then
-                    Select Case outChn.DeviceIDs(o).ASIO_SampleType
-                        Case ASIOSampleType.ASIOSTInt16LSB
-                            ' outChn.Buffer holds the left block followed by the right block, so
-                            ' channel o starts at o * ASIO_BufferSize. With 1024 samples, left is
-                            ' 0 to 1023 and right is 1024 to 2047.
-                            AudioDataConversion.Convert_Float_to_ASIOSTInt16LSB(ASIO_BufferSize, outChn.Buffer, outChn.DeviceIDs(o).ASIO_Buffer(bufferindex), o * ASIO_BufferSize)
-                        Case ASIOSampleType.ASIOSTInt32LSB
-                            AudioDataConversion.Convert_Float_to_ASIOSTInt32LSB(ASIO_BufferSize, outChn.Buffer, outChn.DeviceIDs(o).ASIO_Buffer(bufferindex), o * ASIO_BufferSize)
-                        Case ASIOSampleType.ASIOSTInt24LSB
-                            AudioDataConversion.Convert_Float_to_ASIOSTInt24LSB(ASIO_BufferSize, outChn.Buffer, outChn.DeviceIDs(o).ASIO_Buffer(bufferindex), o * ASIO_BufferSize)
-                        Case Else
-                            Throw New Exception("Format not supported (output): " & outChn.DeviceIDs(o).ASIO_SampleType.ToString)
-                    End Select
-                End If
-            Next o
-        Next
+            ' Playback and Recording sort below Idle in the enum, so writers get data only in those
+            ' two modes. They are given the position this cycle started at, before CurSamplePos moves.
+            If RunMode < EngineRunMode_ENUM.Idle Then
+                For Each writer As FileWriter In RecorderOBJ.FileWriters
+                    writer.RequestData(CurSamplePos, ASIO_BufferSize)
+                Next
+            End If
 
-        ' Tells the driver that all outputs for this cycle are written; done only when the driver
-        ' reports support for it.
-        If ASIOObj IsNot Nothing AndAlso ASIOObj.OutputReadySupport Then
-            ASIOObj.ASIOOutputReady(ASIOObj.This)
-        End If
-
-        ' Playback and Recording sort below Idle in the enum, so writers get data only in those
-        ' two modes. They are given the position this cycle started at, before CurSamplePos moves.
-        If RunMode < EngineRunMode_ENUM.Idle Then
-            For Each writer As FileWriter In RecorderOBJ.FileWriters
-                writer.RequestData(CurSamplePos, ASIO_BufferSize)
-            Next
-        End If
-
-        ' Advanced last so the beat position, the generated data and the file writers all refer to
-        ' the same cycle start.
-        CurSamplePos = NewSamplePos
-        Runtime.GCSettings.LatencyMode = Runtime.GCLatencyMode.Interactive
-        Threading.Monitor.Exit(bufferSwitch_Lock)
-        Threading.Interlocked.Decrement(InsideBufferSwitch)
+            ' Advanced last so the beat position, the generated data and the file writers all refer to
+            ' the same cycle start.
+            CurSamplePos = NewSamplePos
+        Finally
+            ' Restored even when a cycle throws, so the lock is not left held and later cycles are
+            ' not skipped.
+            Runtime.GCSettings.LatencyMode = Runtime.GCLatencyMode.Interactive
+            Threading.Monitor.Exit(bufferSwitch_Lock)
+            Threading.Interlocked.Decrement(InsideBufferSwitch)
+        End Try
     End Function
 
     Public Sub bufferSwitch(ByVal bufferindex As Integer, ByVal processNow As Integer)
