@@ -425,6 +425,8 @@ Public Class AE_WDM
         '=========================
         Bass.BassModule.BASS_ChannelPlay(outStream, 0)
 
+        ' A thread runs only once, and Stop drops it, so each Start makes its own.
+        wThread = New Thread(AddressOf ThreadProc)
         wThread.Priority = ThreadPriority.AboveNormal
         wThread.Start()
 
