@@ -34,7 +34,10 @@ Public Class Recorder
     Private Sub ThreadPROC()
         ' Polls every 2 ms until Stop sets EndThread.
         Do While EndThread = False
-            If Recording Then WriteToDisk()
+            ' StopRecording writes under the same lock, so two passes never share the buffers.
+            SyncLock threadLock
+                If Recording Then WriteToDisk()
+            End SyncLock
             Thread.Sleep(2)
         Loop
     End Sub
@@ -217,9 +220,11 @@ Public Class Recorder
             fwriter.Enabled = False
         Next
 
-        ' Recording is cleared first so the background loop starts no new pass. This call writes
-        ' what remains before the writers stop.
-        WriteToDisk()
+        ' Recording is cleared first so the background loop starts no new pass. This call waits
+        ' for a pass in progress to finish, then makes one more pass before the writers stop.
+        SyncLock threadLock
+            WriteToDisk()
+        End SyncLock
 
         For Each fwriter In FileWriters
             fwriter.Stop()
