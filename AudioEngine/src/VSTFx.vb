@@ -460,7 +460,7 @@ Public Class VSTFx
 
         Dim EventStructPtr(Cnt) As IntPtr
         Dim EventStructPtr_Ptr As GCHandle
-        EventStructPtr_Ptr = GCHandle.Alloc(VSTMidiEvents)
+        EventStructPtr_Ptr = GCHandle.Alloc(VSTMidiEvents, GCHandleType.Pinned)
 
         For n As Integer = 0 To Cnt
             VSTMidiEvents(n).Init()
@@ -536,7 +536,7 @@ Public Class VSTFx
             If (workMode = workMode_Enum.WorkDirectlyWithBuffers) OrElse (InputObj.RequestData(SampleNumber, RequestedSamples) = RequestDataResult.Valid) Then
                 Dim MainInputPtr As GCHandle
                 If InputObj IsNot Nothing Then
-                    MainInputPtr = GCHandle.Alloc(InputObj.Buffer)
+                    MainInputPtr = GCHandle.Alloc(InputObj.Buffer, GCHandleType.Pinned)
                     VSTMain_InputPtr(0) = Marshal.UnsafeAddrOfPinnedArrayElement(InputObj.Buffer, 0)
                     ' Buffers are planar: channel n starts at element RequestedSamples * n. With
                     ' 512 samples, channel 1 starts at element 512.
@@ -552,13 +552,13 @@ Public Class VSTFx
                 Dim SideChainHndl As GCHandle
                 If SideChainInput IsNot Nothing Then
                     SideChainInput.RequestData(SampleNumber, RequestedSamples)
-                    SideChainHndl = GCHandle.Alloc(SideChainInput.Buffer)
+                    SideChainHndl = GCHandle.Alloc(SideChainInput.Buffer, GCHandleType.Pinned)
                     VSTMain_InputPtr(2) = Marshal.UnsafeAddrOfPinnedArrayElement(SideChainInput.Buffer, 0)
                     VSTMain_InputPtr(3) = Marshal.UnsafeAddrOfPinnedArrayElement(SideChainInput.Buffer, RequestedSamples)
                 End If
 
                 Dim BufferHndl As GCHandle
-                BufferHndl = GCHandle.Alloc(Buffer)
+                BufferHndl = GCHandle.Alloc(Buffer, GCHandleType.Pinned)
                 For n As Integer = 0 To Info.numOutputs - 1
                     VSTMain_OutputPtr(n) = Marshal.UnsafeAddrOfPinnedArrayElement(Buffer, RequestedSamples * n)
                 Next
@@ -883,7 +883,8 @@ Public Class VSTFx
             FilePut(n, i, CLng(-1))
             If i > 0 Then
                 Dim val(i + 2) As Byte
-                Marshal.Copy(dataPtr, val, 0, i)
+                ' effGetChunk writes the address of the plug-in's own chunk into the host buffer.
+                Marshal.Copy(Marshal.ReadIntPtr(dataPtr), val, 0, i)
                 FilePut(n, val, CLng(-1), False, False)
             End If
 
