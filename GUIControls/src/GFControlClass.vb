@@ -284,7 +284,8 @@ Public MustInherit Class GFControlClass
 			If wControl Is Me.ParentControl Then
 				Return True
 			ElseIf TypeOf wControl Is GUIControls.GFControlClass Then
-				Return DirectCast(wControl, GFControlClass).IsParentControl(wControl)
+				' The question goes up to the parent; the container at the top ends it.
+				Return TypeOf Me.ParentControl Is GFControlClass AndAlso DirectCast(Me.ParentControl, GFControlClass).IsParentControl(wControl)
 			Else
 				Throw New Exception("GFControlClass::IsParentControl - Type not supported:" + vbCrLf + wControl.GetType.ToString)
 			End If
