@@ -281,6 +281,7 @@ Partial Public Class frmVideoExtract
                     ' becoming 192000.
                     If .nChannels > 2 Then
                         Dim Multiplier As Integer = .nChannels
+                        wAudioCallback.SourceBlockAlign = .nBlockAlign
                         .nChannels = 2
                         .nAvgBytesPerSec = CInt(.nAvgBytesPerSec / Multiplier * 2)
                         .nBlockAlign = CShort(.nBlockAlign / Multiplier * 2)
@@ -369,6 +370,9 @@ Partial Public Class frmVideoExtract
 
         'cleaning up
         mc.Stop()
+        ' After a failure the callback may still hold the output file open; after success this
+        ' does nothing.
+        If wAudioCallback IsNot Nothing Then wAudioCallback.Dispose()
         If Marshal.IsComObject(wfg) Then Marshal.ReleaseComObject(wfg)
 
     End Function
@@ -463,6 +467,14 @@ Partial Public Class frmVideoExtract
                 ReDim ByteArray(BufferLen + 1000)
             End If
             Marshal.Copy(pBuffer, ByteArray, 0, BufferLen)
+            ' A source with more than two channels keeps only the first two of each frame, as the
+            ' rescaled format record declares.
+            If SourceBlockAlign > Me.Format.nBlockAlign Then
+                For Frame As Integer = 0 To BufferLen \ SourceBlockAlign - 1
+                    Buffer.BlockCopy(ByteArray, Frame * SourceBlockAlign, ByteArray, Frame * Me.Format.nBlockAlign, Me.Format.nBlockAlign)
+                Next
+                BufferLen = (BufferLen \ SourceBlockAlign) * Me.Format.nBlockAlign
+            End If
 
             ' This choice must match WriteHeader, which declares 32-bit float for anything above
             ' 16 bits and 16-bit PCM otherwise.
@@ -628,6 +640,11 @@ Partial Public Class frmVideoExtract
             End If
         End Function
         Public Format As DirectShowLib.WaveFormatEx
+        ''' <summary>
+        ''' Bytes per frame of a source with more than two channels, before Format was rescaled to
+        ''' two; 0 otherwise.
+        ''' </summary>
+        Public SourceBlockAlign As Integer
 
 
 #Region "IDisposable Support"
@@ -749,7 +766,7 @@ Partial Public Class frmVideoExtract
                     .ExitCode = 0
                 End If
 
-                If Not vtPars.ExtractOptions.ExtractAudioOnly Then
+                If Not vtPars.ExtractOptions.ExtractAudioOnly AndAlso wVideoCallback IsNot Nothing Then
                     ' LastShot is the number of the last saved snapshot, or -1 when none was
                     ' saved.
                     .TotalSnaps = wVideoCallback.LastShot

@@ -282,6 +282,8 @@ Public Class frmVideoMix3
                 Exit Do
 
             ElseIf CancelRender Then
+                ' Lets the graph thread leave BufferCB, so Pause and Stop need not wait for it.
+                wVideoCallback.Cancelled = True
                 imc.Pause()
                 Exit Do
             End If
@@ -484,6 +486,11 @@ Public Class frmVideoMix3
 
         Private ValidPreviewSnap As Boolean
 
+        ''' <summary>
+        ''' Set by the UI loop on cancel; BufferCB then no longer waits for frames to be written.
+        ''' </summary>
+        Public Cancelled As Boolean
+
         Private PrevKeyFrame As Long = -1000000000
 
         Public ReadOnly Property CurPos() As Double
@@ -512,7 +519,7 @@ Public Class frmVideoMix3
             ' Runs on the graph's streaming thread and waits until the UI loop has written the
             ' previous frame, so each frame is written once and the graph cannot outrun the
             ' writer.
-            While SampleWaiting
+            While SampleWaiting And Not Cancelled
                 System.Threading.Thread.Sleep(1)
             End While
 
@@ -641,7 +648,8 @@ Public Class frmVideoMix3
         Private wFinished As Boolean
         Public ReadOnly Property Finished() As Boolean
             Get
-                Return wFinished
+                ' With no decodable stream there is nothing to wait for; silence is written instead.
+                Return wFinished OrElse stream = 0
             End Get
         End Property
 
@@ -813,7 +821,12 @@ Public Class frmVideoMix3
                 wT = CLng(i / WaveFmt.nChannels * StreamInfo.chans * FreqFactor) And ModLen
 
                 Buffer(i) = CShort(Me.tmpBuffer(wT) \ wDivider)
-                Buffer(i + LeftChanR) = CShort(Me.tmpBuffer(wT + RightChanL) \ rDivider)
+                If LeftChanR = 0 Then
+                    ' Mono output: the second half of the pair is added to the first.
+                    Buffer(i) += CShort(Me.tmpBuffer(wT + RightChanL) \ rDivider)
+                Else
+                    Buffer(i + LeftChanR) = CShort(Me.tmpBuffer(wT + RightChanL) \ rDivider)
+                End If
 
             Next
 

@@ -22,12 +22,12 @@ Public Class VideoToolsTests
 #Region "Test files"
     ''' <summary>
     ''' Writes an uncompressed AVI: Frames RGB24 frames of 8x6 pixels, FrameSecs apart, and the sound
-    ''' (Bits-bit PCM, stereo at 8000 Hz) split over the frames. TopDown stores the same pictures
-    ''' top-down (a negative height, the rows in reverse).
+    ''' (Bits-bit PCM of Channels channels at 8000 Hz) split over the frames. TopDown stores the same
+    ''' pictures top-down (a negative height, the rows in reverse).
     ''' </summary>
-    Private Function WriteAvi(ByVal Name As String, ByVal Frames As Integer, ByVal FrameSecs As Double, ByVal Bits As Short, ByVal Sound As Byte(), Optional ByVal TopDown As Boolean = False) As String
+    Private Function WriteAvi(ByVal Name As String, ByVal Frames As Integer, ByVal FrameSecs As Double, ByVal Bits As Short, ByVal Sound As Byte(), Optional ByVal TopDown As Boolean = False, Optional ByVal Channels As Short = 2) As String
         Dim file As String = Path.Combine(Folder, Name)
-        Dim blockAlign As Short = CShort(2 * Bits \ 8)
+        Dim blockAlign As Short = CShort(Channels * Bits \ 8)
         Dim ms As New MemoryStream
         Dim w As New BinaryWriter(ms)
         Dim chunk = Sub(id As String, data As Byte())
@@ -65,7 +65,7 @@ Public Class VideoToolsTests
                                           chunk("strh", strh("auds", blockAlign, 8000 * blockAlign))
                                           Dim wfx As New MemoryStream
                                           Dim wb As New BinaryWriter(wfx)
-                                          wb.Write(1S) : wb.Write(2S) : wb.Write(8000) : wb.Write(8000 * blockAlign) : wb.Write(blockAlign) : wb.Write(Bits)
+                                          wb.Write(1S) : wb.Write(Channels) : wb.Write(8000) : wb.Write(8000 * blockAlign) : wb.Write(blockAlign) : wb.Write(Bits)
                                           chunk("strf", wfx.ToArray())
                                       End Sub)
                      End Sub)
@@ -140,13 +140,15 @@ Public Class VideoToolsTests
     ''' <summary>
     ''' Encodes a 16x12 picture with the sound as mainModule does, with the profile that the program
     ''' reads from "{AppExe}\WM Profiles", here from beside the tests; in frmEncodeFinished the user
-    ''' unticks "Play video file" and clicks OK.
+    ''' unticks "Play video file" and clicks OK. Mono turns the profile's sound into one channel;
+    ''' Video replaces the picture.
     ''' </summary>
-    Private Function RunEncode(ByVal Wav As String) As vtParameters
+    Private Function RunEncode(ByVal Wav As String, Optional ByVal Mono As Boolean = False, Optional ByVal Video As String = Nothing) As vtParameters
         Dim picture As String = Path.Combine(Folder, "still.bmp")
         Using b As New Bitmap(16, 12)
             b.Save(picture, Imaging.ImageFormat.Bmp)
         End Using
+        If Video IsNot Nothing Then picture = Video
         Dim p As New vtParameters
         p.Mode = vtParameters.ModeEnum.Encode
         With p.EncodeOptions
@@ -161,6 +163,7 @@ Public Class VideoToolsTests
 
         WMUtil.Init()
         Dim prx As String = IO.File.ReadAllText(Directory.GetFiles(Path.Combine(Path.GetDirectoryName(GetType(VideoToolsTests).Assembly.Location), "WM Profiles"), "*.prx")(0))
+        If Mono Then prx = prx.Replace("nChannels=""2"" nSamplesPerSec=""44100"" nAvgBytesPerSec=""176400"" nBlockAlign=""4""", "nChannels=""1"" nSamplesPerSec=""44100"" nAvgBytesPerSec=""88200"" nBlockAlign=""2""")
         Dim profile As WindowsMediaLib.IWMProfile = Nothing
         WMUtil.pManager.LoadProfileByData(prx, profile)
         WMUtil.ProfileList.Add(New WMUtil.ProfileContainer(profile, prx))
@@ -267,10 +270,8 @@ Public Class VideoToolsTests
         Assert.Equal(samples.Select(Function(s) CSng(s / 8388608)).ToArray(), floats)
     End Sub
 
-    <Fact>
-    Public Sub Extract_MissingSourceLeavesNonZeroExitCode()
-        Dim p As vtParameters = ExtractParameters(Path.Combine(Folder, "none.avi"), 2, False)
-        ' The missing source's message box is closed as soon as it shows.
+    ''' <summary>Runs the extract, closing each error message box as soon as it shows.</summary>
+    Private Shared Sub RunExtractClosingMessages(ByVal p As vtParameters)
         Dim closer As New Timer With {.Interval = 100}
         AddHandler closer.Tick, Sub()
                                     For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
@@ -278,12 +279,40 @@ Public Class VideoToolsTests
                                     Next
                                 End Sub
         closer.Start()
+        RunExtract(p)
+        closer.Stop()
+    End Sub
+
+    <Fact>
+    Public Sub Extract_MissingSourceLeavesNonZeroExitCode()
+        Dim p As vtParameters = ExtractParameters(Path.Combine(Folder, "none.avi"), 2, False)
+
+        RunExtractClosingMessages(p)
+
+        Assert.NotEqual(0, p.Result.ExitCode)
+        Assert.Empty(Snaps())
+
+        ' A source that is there but cannot be read fails the same way.
+        Dim junk As String = Path.Combine(Folder, "junk.avi")
+        IO.File.WriteAllText(junk, "not a video")
+        p = ExtractParameters(junk, 2, False)
+        RunExtractClosingMessages(p)
+        Assert.NotEqual(0, p.Result.ExitCode)
+        Assert.Empty(Snaps())
+    End Sub
+
+    <Fact>
+    Public Sub Extract_KeepsTheFirstTwoChannelsOfASixChannelSound()
+        ' Six channels, sample value frame * 10 + channel.
+        Dim six As Short() = Enumerable.Range(0, 6 * 800).Select(Function(i) CShort((i \ 6) * 10 + i Mod 6)).ToArray()
+        Dim p As vtParameters = ExtractParameters(WriteAvi("six.avi", 0, 0, 16, ToBytes(six), Channels:=6), 2, True)
 
         RunExtract(p)
 
-        closer.Stop()
-        Assert.NotEqual(0, p.Result.ExitCode)
-        Assert.Empty(Snaps())
+        Assert.Equal(0, p.Result.ExitCode)
+        Dim tag, bits As Short
+        Assert.Equal(ToBytes(six.Where(Function(v, i) i Mod 6 < 2).ToArray()), WavData(p.ExtractOptions.OutputAudioFile, tag, bits))
+
     End Sub
 
     <Fact>
@@ -317,6 +346,26 @@ Public Class VideoToolsTests
             Assert.InRange(Array.FindLastIndex(left, Function(s) s <> 0) + 1, 44100 * 3 \ 2 - 2, 44100 * 3 \ 2 + 2)
             Assert.InRange(Crossings(left), Crossings(source) - 2, Crossings(source) + 2)
         Next
+
+        ' Into a mono profile, each sample of a stereo sound is half its left plus half its right.
+        Dim pairs As Short() = Tone(2 * 44100)
+        Dim mono As Byte() = AviSound(RunEncode(WriteWav("pairs.wav", 44100, 2, ToBytes(pairs)), True).EncodeOptions.OutputFile, 0)
+        For Each n As Integer In {10, 1000, 30000}
+            Assert.Equal(CShort(pairs(2 * n) \ 2 + pairs(2 * n + 1) \ 2), BitConverter.ToInt16(mono, 2 * n))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Encode_VideoWithASoundFileThatCannotBeRead_EndsWithSilence()
+        Dim junk As String = Path.Combine(Folder, "junk.wav")
+        IO.File.WriteAllText(junk, "not a sound")
+        Dim p As vtParameters = RunEncode(junk, Video:=WriteAvi("clip.avi", 4, 0.5, 16, ToBytes(Tone(2 * 8000 * 2))))
+
+        Dim frames As Integer
+        Dim audio As Byte() = AviSound(p.EncodeOptions.OutputFile, frames)
+        Assert.True(frames > 0)
+        Assert.NotEmpty(audio)
+        Assert.True(audio.All(Function(b) b = 0))
     End Sub
 
 End Class
