@@ -79,6 +79,7 @@ Public Class Export
                     Application.DoEvents()
 
                     System.IO.File.Delete(Project.AudioEngine.FastBounceObj.FilePath)
+                    If ShowDoneDialog Then MsgBox("Done !", MsgBoxStyle.Information, "Export")
                     Return True
 
                 End If

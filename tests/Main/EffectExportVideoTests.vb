@@ -332,7 +332,9 @@ Public Class EffectExportVideoTests
                    ExportFromMenu(Folder & "\mix.wma", 2)
                    Assert.InRange(Peak(ReadWav(Folder & "\mix.wma"), 0.2, 0.8), 0.2, 1)
                    ' The file dialog gives the encoder (and lame) a path of this system.
+                   Messages.Clear()
                    ExportFromMenu(Path.Combine(Folder, "mix.mp3"), 3)
+                   Assert.Contains(Messages, Function(m) m.Contains("Done"))
                    Dim Mp3() As Byte = File.ReadAllBytes(Folder & "\mix.mp3")
                    Assert.True(Mp3.Length > 1000, Mp3.Length & " " & String.Join("|", Messages))
                    ' An ID3 tag or an MPEG frame header.
