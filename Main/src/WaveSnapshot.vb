@@ -140,6 +140,7 @@ Public Class WaveSnapshot
         Buffer.BlockCopy(Me.Data, 0, tempData, 0, Me.Data.Count * 2)
         FilePut(fNum, tempData)
         FileClose(fNum)
+        Return True
     End Function
 
     Public Function LoadDataArray(ByVal filePath As String) As Boolean
