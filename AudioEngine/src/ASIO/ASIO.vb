@@ -315,7 +315,7 @@ Namespace ASIO
     Private Delegate Function d_getChannels(ByVal this As IntPtr, ByRef numInputChannels As Int32, ByRef numOutputChannels As Int32) As ASIOError
     <Runtime.InteropServices.UnmanagedFunctionPointer(CallingConvention.ThisCall)> _
     Private Delegate Function d_getLatencies(ByVal this As IntPtr, ByRef inputLatency As Int32, ByRef outputLatency As Int32) As ASIOError
-    <Runtime.InteropServices.DllImport("ole32.dll", EntryPoint:="CoCreateInstance", ExactSpelling:=True, PreserveSig:=False)> _
+    <Runtime.InteropServices.DllImport("ole32.dll", EntryPoint:="CoCreateInstance", ExactSpelling:=True)> _
     Public Shared Function CoCreateInstance(ByRef clsid As Guid, <Runtime.InteropServices.MarshalAs(UnmanagedType.Interface)> ByVal punkOuter As Object, ByVal context As Integer, ByRef iid As Guid, ByRef VTablePtr As IntPtr) As Integer
     End Function
 
@@ -334,6 +334,8 @@ Namespace ASIO
         If createResult = S_OK Then
             Try
                 Marshal.QueryInterface(hrVTablePtr, clsid, Me.QueriedPointer)
+                ' QueriedPointer holds its own reference, which ASIOExit releases.
+                Marshal.Release(hrVTablePtr)
                 Me.InitDelegates()
             Catch ex As Exception
                 Me.wErrorMsg = "Error marshalling driver." & ControlChars.CrLf & ex.Message
@@ -452,7 +454,7 @@ Namespace ASIO
             a = Me.wBuffer_minSize
             While a <= Me.wBuffer_maxSize
                 If a = BufferSize Then Return True 'yes, its valid. this whole function should return uint.
-                a = CInt(a + System.Math.Pow(Me.wBuffer_granularity, 2))
+                a += Me.wBuffer_granularity
             End While
             Return False ' the buffersize is not correct
         Else
