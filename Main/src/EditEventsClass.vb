@@ -24,9 +24,14 @@ Public Class EditEventsClass
         wEvent.ID = Project.IDCounter
 
         ' A beat length is filled in only when it is 0 and a ms length is given. A beat length
-        ' that is already set is kept.
-        If wEvent.FadeIN_LengthMS > 0 And wEvent.FadeIN_LengthBeats = 0 Then wEvent.FadeIN_LengthBeats = wEvent.FadeIN_LengthMS * AudioEngine.AE.SampleRate / 1000
-        If wEvent.FadeOUT_LengthMS > 0 And wEvent.FadeOUT_LengthBeats = 0 Then wEvent.FadeOUT_LengthBeats = wEvent.FadeOUT_LengthMS * AudioEngine.AE.SampleRate / 1000
+        ' that is already set is kept. The ms length is counted in samples from the clip's start,
+        ' or back from its end, and turned into beats there.
+        With Project.AudioEngine.MidiClock
+            Dim StartSampleN As Long = .GetSample_From_BeatN(wEvent.BeatPos)
+            Dim EndSampleN As Long = StartSampleN + CLng(wEvent.LengthMS * .SampleRate / 1000)
+            If wEvent.FadeIN_LengthMS > 0 And wEvent.FadeIN_LengthBeats = 0 Then wEvent.FadeIN_LengthBeats = .GetBeatN_From_Sample(StartSampleN + CLng(wEvent.FadeIN_LengthMS * .SampleRate / 1000)) - wEvent.BeatPos
+            If wEvent.FadeOUT_LengthMS > 0 And wEvent.FadeOUT_LengthBeats = 0 Then wEvent.FadeOUT_LengthBeats = .GetBeatN_From_Sample(EndSampleN) - .GetBeatN_From_Sample(EndSampleN - CLng(wEvent.FadeOUT_LengthMS * .SampleRate / 1000))
+        End With
 
         cnl.AudioEngineEvents.AddEvent(wEvent)
     End Sub
