@@ -412,7 +412,8 @@ NextEvent:
         For N = 0 To RequestedSamples - 1
             wBuffer(N) *= CurFactor
             wBuffer(N + RequestedSamples) *= CurFactor
-            CurFactor += AddFactor
+            ' The fade may end inside the block; the rest plays at full level.
+            CurFactor = Math.Min(CurFactor + AddFactor, 1)
         Next
     End Sub
     Sub DoFadeOut(ByRef wBuffer() As Single, ByVal RequestedSamples As Integer, ByVal CurFactor As Double, ByVal AddFactor As Double)

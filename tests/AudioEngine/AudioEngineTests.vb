@@ -176,7 +176,8 @@ Public Class AudioEngineTests
             ' (n / 4410) over its first 4410 samples, and the clip ends after 22050 samples.
             Dim expected As Func(Of Integer, Double) = Function(n) (4410 + n) / 100000.0 * 0.5 * Math.Min(1.0, n / 4410.0)
             Assert.Equal(0.0F, timeline(Rate - 10))
-            For Each n As Integer In {0, 100, 2205, 8820, 22049}
+            ' 4600 lies past the fade's end in the block where it ends.
+            For Each n As Integer In {0, 100, 2205, 4600, 8820, 22049}
                 Assert.InRange(timeline(Rate + n), expected(n) - 0.00002, expected(n) + 0.00002)
             Next
             Assert.Equal(0.0F, timeline(Rate + 22050))
