@@ -449,12 +449,13 @@ Start:
             ' single device name is returned.
             If i < AE.ASIOInputs.Count - 1 And (InputID And StereoFlag) > 0 Then
                 Return JoinInputNames(AE.ASIOInputs(i).Name, AE.ASIOInputs(i + 1).Name)
-            Else
+            ElseIf i < AE.ASIOInputs.Count Then
                 Return AE.ASIOInputs(i).Name
             End If
         End If
 
-        ' Reached only for an instrument ID with no loaded instrument.
+        ' Reached for an instrument ID with no loaded instrument, or an input ID that matches no
+        ' present device.
         Return "Error"
     End Function
 

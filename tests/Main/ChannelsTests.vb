@@ -138,6 +138,10 @@ Public Class ChannelsTests
         P.Undo.DoUndo()
         Assert.Equal(Input, P.AudioChannel(ID).InputDeviceID)
         Assert.Single(P.AudioChannel(ID).AudioEngineChannel.Inputs.OfType(Of AudioEngine.DeviceInput)())
+
+        ' An input whose device is no longer present is named as an error, not read past the list.
+        P.AudioChannel(ID).InputDeviceID = AudioEngine.AE.ASIOInputs.Max(Function(D) D.ID) + 1
+        Assert.Equal("Error", P.AudioChannel(ID).FullInputName)
     End Sub
 
 End Class
