@@ -201,15 +201,17 @@ Public Class frmVideoMix3
         wfx = Util_GetWaveInfoHeader(mAudio)
 
         ' If the writer's video input differs from the source in frame time or size, the callback
-        ' takes the profile's values. The input type is then rewritten so written frames match
-        ' what the writer expects.
+        ' takes the profile's frame time. The input type is then rewritten to the size of the
+        ' grabbed frames, so written frames match what the writer expects.
         If vih.AvgTimePerFrame <> wVideoCallback.AvgTimePerFrame OrElse _
             vih.SrcRect.Width <> wVideoCallback.srcWidth OrElse _
             vih.SrcRect.Height <> wVideoCallback.srcHeight Then
 
             wVideoCallback.AvgTimePerFrame = vih.AvgTimePerFrame
-            wVideoCallback.srcWidth = vih.SrcRect.Width
-            wVideoCallback.srcHeight = vih.SrcRect.Height
+            vih.SrcRect.Width = wVideoCallback.srcWidth
+            vih.SrcRect.Height = wVideoCallback.srcHeight
+            vih.BmiHeader.Width = wVideoCallback.srcWidth
+            vih.BmiHeader.Height = wVideoCallback.srcHeight
             Marshal.StructureToPtr(vih, mVideo.formatPtr, True)
             ConnectionList(VideoIndex).SetMediaType(mVideo)
 

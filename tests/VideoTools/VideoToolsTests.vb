@@ -330,6 +330,18 @@ Public Class VideoToolsTests
         Assert.Equal(sound, audio.Take(sound.Length).ToArray())
         Assert.Equal(frames * 44100 * 4, audio.Length)
         Assert.InRange(frames, 2, 3)
+
+        ' A picture whose size is no multiple of 4 gives the writer's input its own size, so each
+        ' frame is as large as the header says.
+        Dim odd As String = Path.Combine(Folder, "odd.bmp")
+        Using b As New Bitmap(18, 14)
+            b.Save(odd, Imaging.ImageFormat.Bmp)
+        End Using
+        Dim avi As Byte() = IO.File.ReadAllBytes(RunEncode(p.EncodeOptions.SourceAudio, Video:=odd).EncodeOptions.OutputFile)
+        Dim text As String = Encoding.ASCII.GetString(avi)
+        Dim strf As Integer = text.IndexOf("strf")
+        Assert.Equal(New Integer() {18, 14}, {BitConverter.ToInt32(avi, strf + 12), BitConverter.ToInt32(avi, strf + 16)})
+        Assert.Equal(56 * 14, BitConverter.ToInt32(avi, text.IndexOf("00db") + 4))
     End Sub
 
     <Fact>
