@@ -90,8 +90,8 @@ Public Class VSTFx
 
 
     Protected WithEvents wEditorForm As frmVSTHolder
-    Private EditorTimerDelegate As New TimerCallback(AddressOf EditorTimerPROC)
-    Private EditorTimer As System.Threading.Timer
+    Private EditorTimerDelegate As New EventHandler(AddressOf EditorTimerPROC)
+    Private EditorTimer As System.Windows.Forms.Timer
 
 #Region "Calls"
     Private AEffectPTR As IntPtr
@@ -132,8 +132,9 @@ Public Class VSTFx
 
         LoadVstInfo(dllPath)
 
-        ' A due time of -1 keeps the timer idle until ShowEditor starts it with a 100 ms period.
-        EditorTimer = New System.Threading.Timer(EditorTimerDelegate, Nothing, -1, 100)
+        ' The timer stays idle until ShowEditor starts it with a 100 ms period.
+        EditorTimer = New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler EditorTimer.Tick, EditorTimerDelegate
 
         Program_SaveToFile(TmpFilePath)
 
@@ -357,7 +358,7 @@ Public Class VSTFx
         If Freed Then Return True
 
         ' Stopped first because EditorTimerPROC calls into the plug-in, which is unloaded below.
-        EditorTimer.Change(-1, -1)
+        EditorTimer.Stop()
 
         If wEditorForm IsNot Nothing Then
             wEditorForm.Close()
@@ -366,6 +367,7 @@ Public Class VSTFx
         End If
 
         If EffOpen_Called Then
+            Dispatcher(AEffectPTR, VstConstants.AEffectOpcodes.effClose, 0, 0, Nothing, 0)
             EffOpen_Called = False
         End If
 
@@ -449,6 +451,7 @@ Public Class VSTFx
             Next
         Else
             If SingleMidiInput.RequestData(SampleNumber, RequestedSamples) <> MidiDataFlow_ParentClass.RequestDataResult.Valid Then Exit Sub
+            inMidiList.AddRange(SingleMidiInput.RawEvents)
         End If
 
         ' Events are sorted by RawMidiEvent's own ordering before being sent.
@@ -517,19 +520,25 @@ Public Class VSTFx
             CurSamplePosition = SampleNumber
 
             If (wByPass) Then
-                ' EmptyBuffer is only ever re-dimensioned and never written, so bypass outputs
-                ' silence rather than the input.
-                Array.Copy(EmptyBuffer, Buffer, EmptyBuffer.Count)
+                ' Bypass passes the input through unchanged. An instrument, which has no input,
+                ' gives silence from EmptyBuffer, which is never written.
+                If InputObj Is Nothing Then
+                    Array.Copy(EmptyBuffer, Buffer, EmptyBuffer.Count)
+                Else
+                    If workMode = workMode_Enum.RequestData AndAlso InputObj.RequestData(SampleNumber, RequestedSamples) <> RequestDataResult.Valid Then Return RequestDataResult.[False]
+                    Array.Copy(InputObj.Buffer, Buffer, RequestedSamples * TotalChannels)
+                End If
                 LastRequestedSample = SampleNumber
                 Return RequestDataResult.Valid
             End If
 
             ' VB sizes these arrays with an upper bound, giving numInputs + 1 and numOutputs + 1
-            ' entries. Unused entries stay IntPtr.Zero.
-            Dim VSTMain_InputPtr(Info.numInputs) As IntPtr
+            ' entries, and at least four inputs for the main and side-chain pairs. Unused entries
+            ' stay IntPtr.Zero.
+            Dim VSTMain_InputPtr(Math.Max(Info.numInputs, 3)) As IntPtr
             Dim VSTMain_OutputPtr(Info.numOutputs) As IntPtr
 
-            If SingleMidiInput IsNot Nothing Then ProcessMidiEvents(SampleNumber, RequestedSamples, True)
+            If Info.isInstrument OrElse SingleMidiInput IsNot Nothing Then ProcessMidiEvents(SampleNumber, RequestedSamples, Info.isInstrument)
 
             ' In WorkDirectlyWithBuffers mode InputObj is not asked for data. Its Buffer is used
             ' as the caller left it.
@@ -733,20 +742,20 @@ Public Class VSTFx
 
         If AfterCreatedEditor Then
             Dispatcher(AEffectPTR, VstConstants.AEffectOpcodes.effEditOpen, 0, 0, wEditorForm.CtrlContainer1.Handle, 0)
-            EditorTimer.Change(100, 100)
+            EditorTimer.Start()
         End If
     End Sub
     Private Sub wEditorForm_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles wEditorForm.FormClosing
         ' The close opcode is not sent for internal effects.
         If Not InternalEffect Then
-            EditorTimer.Change(-1, 100)
+            EditorTimer.Stop()
             Dispatcher(AEffectPTR, VstConstants.AEffectOpcodes.effEditClose, 0, 0, Nothing, 0)
         End If
     End Sub
 
 #Region " EditorTimer "
     ''' <summary>
-    ''' System.Threading.Timer runs this on a thread-pool thread, not the UI thread.
+    ''' System.Windows.Forms.Timer runs this on the UI thread, so it never overlaps Free.
     ''' </summary>
     Private Sub EditorTimerPROC()
         Dispatcher(AEffectPTR, VstConstants.AEffectOpcodes.effEditIdle, 0, 0, Nothing, 0)
